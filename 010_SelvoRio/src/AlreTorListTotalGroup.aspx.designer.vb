@@ -1,0 +1,227 @@
+Partial Public Class AlreTorListTotalGroup
+
+    '''<summary>
+    '''Card control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Card As Global.Exact.Web.UI.Controls.CardControl
+
+    '''<summary>
+    '''hdr control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents hdr As Global.Exact.Web.UI.Controls.Header
+
+    '''<summary>
+    '''hdrProps control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents hdrProps As Global.Exact.Web.UI.Controls.HeaderProperties
+
+    '''<summary>
+    '''Buttons control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Buttons As Global.Exact.Web.UI.Controls.ButtonBar
+
+    '''<summary>
+    '''btnSave control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnSave As Global.Exact.Web.UI.Controls.Button
+
+    '''<summary>
+    '''btnSaveNew control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnSaveNew As Global.Exact.Web.UI.Controls.Button
+
+    '''<summary>
+    '''btnDelete control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnDelete As Global.Exact.Web.UI.Controls.Button
+
+    '''<summary>
+    '''btnClose control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents btnClose As Global.Exact.Web.UI.Controls.Button
+
+    '''<summary>
+    '''errMsg control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents errMsg As Global.Exact.Web.UI.Controls.BCErrorMessages
+
+    '''<summary>
+    '''errInfo control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents errInfo As Global.Exact.Web.UI.Controls.BCErrorMessages
+
+    '''<summary>
+    '''bc control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents bc As Global.Exact.Web.UI.Controls.BCDataSource
+
+    '''<summary>
+    '''EasyListID control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents EasyListID As Global.Exact.Web.UI.Controls.InputField
+
+    '''<summary>
+    '''cr control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cr As Global.Exact.Web.UI.Controls.CardRow
+
+    '''<summary>
+    '''cc control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cc As Global.Exact.Web.UI.Controls.CardColumn
+
+    '''<summary>
+    '''csGroup control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents csGroup As Global.Exact.Web.UI.Controls.CardSection
+
+    '''<summary>
+    '''cfLevel control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cfLevel As Global.Exact.Web.UI.Controls.CardField
+
+    '''<summary>
+    '''Level control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Level As Global.Exact.Web.UI.Controls.ComboBox
+
+    '''<summary>
+    '''cfColumnNr control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cfColumnNr As Global.Exact.Web.UI.Controls.CardField
+
+    '''<summary>
+    '''ColumnNr control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ColumnNr As Global.Exact.Web.UI.Controls.ComboBox
+
+    '''<summary>
+    '''cfCaption control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cfCaption As Global.Exact.Web.UI.Controls.CardField
+
+    '''<summary>
+    '''Caption control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Caption As Global.Exact.Web.UI.Controls.InputField
+
+    '''<summary>
+    '''cfCaptionID control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cfCaptionID As Global.Exact.Web.UI.Controls.CardField
+
+    '''<summary>
+    '''CaptionID control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents CaptionID As Global.Exact.Web.UI.Controls.InputField
+
+    '''<summary>
+    '''cfShowCount control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents cfShowCount As Global.Exact.Web.UI.Controls.CardField
+
+    '''<summary>
+    '''ShowCount control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents ShowCount As Global.Exact.Web.UI.Controls.CheckBox
+End Class

@@ -1,0 +1,7 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class RalnoNoDefinitionVBScript
+
+End Class
