@@ -32,7 +32,7 @@ Public Class GarlaTorCategories
 #Region "Init UI"
 
     Private Sub InitUI()
-        Me.btnNew.navigateURL = CreateURL(PAGE_MAINT, Controls.BCDataSourceAction.New, Nothing)
+        Me.btnNew.navigateURL = CreateURL(PAGE_MAINT, Exact.Web.UI.Controls.BCDataSourceAction.New, Nothing)
     End Sub
 
     Protected Sub List_OnQuery(ByVal sender As Object, ByVal e As EventArgs)
@@ -69,7 +69,7 @@ Public Class GarlaTorCategories
             ' mData is filled by GetData in List_OnQuery, and rows follow its sorted order.
             For Each x In mData
                 .RowStart(lp)
-                Dim url As String = CreateURL(PAGE_MAINT, Controls.BCDataSourceAction.SetActive, x.ID)
+                Dim url As String = CreateURL(PAGE_MAINT, Exact.Web.UI.Controls.BCDataSourceAction.SetActive, x.ID)
                 .RowCellRef(x.Description, url, String.Empty, String.Empty)
                 .RowEnd()
                 lp += 1

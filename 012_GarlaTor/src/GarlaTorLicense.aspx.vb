@@ -108,10 +108,10 @@ Public Class GarlaTorLicense
                 ' lookup.
                 currentLicense.Modules = New List(Of GarlaTor.General.Models.License.LicenseModule) From
                 {
-                    New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyLists},
+                    New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyList},
                     New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyScript},
                     New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyVerify},
-                    New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyWM},
+                    New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyWordMerge},
                     New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasySign},
                     New GarlaTor.General.Models.License.LicenseModule With {.ModuleID = GarlaTor.General.Models.License.Modules.EasyO365}
                 }
@@ -168,13 +168,13 @@ Public Class GarlaTorLicense
     Private Function GetDLLVersionForModule(m As GarlaTor.General.Models.License.Modules) As String
         ' The bin folder is resolved one level above this page's folder.
         Dim ws = Server.MapPath("./../bin/")
-        If m = GarlaTor.General.Models.License.Modules.EasyLists Then
+        If m = GarlaTor.General.Models.License.Modules.EasyList Then
             Return GarlaTor.General.GetEasyVersion.GetVersionFromDLL(ws & "SelvoRio.General.dll")
         ElseIf m = GarlaTor.General.Models.License.Modules.EasyScript Then
             Return GarlaTor.General.GetEasyVersion.GetVersionFromDLL(ws & "BribeNo.General.dll")
         ElseIf m = GarlaTor.General.Models.License.Modules.EasyVerify Then
             Return GarlaTor.General.GetEasyVersion.GetVersionFromDLL(ws & "QuavaVan.General.dll")
-        ElseIf m = GarlaTor.General.Models.License.Modules.EasyWM Then
+        ElseIf m = GarlaTor.General.Models.License.Modules.EasyWordMerge Then
             Return GarlaTor.General.GetEasyVersion.GetVersionFromDLL(ws & "RalnoNo.General.dll")
         ElseIf m = GarlaTor.General.Models.License.Modules.EasySign Then
             Return GarlaTor.General.GetEasyVersion.GetVersionFromDLL(ws & "SelmeRo.Synergy.General.dll")

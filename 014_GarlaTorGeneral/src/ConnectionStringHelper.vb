@@ -420,7 +420,7 @@ Public Class ConnectionStringHelper
             Return Nothing
         End If
 
-        If cmd.Connection.ConnectionType = ConnectionString.ConnectionTypes.Standard Then
+        If cmd.Connection.ConnectionType = ConnectionString.ConnectionTypes.Synergy Then
             Return GetDataSet_Exact(env, cmd, env.Connection)
         ElseIf cmd.Connection.ConnectionType = ConnectionString.ConnectionTypes.Globe Then
             Return GetDataSet_Exact(env, cmd, env.BackOffice(cmd.Connection.Division).Connection)
@@ -434,7 +434,7 @@ Public Class ConnectionStringHelper
             Return
         End If
 
-        If cmd.Connection.ConnectionType = ConnectionString.ConnectionTypes.Standard Then
+        If cmd.Connection.ConnectionType = ConnectionString.ConnectionTypes.Synergy Then
             ExecuteNonQuery_Exact(env, cmd, env.Connection)
         ElseIf cmd.Connection.ConnectionType = ConnectionString.ConnectionTypes.Globe Then
             ExecuteNonQuery_Exact(env, cmd, env.BackOffice(cmd.Connection.Division).Connection)

@@ -8,5 +8,6 @@ Public Enum Status
     Expired
     AboutToExpire
     NotLicensed
+    Unlimited
 End Enum
 End Namespace

@@ -1,0 +1,30 @@
+' Stand-in for the host ERP's Exact.Common: shared enums and the language record.
+Namespace Exact.Common
+
+    Public Enum UserLicenseType
+        Basic
+        EasyMenu
+        Unlimited
+        Bgn
+        Activities
+        Full
+        UserLookup
+        Modify
+        System
+    End Enum
+
+    Public Enum DateTimeFormat
+        [Date]
+        Time
+        ShortDate
+        ISODateOnly
+        Unformatted
+    End Enum
+
+    Public Class Language
+        Public Property Code As String
+        Public Property Description As String
+        Public Property NativeDescription As String
+    End Class
+
+End Namespace

@@ -1,0 +1,137 @@
+' Stand-in for the host ERP's Exact.Repository: an entity (business component) over the table of the
+' same name, its columns being its props. New records get a new GUID key and SysCreated/SysModified;
+' a save refuses an empty mandatory (NOT NULL, no default) column.
+Imports Exact.Core
+Imports Exact.Data
+
+Namespace Exact.Repository
+
+    Public Enum ERLockMode
+        Updating
+        ForUpdate
+        Optimistic
+    End Enum
+
+    Public Enum EREditOptions
+        None
+    End Enum
+
+    Public Class Prop
+        Public Property Name As String
+        Public Property Value As Object
+        Friend Property Original As Object
+    End Class
+
+    Public Class BusinessComponent
+        Public Enum ListFunctions
+            [New] = 0
+            Edit = 1
+        End Enum
+
+        Private ReadOnly env As Environment
+        Private ReadOnly columns As List(Of (Name As String, Type As String, NotNull As Boolean, HasDefault As Boolean, Key As Boolean))
+        Private ReadOnly props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
+        Private isNew As Boolean
+
+        Public Sub New(env As Environment, entity As String)
+            Me.env = env
+            Me.Entity = entity
+            columns = env.Connection.TableColumns(entity)
+            If columns.Count = 0 Then Throw New ArgumentException("Unknown entity: " & entity)
+            For Each c In columns
+                props(c.Name) = New Prop With {.Name = c.Name}
+            Next
+        End Sub
+
+        Public ReadOnly Property Entity As String
+        Public ReadOnly Property Errors As New List(Of String)
+
+        Public ReadOnly Property KeyName As String
+            Get
+                Dim k = columns.FirstOrDefault(Function(c) c.Key)
+                Return If(k.Name, "ID")
+            End Get
+        End Property
+
+        Public ReadOnly Property IsNewRecord As Boolean
+            Get
+                Return isNew
+            End Get
+        End Property
+
+        Public Function Prop(name As String) As Prop
+            Dim p As Prop = Nothing
+            If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
+            Return p
+        End Function
+
+        Public Function HasProp(name As String) As Boolean
+            Return props.ContainsKey(name)
+        End Function
+
+        Public ReadOnly Property PropNames As IEnumerable(Of String)
+            Get
+                Return props.Keys
+            End Get
+        End Property
+
+        Public Sub AddNew(Optional a As Object = Nothing, Optional b As Object = Nothing)
+            isNew = True
+            For Each p In props.Values
+                p.Value = Nothing : p.Original = Nothing
+            Next
+            Dim key = columns.First(Function(c) c.Key)
+            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
+        End Sub
+
+        Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
+            Dim row = env.Connection.QueryUnsecure("select * from " & Entity & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
+            If row Is Nothing Then Return False
+            isNew = False
+            For i = 0 To columns.Count - 1
+                Dim v = If(TypeOf row(i) Is DBNull, Nothing, row(i))
+                props(columns(i).Name).Value = v
+                props(columns(i).Name).Original = v
+            Next
+            Return True
+        End Function
+
+        Private Shared Function IsEmpty(v As Object) As Boolean
+            Return v Is Nothing OrElse TypeOf v Is DBNull OrElse (TypeOf v Is String AndAlso String.IsNullOrWhiteSpace(CStr(v)))
+        End Function
+
+        ''' <summary>Writes the record; False, with Errors filled, when a mandatory prop is empty.</summary>
+        Public Function Update(Optional reserved As Boolean = False) As Boolean
+            Errors.Clear()
+            Dim now = DateTime.Now
+            If HasProp("SysModified") Then props("SysModified").Value = now
+            If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
+            For Each c In columns
+                If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
+                    Errors.Add(env.Term.ConstructTerm(1795, "Mandatory", 0, ":" & c.Name))
+                End If
+            Next
+            If Errors.Count > 0 Then Return False
+            Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
+            Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
+            If isNew Then
+                env.Connection.ExecUnsecure("insert into " & Entity & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
+                If props(KeyName).Value Is Nothing Then props(KeyName).Value = env.Connection.QueryUnsecure("select last_insert_rowid()", Nothing, EDLQueryOptions.SingleValue)
+                isNew = False
+            Else
+                values.Add(props(KeyName).Value)
+                env.Connection.ExecUnsecure("update " & Entity & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
+            End If
+            For Each p In props.Values
+                p.Original = p.Value
+            Next
+            Return True
+        End Function
+
+        Public Function Delete() As Boolean
+            env.Connection.ExecUnsecure("delete from " & Entity & " where " & KeyName & " = @P1", props(KeyName).Value)
+            Return True
+        End Function
+    End Class
+
+End Namespace

@@ -1,0 +1,684 @@
+' Stand-in for the host ERP's Exact.Web.UI.Controls: plain WebControls with simple HTML. Input
+' controls read their posted value at Init, so a page's Load sees what the user sent. The client
+' functions that the markup calls (SysSet, SysSubmit, ...) are in the host's sys.js.
+Imports System.ComponentModel
+Imports System.Web
+Imports System.Web.UI
+Imports System.Web.UI.WebControls
+Imports Exact.Core
+Imports Exact.Repository
+
+Namespace Exact.Web.UI.Controls
+
+    Public Enum ListItemStyles
+        Normal
+        Group
+    End Enum
+
+    Public Enum BCDataSourceAction
+        [New] = 0
+        SetActive = 1
+        Browse = 2
+        Save = 3
+        SaveNew = 4
+        Delete = 5
+    End Enum
+
+    Public Enum ListViewMode
+        ActiveView
+        InactiveView
+    End Enum
+
+    Public Class ListItem
+        Public Sub New()
+        End Sub
+
+        Public Sub New(value As Object, caption As String, Optional captionID As Integer = 0)
+            Me.Value = value
+            Me.Caption = caption
+            Me.CaptionID = captionID
+        End Sub
+
+        Public Property Value As Object
+        Public Property Caption As String
+        Public Property CaptionID As Integer
+        Public Property ListItemStyle As ListItemStyles = ListItemStyles.Normal
+    End Class
+
+    ''' <summary>Caption, text and rendering helpers shared by the stand-in controls.</summary>
+    <ParseChildren(False), PersistChildren(True)>
+    Public MustInherit Class ExactControl
+        Inherits WebControl
+
+        Public Sub New()
+            MyBase.New(HtmlTextWriterTag.Div)
+        End Sub
+
+        Public Property Caption As String
+        Public Property CaptionID As Integer
+        Public Property CaptionSuffix As String
+        Public Property CaptionSuffixID As Integer
+
+        Protected Function FullCaption() As String
+            If String.IsNullOrEmpty(CaptionSuffix) Then Return If(Caption, "")
+            Dim s = CaptionSuffix
+            If s.StartsWith(":") Then Return Caption & ": " & s.Substring(1)
+            If s.StartsWith("-") Then Return Caption & " - " & s.Substring(1)
+            Return Caption & " " & s
+        End Function
+
+        Protected Shared Function Enc(value As Object) As String
+            If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
+            Return HttpUtility.HtmlEncode(value.ToString())
+        End Function
+
+        Protected ReadOnly Property PageReadOnly As Boolean
+            Get
+                Dim p = TryCast(Page, Exact.Web.UI.Page.Base)
+                Return p IsNot Nothing AndAlso p.ReadOnly
+            End Get
+        End Property
+
+        Protected Function Posted(Optional suffix As String = "") As String
+            If Page Is Nothing OrElse Not Page.IsPostBack Then Return Nothing
+            Return Page.Request.Form(UniqueID & suffix)
+        End Function
+    End Class
+
+    ''' <summary>A container that renders its children inside a div with a class and optional caption.</summary>
+    Public Class ContainerControl
+        Inherits ExactControl
+
+        Protected Overridable ReadOnly Property CaptionTag As String
+            Get
+                Return "h3"
+            End Get
+        End Property
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<div id=""" & ClientID & """ class=""" & Me.GetType().Name & """>")
+            If Not String.IsNullOrEmpty(Caption) Then writer.Write("<" & CaptionTag & ">" & Enc(FullCaption()) & "</" & CaptionTag & ">")
+            RenderChildren(writer)
+            writer.Write("</div>")
+        End Sub
+    End Class
+
+    Public Class CardControl
+        Inherits ContainerControl
+    End Class
+
+    Public Class CardRow
+        Inherits ContainerControl
+    End Class
+
+    Public Class CardColumn
+        Inherits ContainerControl
+    End Class
+
+    Public Class CardSection
+        Inherits ContainerControl
+    End Class
+
+    Public Class CardListView
+        Inherits ContainerControl
+    End Class
+
+    Public Class Header
+        Inherits ContainerControl
+
+        Protected Overrides ReadOnly Property CaptionTag As String
+            Get
+                Return "h1"
+            End Get
+        End Property
+    End Class
+
+    Public Class HeaderButton
+        Inherits ExactControl
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+        End Sub
+    End Class
+
+    Public Class HeaderProperties
+        Inherits ExactControl
+
+        Public Property InnerHTML As String
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<div id=""" & ClientID & """ class=""HeaderProperties"">" & InnerHTML & "</div>")
+        End Sub
+    End Class
+
+    ''' <summary>A label and the field's input controls.</summary>
+    Public Class CardField
+        Inherits ExactControl
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<div id=""" & ClientID & """ class=""CardField""><label>" & Enc(FullCaption()) & "</label> ")
+            RenderChildren(writer)
+            writer.Write("</div>")
+        End Sub
+    End Class
+
+    Public Class ButtonBar
+        Inherits ContainerControl
+
+        Public ReadOnly Property Buttons As ControlCollection
+            Get
+                Return Controls
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>
+    ''' A button: it opens navigateURL, or posts the page with a data-source action (Action="Save",
+    ''' "SaveNew", "Delete"), or runs the client Script it is given, or else simply posts the page.
+    ''' </summary>
+    Public Class Button
+        Inherits ExactControl
+
+        Public Property navigateURL As String
+        Public Property ToolTip As String
+        Public Property ToolTipID As Integer
+        Public Property Action As String
+        Public Property Script As String
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            Dim js As String
+            If Not String.IsNullOrEmpty(navigateURL) Then
+                js = "location.href='" & HttpUtility.JavaScriptStringEncode(navigateURL) & "'"
+            ElseIf Not String.IsNullOrEmpty(Action) Then
+                js = "SysSet('BCAction','" & Action & "');SysSubmit()"
+            ElseIf Not String.IsNullOrEmpty(Script) Then
+                js = Script
+            Else
+                js = "SysSubmit()"
+            End If
+            writer.Write("<button type=""button"" id=""" & ClientID & """ title=""" & Enc(ToolTip) & """" & If(Enabled, "", " disabled") & " onclick=""" & HttpUtility.HtmlAttributeEncode(js) & """>" & Enc(FullCaption()) & "</button> ")
+        End Sub
+    End Class
+
+    Public Class BCErrorMessages
+        Inherits ExactControl
+
+        Public Enum BCErrorMessagesMode
+            [Error]
+            Warning
+            Alert
+            Information
+        End Enum
+
+        Public Class ErrorList
+            Inherits List(Of String)
+
+            Public Overloads Sub Add(message As String, Optional isHtml As Boolean = False)
+                MyBase.Add(message)
+            End Sub
+        End Class
+
+        Public ReadOnly Property Errors As New ErrorList
+        Public Property Mode As BCErrorMessagesMode = BCErrorMessagesMode.Error
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            If Errors.Count = 0 Then Return
+            writer.Write("<div id=""" & ClientID & """ class=""BCErrorMessages " & Mode.ToString() & """>")
+            For Each e In Errors
+                writer.Write("<div>" & Enc(e) & "</div>")
+            Next
+            writer.Write("</div>")
+        End Sub
+    End Class
+
+    ''' <summary>An input with a value, validity and a validation message.</summary>
+    Public MustInherit Class BaseValidatedControl
+        Inherits ExactControl
+
+        Public Overridable Property Value As Object
+        Public Property Valid As Boolean = True
+        Public Property ValidationError As String
+        Public Property StartFocus As Boolean
+        Public Property ValidationDefault As Object
+
+        Protected Overrides Sub OnInit(e As EventArgs)
+            MyBase.OnInit(e)
+            If Page IsNot Nothing AndAlso Page.IsPostBack Then
+                LoadPosted()
+            ElseIf ValidationDefault IsNot Nothing Then
+                Value = ValidationDefault
+            End If
+        End Sub
+
+        Protected Overridable Sub LoadPosted()
+            Dim v = Posted()
+            Value = If(String.IsNullOrEmpty(v), Nothing, v)
+        End Sub
+
+        Protected Function InputAttributes() As String
+            Dim a = " id=""" & ClientID & """ name=""" & UniqueID & """"
+            If Not Enabled OrElse PageReadOnly Then a &= " readonly"
+            If StartFocus Then a &= " autofocus"
+            If Not Valid Then a &= " class=""invalid"" title=""" & Enc(ValidationError) & """"
+            Return a
+        End Function
+    End Class
+
+    Public Class InputField
+        Inherits BaseValidatedControl
+
+        Public Property Hidden As Boolean
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<input type=""" & If(Hidden, "hidden", "text") & """" & InputAttributes() & " value=""" & Enc(Value) & """/>")
+        End Sub
+    End Class
+
+    Public Class MemoField
+        Inherits BaseValidatedControl
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<textarea" & InputAttributes() & ">" & Enc(Value) & "</textarea>")
+        End Sub
+    End Class
+
+    Public Class DateField
+        Inherits BaseValidatedControl
+
+        Protected Overrides Sub LoadPosted()
+            Dim v = Posted()
+            Value = If(String.IsNullOrEmpty(v), Nothing, CObj(Date.Parse(v, System.Globalization.CultureInfo.InvariantCulture)))
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            Dim text = If(Value Is Nothing OrElse TypeOf Value Is DBNull, "", CDate(Value).ToString("yyyy-MM-dd"))
+            writer.Write("<input type=""date""" & InputAttributes() & " value=""" & text & """/>")
+        End Sub
+    End Class
+
+    Public Class DateRange
+        Inherits BaseValidatedControl
+
+        Public Property ValueFrom As Object
+        Public Property ValueTo As Object
+
+        Public Overrides Property Value As Object
+            Get
+                If ValueFrom Is Nothing AndAlso ValueTo Is Nothing Then Return Nothing
+                Return New Object() {ValueFrom, ValueTo}
+            End Get
+            Set(v As Object)
+            End Set
+        End Property
+
+        Protected Overrides Sub LoadPosted()
+            Dim f = Posted("$from"), t = Posted("$to")
+            ValueFrom = If(String.IsNullOrEmpty(f), Nothing, CObj(Date.Parse(f, System.Globalization.CultureInfo.InvariantCulture)))
+            ValueTo = If(String.IsNullOrEmpty(t), Nothing, CObj(Date.Parse(t, System.Globalization.CultureInfo.InvariantCulture).AddDays(1).AddSeconds(-1)))
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<input type=""date"" name=""" & UniqueID & "$from"" value=""" & If(ValueFrom Is Nothing, "", CDate(ValueFrom).ToString("yyyy-MM-dd")) & """/> - ")
+            writer.Write("<input type=""date"" name=""" & UniqueID & "$to"" value=""" & If(ValueTo Is Nothing, "", CDate(ValueTo).ToString("yyyy-MM-dd")) & """/>")
+        End Sub
+    End Class
+
+    Public Class CheckBox
+        Inherits BaseValidatedControl
+
+        Public Overrides Property Value As Object
+            Get
+                Return mChecked
+            End Get
+            Set(v As Object)
+                mChecked = v IsNot Nothing AndAlso Not TypeOf v Is DBNull AndAlso CBool(v)
+            End Set
+        End Property
+        Private mChecked As Boolean
+
+        Protected Overrides Sub LoadPosted()
+            Value = Posted() IsNot Nothing
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<input type=""checkbox"" value=""1""" & InputAttributes().Replace(" readonly", " onclick=""return false""") & If(mChecked, " checked", "") & "/>")
+        End Sub
+    End Class
+
+    ''' <summary>A list of choices; the items may stand in the markup as ex:ListItem elements.</summary>
+    <ParseChildren(True, "ListItems")>
+    Public MustInherit Class ListControlBase
+        Inherits BaseValidatedControl
+
+        <PersistenceMode(PersistenceMode.InnerDefaultProperty)>
+        Public ReadOnly Property ListItems As New List(Of ListItem)
+
+        Protected Function Selected(item As ListItem) As Boolean
+            Dim v = Value
+            If v Is Nothing Then Return False
+            If TypeOf v Is Array Then Return CType(v, Array).Cast(Of Object).Any(Function(x) String.Equals(CStr(x), CStr(item.Value), StringComparison.OrdinalIgnoreCase))
+            Return String.Equals(CStr(v), CStr(item.Value), StringComparison.OrdinalIgnoreCase)
+        End Function
+    End Class
+
+    Public Class ComboBox
+        Inherits ListControlBase
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<select" & InputAttributes() & "><option value=""""></option>")
+            For Each item In ListItems
+                If item.ListItemStyle = ListItemStyles.Group Then
+                    writer.Write("<option disabled>" & Enc(item.Caption) & "</option>")
+                Else
+                    writer.Write("<option value=""" & Enc(item.Value) & """" & If(Selected(item), " selected", "") & ">" & Enc(item.Caption) & "</option>")
+                End If
+            Next
+            writer.Write("</select>")
+        End Sub
+    End Class
+
+    ''' <summary>The operators of a filter (equal, like, ...), as the numbers of Exact.Data.Operators.</summary>
+    Public Class ImageButtonList
+        Inherits ListControlBase
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<select" & InputAttributes() & ">")
+            For Each op As Exact.Data.Operators In [Enum].GetValues(GetType(Exact.Data.Operators))
+                writer.Write("<option value=""" & CInt(op) & """" & If(Value IsNot Nothing AndAlso CStr(Value) = CStr(CInt(op)), " selected", "") & ">" & op.ToString() & "</option>")
+            Next
+            writer.Write("</select>")
+        End Sub
+    End Class
+
+    Public Class RadioButtonList
+        Inherits ListControlBase
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<span id=""" & ClientID & """>")
+            For Each item In ListItems
+                writer.Write("<label><input type=""radio"" name=""" & UniqueID & """ value=""" & Enc(item.Value) & """" & If(Selected(item), " checked", "") & "/>" & Enc(item.Caption) & "</label> ")
+            Next
+            writer.Write("</span>")
+        End Sub
+    End Class
+
+    ''' <summary>Its value is the array of the ticked items' values, or Nothing.</summary>
+    Public Class CheckBoxList
+        Inherits ListControlBase
+
+        Protected Overrides Sub LoadPosted()
+            Dim values = Page.Request.Form.GetValues(UniqueID)
+            Value = If(values Is Nothing OrElse values.Length = 0, Nothing, CType(values.Cast(Of Object).ToArray(), Object))
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<span id=""" & ClientID & """>")
+            For Each item In ListItems
+                writer.Write("<label><input type=""checkbox"" name=""" & UniqueID & """ value=""" & Enc(item.Value) & """" & If(Selected(item), " checked", "") & "/>" & Enc(item.Caption) & "</label> ")
+            Next
+            writer.Write("</span>")
+        End Sub
+    End Class
+
+    Public Class ListViewColumn
+        Inherits ExactControl
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' A list: at PreRender it raises Query (the page gets its data), then GetData (the page adds
+    ''' rows through RowStart, RowCell..., RowEnd). A column header click sorts by that column.
+    ''' </summary>
+    <ParseChildren(False)>
+    Public Class ListView
+        Inherits ExactControl
+
+        Public Event Query As EventHandler
+        Public Event GetData As EventHandler
+
+        Private ReadOnly html As New Text.StringBuilder
+        Private rowCount As Integer
+
+        Public Property Data As Object
+        Public Property SortColumn As String
+        Public Property SortDescending As Boolean
+
+        Public ReadOnly Property Columns As IEnumerable(Of ListViewColumn)
+            Get
+                Return Controls.OfType(Of ListViewColumn)()
+            End Get
+        End Property
+
+        Public ReadOnly Property Rows As Integer
+            Get
+                If Data Is Nothing Then Return 0
+                If TypeOf Data Is Array AndAlso CType(Data, Array).Rank = 2 Then Return CType(Data, Array).GetLength(0)
+                Return 0
+            End Get
+        End Property
+
+        Protected Overrides Sub OnInit(e As EventArgs)
+            MyBase.OnInit(e)
+            Dim sort = Posted("$sort")
+            If Not String.IsNullOrEmpty(sort) Then
+                SortColumn = sort
+                SortDescending = Posted("$desc") = "1"
+            End If
+        End Sub
+
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            RaiseEvent Query(Me, EventArgs.Empty)
+            If Visible Then RaiseEvent GetData(Me, EventArgs.Empty)
+        End Sub
+
+        Public Sub RowStart(index As Integer)
+            html.Append("<tr>")
+            rowCount += 1
+        End Sub
+
+        Public Sub RowEnd()
+            html.Append("</tr>")
+        End Sub
+
+        Public Sub RowCell(value As Object, Optional attributes As String = "", Optional encode As Boolean = True)
+            html.Append("<td " & attributes & ">" & If(encode, Enc(value), If(value Is Nothing, "", value.ToString())) & "</td>")
+        End Sub
+
+        Public Sub RowCellRef(value As Object, url As String, Optional target As String = "", Optional attributes As String = "")
+            html.Append("<td " & attributes & "><a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(target), "", " target=""" & target & """") & ">" & Enc(value) & "</a></td>")
+        End Sub
+
+        Public Sub RowCellCheck(value As Boolean, Optional checkmark As Exact.Web.UI.Page.Base.Checkmark = Exact.Web.UI.Page.Base.Checkmark.X, Optional attributes As String = "")
+            html.Append("<td " & attributes & ">" & If(value, "&#10004;", "") & "</td>")
+        End Sub
+
+        Public Sub RowCellDate(value As Object, Optional format As Exact.Common.DateTimeFormat = Exact.Common.DateTimeFormat.Date, Optional attributes As String = "")
+            Dim text = ""
+            If value IsNot Nothing AndAlso Not TypeOf value Is DBNull Then text = CDate(value).ToString(If(format = Exact.Common.DateTimeFormat.Time, "yyyy-MM-dd HH:mm", "yyyy-MM-dd"))
+            html.Append("<td " & attributes & ">" & text & "</td>")
+        End Sub
+
+        Public Sub RowCellTerm(termID As Object, text As Object, Optional attributes As String = "")
+            html.Append("<td " & attributes & ">" & Enc(text) & "</td>")
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<input type=""hidden"" name=""" & UniqueID & "$sort"" value=""" & Enc(SortColumn) & """/>")
+            writer.Write("<input type=""hidden"" name=""" & UniqueID & "$desc"" value=""" & If(SortDescending, "1", "") & """/>")
+            writer.Write("<table id=""" & ClientID & """ class=""ListView""><thead><tr>")
+            For Each c In Columns
+                Dim desc = If(c.ID = SortColumn AndAlso Not SortDescending, "1", "")
+                writer.Write("<th><a href=""javascript:SysListSort('" & UniqueID & "','" & c.ID & "','" & desc & "')"">" & Enc(c.Caption) & "</a></th>")
+            Next
+            writer.Write("</tr></thead><tbody>" & html.ToString() & "</tbody></table>")
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' The data source of a card: it loads the record that the query string names (ID, with
+    ''' BCAction=0 for a new one) into the page's fields whose IDs are props of Entity, and saves,
+    ''' deletes or starts a new record from its buttons (the posted BCAction).
+    ''' </summary>
+    Public Class BCDataSource
+        Inherits ExactControl
+
+        Public Class UpdateEventArgs
+            Inherits EventArgs
+            Public Property Cancel As Boolean
+        End Class
+
+        Public Event BeforeUpdate As EventHandler(Of UpdateEventArgs)
+        Public Event AfterEdit As EventHandler
+
+        Private component As BusinessComponent
+
+        Public Property Entity As String
+        Public Property ListPage As String
+        ''' <summary>The ID of the BCErrorMessages control that shows the save errors.</summary>
+        Public Property ErrorMessages As String
+
+        Public ReadOnly Property StartAction As BCDataSourceAction
+            Get
+                Return If(Page.Request.QueryString("BCAction") = "0", BCDataSourceAction.New, BCDataSourceAction.SetActive)
+            End Get
+        End Property
+
+        Public ReadOnly Property Action As BCDataSourceAction
+            Get
+                Dim posted = If(Page.IsPostBack, Page.Request.Form("BCAction"), Nothing)
+                Dim a As BCDataSourceAction
+                If Not String.IsNullOrEmpty(posted) AndAlso [Enum].TryParse(posted, a) Then Return a
+                Return StartAction
+            End Get
+        End Property
+
+        Public ReadOnly Property BusinessComponent As BusinessComponent
+            Get
+                Return component
+            End Get
+        End Property
+
+        Public Function Prop(name As String) As Prop
+            Return component.Prop(name)
+        End Function
+
+        Private ReadOnly Property Env As Environment
+            Get
+                Return CType(Page, Exact.Web.UI.Page.Base).Environment
+            End Get
+        End Property
+
+        Private Function Fields() As IEnumerable(Of BaseValidatedControl)
+            Return component.PropNames.Select(Function(n) TryCast(FindField(Page, n), BaseValidatedControl)).Where(Function(c) c IsNot Nothing).ToList()
+        End Function
+
+        Private Shared Function FindField(root As Control, id As String) As Control
+            For Each c As Control In root.Controls
+                If String.Equals(c.ID, id, StringComparison.OrdinalIgnoreCase) AndAlso TypeOf c Is BaseValidatedControl Then Return c
+                Dim found = FindField(c, id)
+                If found IsNot Nothing Then Return found
+            Next
+            Return Nothing
+        End Function
+
+        Public Sub Apply()
+            component = New BusinessComponent(Env, Entity)
+            Dim key = If(Page.IsPostBack, Page.Request.Form("BCKey"), Page.Request.QueryString("ID"))
+            If String.IsNullOrEmpty(key) OrElse (Not Page.IsPostBack AndAlso StartAction = BCDataSourceAction.New) Then
+                component.AddNew(Nothing, Nothing)
+            ElseIf Not component.Edit(key, ERLockMode.Updating) Then
+                component.AddNew(Nothing, Nothing)
+            End If
+            If Not Page.IsPostBack Then
+                For Each f In Fields()
+                    f.Value = component.Prop(f.ID).Value
+                Next
+                RaiseEvent AfterEdit(Me, EventArgs.Empty)
+                Return
+            End If
+            For Each f In Fields()
+                component.Prop(f.ID).Value = f.Value
+            Next
+            Select Case Action
+                Case BCDataSourceAction.Save, BCDataSourceAction.SaveNew
+                    Dim args As New UpdateEventArgs
+                    RaiseEvent BeforeUpdate(Me, args)
+                    If args.Cancel Then Return
+                    If Not component.Update() Then
+                        ShowErrors(component.Errors)
+                    ElseIf Action = BCDataSourceAction.SaveNew Then
+                        Page.Response.Redirect(Page.Request.Path & "?BCAction=0", False)
+                    End If
+                Case BCDataSourceAction.Delete
+                    component.Delete()
+                    Page.Response.Redirect(If(ListPage, "~/"), False)
+            End Select
+        End Sub
+
+        Private Sub ShowErrors(errors As IEnumerable(Of String))
+            Dim target = TryCast(If(String.IsNullOrEmpty(ErrorMessages), Nothing, NamingContainer.FindControl(ErrorMessages)), BCErrorMessages)
+            For Each e In errors
+                If target IsNot Nothing Then target.Errors.Add(e) Else Page.Response.Write(Enc(e))
+            Next
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            Dim key = If(component Is Nothing OrElse component.IsNewRecord, Nothing, component.Prop(component.KeyName).Value)
+            writer.Write("<input type=""hidden"" name=""BCAction"" id=""BCAction"" value=""""/>")
+            writer.Write("<input type=""hidden"" name=""BCKey"" value=""" & Enc(key) & """/>")
+        End Sub
+    End Class
+
+    ''' <summary>The host's people search list: rows of an SQL query (key, name), with their links.</summary>
+    Public Class SearchListView
+        Inherits ExactControl
+
+        Public Event TranslateData As EventHandler
+
+        Public Property Sql As String
+        Public Property ViewMode As ListViewMode = ListViewMode.ActiveView
+        Public ReadOnly Property ResultSet As New Dictionary(Of String, Exact.SearchList.BaseProvider.EntityResultRow)
+
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            If Page.Request.QueryString("View") = "Inactive" Then ViewMode = ListViewMode.InactiveView
+            Dim env = CType(Page, Exact.Web.UI.Page.Base).Environment
+            Dim rows = env.Connection.QueryUnsecure(Sql, Nothing, Exact.Data.EDLQueryOptions.Rows)
+            If rows IsNot Nothing Then
+                For i = 0 To UBound(rows)
+                    ResultSet(CStr(rows(i, 0))) = New Exact.SearchList.BaseProvider.EntityResultRow With {.Name = CStr(rows(i, 1))}
+                Next
+            End If
+            RaiseEvent TranslateData(Me, EventArgs.Empty)
+        End Sub
+
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            writer.Write("<table id=""" & ClientID & """ class=""SearchListView"">")
+            For Each pair In ResultSet
+                writer.Write("<tr><td>" & Enc(pair.Key) & "</td><td>" & Enc(pair.Value.Name) & "</td><td>")
+                For Each link In pair.Value.Links
+                    writer.Write("<a href=""" & Enc(link.Href) & """>" & Enc(link.Name) & "</a> ")
+                Next
+                writer.Write("</td></tr>")
+            Next
+            writer.Write("</table>")
+        End Sub
+    End Class
+
+End Namespace
+
+Namespace Exact.SearchList.BaseProvider
+
+    Public Class LinkDetails
+        Public Property Name As String
+        Public Property Href As String
+    End Class
+
+    Public Class EntityResultRow
+        Public Property Name As String
+        Public Property Links As New List(Of LinkDetails)
+    End Class
+
+End Namespace

@@ -1,0 +1,32 @@
+-- Stand-in for the host ERP's own tables that the parts read and write, with the few seed rows the
+-- host needs: one administrator, two more employees, one company, two languages.
+create table HostSettings (Name nvarchar(100) not null primary key, Value nvarchar(max) null);
+
+create table humres (res_id int not null primary key, fullname nvarchar(100) null, blocked bit not null default 0, emp_stat char(1) null);
+insert into humres (res_id, fullname, blocked) values (1, 'Administrator', 0);
+insert into humres (res_id, fullname, blocked) values (2, 'Ann Example', 0);
+insert into humres (res_id, fullname, blocked) values (3, 'Bob Blocked', 1);
+
+create table bedryf (bedrnr nvarchar(3) not null primary key, bedrnm nvarchar(60) null, Active bit not null default 1, BackOfficeEnabled bit not null default 0);
+insert into bedryf (bedrnr, bedrnm, Active, BackOfficeEnabled) values ('100', 'Host Demo Company', 1, 0);
+
+create table Taal (taalcode nvarchar(2) not null primary key, oms_org nvarchar(60) null, oms_native nvarchar(60) null);
+insert into Taal (taalcode, oms_org, oms_native) values ('EN', 'English', null);
+insert into Taal (taalcode, oms_org, oms_native) values ('NL', 'Dutch', 'Nederlands');
+
+create table Terms (ID int not null, LanguageCode nvarchar(2) not null, Description nvarchar(255) null);
+create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null);
+
+create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) not null, DatabaseChar nvarchar(10) not null, Description nvarchar(100) null, TermID int not null default 0);
+
+create table HrRoleDefs (ID int not null primary key, Description nvarchar(100) null, Type int not null default 0);
+create table AbsenceMainTypes (ID int not null primary key, Description nvarchar(100) null, DescriptionTermID int not null default 0);
+create table AbsenceTypes (ID int not null primary key, MainType int not null, Description nvarchar(100) null, DescriptionTermID int not null default 0, Active bit not null default 1);
+create table Absences (ID int identity(1,1) primary key, Type int null, EmpID int null, Description nvarchar(255) null, FreeTextField_03 nvarchar(255) null, RequestComments nvarchar(max) null, SysCreated datetime null, SysModified datetime null);
+create table BacoDiscussionFixedGroups (ID int not null primary key, Description nvarchar(100) null);
+create table BacoDiscussionFixedTypes (TypeID int not null primary key, GroupID int not null, Description nvarchar(100) null, Active bit not null default 1);
+
+insert into Terms (ID, LanguageCode, Description) values (990, 'EN', 'Terms (customized)');
+insert into Terms (ID, LanguageCode, Description) values (50001, 'EN', 'Easy menu');
+insert into Terms (ID, LanguageCode, Description) values (50001, 'NL', 'Eenvoudig menu');
+insert into RequestFieldLabels (TermID, xmlvalue) values (60001, '<langs><lang code="EN">Project code</lang><lang code="NL">Projectcode</lang></langs>');

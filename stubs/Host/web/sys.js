@@ -1,0 +1,14 @@
+// The host's client functions that the pages and extensions call (stand-in).
+function SysGetForm() { return document.forms[0]; }
+function SysSet(name, value) {
+  var f = SysGetForm(), el = f.elements[name];
+  if (!el) { el = document.createElement('input'); el.type = 'hidden'; el.name = name; el.id = name; f.appendChild(el); }
+  el.value = value;
+}
+function SysSetValue(name, value) { SysSet(name, value); }
+function SysSubmit() { SysGetForm().submit(); }
+function SysButton(event, url) { location.href = url; }
+function SysListSort(list, column, desc) { SysSet(list + '$sort', column); SysSet(list + '$desc', desc); SysSubmit(); }
+function SysCloseModalPopup() { window.close(); }
+function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit(); }
+function ResizeColumnLayout() { }
