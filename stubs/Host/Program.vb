@@ -23,19 +23,29 @@ Module Program
         Return 2
     End Function
 
+    Private webRoot As String
+    Private app As WebHost
+
+    ''' <summary>ASP.NET unloads its application domain when bin changes; a new one is then made.</summary>
+    Private Function NewWebHost() As WebHost
+        app = CType(ApplicationHost.CreateApplicationHost(GetType(WebHost), "/", webRoot), WebHost)
+        Return app
+    End Function
+
     Private Sub Serve(root As String, port As Integer)
-        Dim app = CType(ApplicationHost.CreateApplicationHost(GetType(WebHost), "/", root), WebHost)
+        webRoot = root
+        NewWebHost()
         Dim listener As New HttpListener()
         listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         listener.Start()
         Console.WriteLine("Serving " & root & " on http://127.0.0.1:" & port & "/")
         Do
             Dim ctx = listener.GetContext()
-            Threading.ThreadPool.QueueUserWorkItem(Sub() Answer(app, ctx))
+            Threading.ThreadPool.QueueUserWorkItem(Sub() Answer(ctx))
         Loop
     End Sub
 
-    Private Sub Answer(app As WebHost, ctx As HttpListenerContext)
+    Private Sub Answer(ctx As HttpListenerContext)
         Try
             Dim body As Byte()
             Using ms As New MemoryStream()
@@ -44,7 +54,12 @@ Module Program
             End Using
             Dim headers = ctx.Request.Headers.AllKeys.Select(Function(k) {k, ctx.Request.Headers(k)}).ToArray()
             Dim q = ctx.Request.Url.Query
-            Dim result = app.Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath, If(q.StartsWith("?"), q.Substring(1), q), headers, body)
+            Dim result As HostResponse
+            Try
+                result = app.Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath, If(q.StartsWith("?"), q.Substring(1), q), headers, body)
+            Catch ex As AppDomainUnloadedException
+                result = NewWebHost().Process(ctx.Request.HttpMethod, ctx.Request.Url.AbsolutePath, If(q.StartsWith("?"), q.Substring(1), q), headers, body)
+            End Try
             ctx.Response.StatusCode = result.Status
             For Each h In result.Headers
                 If h(0).Equals("Content-Length", StringComparison.OrdinalIgnoreCase) OrElse h(0).Equals("Transfer-Encoding", StringComparison.OrdinalIgnoreCase) Then Continue For

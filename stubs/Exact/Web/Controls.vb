@@ -606,10 +606,13 @@ Namespace Exact.Web.UI.Controls
                     Dim args As New UpdateEventArgs
                     RaiseEvent BeforeUpdate(Me, args)
                     If args.Cancel Then Return
+                    Dim wasNew = component.IsNewRecord
                     If Not component.Update() Then
                         ShowErrors(component.Errors)
                     ElseIf Action = BCDataSourceAction.SaveNew Then
                         Page.Response.Redirect(Page.Request.Path & "?BCAction=0", False)
+                    ElseIf wasNew Then
+                        Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()), False)
                     End If
                 Case BCDataSourceAction.Delete
                     component.Delete()
@@ -627,7 +630,7 @@ Namespace Exact.Web.UI.Controls
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             Dim key = If(component Is Nothing OrElse component.IsNewRecord, Nothing, component.Prop(component.KeyName).Value)
             writer.Write("<input type=""hidden"" name=""BCAction"" id=""BCAction"" value=""""/>")
-            writer.Write("<input type=""hidden"" name=""BCKey"" value=""" & Enc(key) & """/>")
+            writer.Write("<input type=""hidden"" name=""BCKey"" id=""BCKey"" value=""" & Enc(key) & """/>")
         End Sub
     End Class
 

@@ -1,0 +1,106 @@
+Imports System.Text.RegularExpressions
+Imports Xunit
+
+''' <summary>GarlaTor's pages and extensions, run by the host on a fresh database.</summary>
+Public Class GarlaTorPagesTests
+    Private ReadOnly web As HostSession
+
+    Public Sub New()
+        HostSession.FreshDatabase()
+        web = New HostSession()
+    End Sub
+
+    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub CategoryCardAddsRenamesDeletesAndRefusesAnEmptyDescription()
+        web.Get("GarlaTorCategory.aspx?BCAction=0")
+        web.Post(Fields("BCAction", "Save", "Description", ""))
+        Assert.Contains("Mandatory: Description", web.Messages())
+        For Each d In {"Finance", "HR"}
+            web.Get("GarlaTorCategory.aspx?BCAction=0")
+            web.Post(Fields("BCAction", "Save", "Description", d))
+        Next
+        Dim links = Regex.Matches(web.Get("GarlaTorCategories.aspx"), "href=""(GarlaTorCategory\.aspx[^""]+)""").Cast(Of Match).Select(Function(m) System.Web.HttpUtility.HtmlDecode(m.Groups(1).Value)).ToList()
+        Assert.Equal(2, links.Count)
+        web.Get(links(0))
+        web.Post(Fields("BCAction", "Save", "Description", "Finance and control"))
+        web.Get(links(1))
+        web.Post(Fields("BCAction", "Delete"))
+        Dim list = web.Get("GarlaTorCategories.aspx")
+        Assert.Contains(">Finance and control<", list)
+        Assert.DoesNotContain(">HR<", list)
+    End Sub
+
+    <Fact>
+    Public Sub AnActiveMessageInItsDateWindowShowsInTheTopMenu()
+        For Each m In {({"Active news", "1"}), ({"Hidden news", ""})}
+            web.Get("GarlaTorMessage.aspx?BCAction=0")
+            Dim f = Fields("BCAction", "Save", "Description", m(0), "Message", m(0) & " text", "StartDate", Date.Today.AddDays(-1).ToString("yyyy-MM-dd"), "EndDate", Date.Today.AddDays(1).ToString("yyyy-MM-dd"))
+            If m(1) <> "" Then f("Active") = m(1)
+            web.Post(f)
+        Next
+        Assert.Contains("Hidden news text", web.Get("GarlaTorMessages.aspx"))
+        Dim body = Regex.Match(web.Get("TopMenu.aspx"), "<body id=""BodyTopMenu""[^>]*>").Value
+        Assert.Contains(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("Active news text")), body)
+        Assert.DoesNotContain(Convert.ToBase64String(Text.Encoding.UTF8.GetBytes("Hidden news text")), body)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsRefuseReservedNamesAndKeepTheDelegationSwitches()
+        web.Get("GarlaTorSettings.aspx")
+        web.Post(Fields("Action", "1"))
+        web.Post(Fields("Action", "2", "ifConnName1", "Synergy", "ifConnString1", "Server=x", "ifConnName2", "Globe100", "ifConnString2", "Server=x", "ifConnName3", "NoString"))
+        Assert.Equal({"Connectie 1: Naam Synergy voor connectie is gereserveerd",
+                      "Connectie 2: Naam 'Globe100' voor connectie is gereserveerd voor een Globe connectie voor divisie '100'.",
+                      "Connectie 3: Verplicht Connectie"}, web.Messages())
+        web.Get("GarlaTorSettings.aspx")
+        web.Post(Fields("Action", "1"))
+        web.Post(Fields("Action", "2", "DelegationEnabledPersonalCard", "1"))
+        Assert.Empty(web.Messages())
+        Dim page = web.Get("GarlaTorSettings.aspx")
+        Assert.Matches("id=""DelegationEnabledPersonalCard""[^>]* checked", page)
+        Assert.DoesNotMatch("id=""DelegationEnabledSearchResults""[^>]* checked", page)
+    End Sub
+
+    <Fact>
+    Public Sub TheLicencePageListsUnlicensedModulesAndRefusesAFileThatIsNoLicence()
+        Dim page = web.Get("GarlaTorLicense.aspx")
+        Assert.Contains("<td >Easy List</td>", page)
+        Assert.DoesNotContain("&#10004;", page)
+        web.Post(New Dictionary(Of String, String), "NewLicFile", Text.Encoding.UTF8.GetBytes("no licence at all"))
+        Assert.Equal({"Invalid license file."}, web.Messages())
+        Assert.Null(New Exact.Core.Environment().Setting(Exact.Core.SettingType.Global, "AlreTorLicense"))
+    End Sub
+
+    <Fact>
+    Public Sub TermsInitFillsTheTermTableAndSearchFindsATerm()
+        web.Get("GarlaTorTermsInit.aspx")
+        web.Post(Fields("Languages", "EN"))
+        Assert.Equal({"Updated: Terms"}, web.Messages())
+        web.Get("GarlaTorTermsSearch.aspx")
+        Dim found = web.Post(Fields("Languages", "EN", "SearchTerm", "menu"))
+        Assert.Contains("<td >Easy menu</td><td >Custom solution</td>", found)
+        web.Get("GarlaTorTermsSearch.aspx")
+        Assert.Contains("<td >Project code</td><td >Request field</td>", web.Post(Fields("Languages", "EN", "SearchID", "60001")))
+    End Sub
+
+    <Fact>
+    Public Sub ImpersonationIsOfferedOnOtherEmployeesAndStartedByTheDelegationPage()
+        Assert.Contains("SysDelegation.aspx?Action=3&amp;_ID=2", web.Get("HRMResourceCard.aspx?ID=2"))
+        Assert.Matches("id=""btnGarlaTorImpersonateEmployee""[^>]* disabled", web.Get("HRMResourceCard.aspx?ID=3"))
+        Assert.DoesNotContain("btnGarlaTorImpersonateEmployee", web.Get("HRMResourceCard.aspx?ID=1"))
+        Assert.Contains("href=""SysDelegation.aspx?Action=3&amp;_ID=2""", web.Get("HRMResourceSearch.aspx"))
+        Assert.DoesNotContain("_ID=3", web.Html)
+        Assert.Contains("SysSet('_ID', '2'); AssumeResourceHandler('_ID');", web.Get("SysDelegation.aspx?Action=3&_ID=2"))
+        Assert.DoesNotContain("AssumeResourceHandler('_ID');", web.Get("SysDelegation.aspx?Action=2&_ID=2"))
+        web.Post(Fields("_ID", "2", "AssumeResource", "1"))
+        Assert.DoesNotContain("btnGarlaTorImpersonateEmployee", web.Get("HRMResourceCard.aspx?ID=3"))
+    End Sub
+End Class
