@@ -21,7 +21,7 @@ Namespace Exact.Common
         Unformatted
     End Enum
 
-    Public Class Language
+    Partial Public Class Language
         Public Property Code As String
         Public Property Description As String
         Public Property NativeDescription As String

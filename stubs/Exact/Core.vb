@@ -13,18 +13,18 @@ Namespace Exact.Core
         User
     End Enum
 
-    Public Class LicenseInfo
+    Partial Public Class LicenseInfo
         Public Property AccountCode As String = "000001"
         Public Property Name As String = "Host Demo"
         Public Property Number As String = "0000-0000"
     End Class
 
-    Public Class BackOfficeInfo
+    Partial Public Class BackOfficeInfo
         Public Property Connection As EDLConnection
     End Class
 
     ''' <summary>The signed-in user, the company's settings and the database of one request or job.</summary>
-    Public Class Environment
+    Partial Public Class Environment
         Public Const AdministratorID As Integer = 1
 
         Private mConnection As EDLConnection
@@ -119,7 +119,7 @@ Namespace Exact.Core
     End Class
 
     ''' <summary>Host terms: a call gives back the text that the caller passes as its default.</summary>
-    Public Class Term
+    Partial Public Class Term
         Private ReadOnly env As Environment
 
         Public Sub New(env As Environment, language As String, systemLanguage As String, reserved As Boolean)
@@ -163,7 +163,7 @@ Namespace Exact.Core
     End Class
 
     ''' <summary>Builds a relative link with query parameters.</summary>
-    Public Class UrlCreator
+    Partial Public Class UrlCreator
         Private ReadOnly params As New List(Of KeyValuePair(Of String, String))
 
         Public Sub New(env As Environment)
@@ -182,7 +182,7 @@ Namespace Exact.Core
     End Class
 
     ''' <summary>Base of the scheduled jobs: the host's scheduler sets env and conn, then calls OnStartProcess.</summary>
-    Public MustInherit Class ProcessBase
+    Partial Public MustInherit Class ProcessBase
         Protected env As Environment
         Protected conn As EDLConnection
 
@@ -196,12 +196,12 @@ Namespace Exact.Core
     End Class
 
     ''' <summary>A menu entry of the host's top menu.</summary>
-    Public Class Application
+    Partial Public Class Application
         Public Property Name As String
     End Class
 
     ''' <summary>Asked by the host before it shows the menu entry that it guards.</summary>
-    Public MustInherit Class MenuSecurityExtension
+    Partial Public MustInherit Class MenuSecurityExtension
         Protected env As Environment
 
         Public Sub New(ByRef e As Environment)

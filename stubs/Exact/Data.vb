@@ -40,7 +40,7 @@ Namespace Exact.Data
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
-    Public NotInheritable Class HostDatabase
+    Partial Public NotInheritable Class HostDatabase
         Private Shared ReadOnly CreateLock As New Object
 
         Public Shared ReadOnly Property WebRoot As String
@@ -100,7 +100,7 @@ Namespace Exact.Data
     End Class
 
     ''' <summary>Rewrites the T-SQL forms that the parts' SQL uses and SQLite lacks.</summary>
-    Public NotInheritable Class TSql
+    Partial Public NotInheritable Class TSql
         Private Shared ReadOnly Rules As (Pattern As Regex, Replacement As String)() = {
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
@@ -125,7 +125,7 @@ Namespace Exact.Data
 
     ' SQL Server functions that the parts' SQL calls, made available to SQLite.
     <SqliteFunction(Name:="getdate", Arguments:=0, FuncType:=FunctionType.Scalar)>
-    Public Class GetDateFunction
+    Partial Public Class GetDateFunction
         Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             Return DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
@@ -133,7 +133,7 @@ Namespace Exact.Data
     End Class
 
     <SqliteFunction(Name:="newid", Arguments:=0, FuncType:=FunctionType.Scalar)>
-    Public Class NewIdFunction
+    Partial Public Class NewIdFunction
         Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             Return Guid.NewGuid().ToString()
@@ -141,7 +141,7 @@ Namespace Exact.Data
     End Class
 
     <SqliteFunction(Name:="isnull", Arguments:=2, FuncType:=FunctionType.Scalar)>
-    Public Class IsNullFunction
+    Partial Public Class IsNullFunction
         Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             Return If(args(0) Is Nothing OrElse TypeOf args(0) Is DBNull, args(1), args(0))
@@ -150,7 +150,7 @@ Namespace Exact.Data
 
     ''' <summary>xml.query('for $d in PATH return data($d)') with sql:variable("@P1") bound to the first parameter.</summary>
     <SqliteFunction(Name:="xmlquery", Arguments:=3, FuncType:=FunctionType.Scalar)>
-    Public Class XmlQueryFunction
+    Partial Public Class XmlQueryFunction
         Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             If args(0) Is Nothing OrElse TypeOf args(0) Is DBNull Then Return DBNull.Value
@@ -165,7 +165,7 @@ Namespace Exact.Data
         End Function
     End Class
 
-    Public Class EDLTransaction
+    Partial Public Class EDLTransaction
         Private ReadOnly conn As EDLConnection
         Private ReadOnly tran As SqliteTransaction
 
@@ -192,7 +192,7 @@ Namespace Exact.Data
     End Class
 
     ''' <summary>The host connection: queries, statements and transactions on the host database.</summary>
-    Public Class EDLConnection
+    Partial Public Class EDLConnection
         Private ReadOnly cn As SqliteConnection
         Private transaction As EDLTransaction
         Private savepoints As Integer
@@ -382,7 +382,7 @@ Namespace Exact.Data
     End Interface
 
     ''' <summary>Builds a select statement; values given to AppendWhere travel as parameters @Q1...</summary>
-    Public Class QueryBuilder
+    Partial Public Class QueryBuilder
         Implements ISqlBuilder
 
         Private ReadOnly selects As New List(Of String)
@@ -516,7 +516,7 @@ Namespace Exact.Data
         End Function
     End Class
 
-    Public Class DeleteBuilder
+    Partial Public Class DeleteBuilder
         Implements ISqlBuilder
 
         Public Sub New(conn As EDLConnection)
@@ -532,7 +532,7 @@ Namespace Exact.Data
         End Function
     End Class
 
-    Public Class InsertBuilder
+    Partial Public Class InsertBuilder
         Implements ISqlBuilder
 
         Private ReadOnly columns As New List(Of (Name As String, Number As Integer))

@@ -6,7 +6,7 @@ Imports Exact.Data
 
 Namespace Exact.Core
 
-    Public NotInheritable Class Registrations
+    Partial Public NotInheritable Class Registrations
         Public Shared Function Find(kind As String, name As String) As List(Of Type)
             Dim result As New List(Of Type)
             Dim folder = Path.Combine(HostDatabase.WebRoot, "App_Data", "registrations")

@@ -16,13 +16,13 @@ Namespace Exact.Repository
         None
     End Enum
 
-    Public Class Prop
+    Partial Public Class Prop
         Public Property Name As String
         Public Property Value As Object
         Friend Property Original As Object
     End Class
 
-    Public Class BusinessComponent
+    Partial Public Class BusinessComponent
         Public Enum ListFunctions
             [New] = 0
             Edit = 1

@@ -29,7 +29,7 @@ Namespace Exact.Web.UI.Controls
         InactiveView
     End Enum
 
-    Public Class ListItem
+    Partial Public Class ListItem
         Public Sub New()
         End Sub
 
@@ -47,7 +47,7 @@ Namespace Exact.Web.UI.Controls
 
     ''' <summary>Caption, text and rendering helpers shared by the stand-in controls.</summary>
     <ParseChildren(False), PersistChildren(True)>
-    Public MustInherit Class ExactControl
+    Partial Public MustInherit Class ExactControl
         Inherits WebControl
 
         Public Sub New()
@@ -86,7 +86,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     ''' <summary>A container that renders its children inside a div with a class and optional caption.</summary>
-    Public Class ContainerControl
+    Partial Public Class ContainerControl
         Inherits ExactControl
 
         Protected Overridable ReadOnly Property CaptionTag As String
@@ -103,27 +103,27 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class CardControl
+    Partial Public Class CardControl
         Inherits ContainerControl
     End Class
 
-    Public Class CardRow
+    Partial Public Class CardRow
         Inherits ContainerControl
     End Class
 
-    Public Class CardColumn
+    Partial Public Class CardColumn
         Inherits ContainerControl
     End Class
 
-    Public Class CardSection
+    Partial Public Class CardSection
         Inherits ContainerControl
     End Class
 
-    Public Class CardListView
+    Partial Public Class CardListView
         Inherits ContainerControl
     End Class
 
-    Public Class Header
+    Partial Public Class Header
         Inherits ContainerControl
 
         Protected Overrides ReadOnly Property CaptionTag As String
@@ -133,14 +133,14 @@ Namespace Exact.Web.UI.Controls
         End Property
     End Class
 
-    Public Class HeaderButton
+    Partial Public Class HeaderButton
         Inherits ExactControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
         End Sub
     End Class
 
-    Public Class HeaderProperties
+    Partial Public Class HeaderProperties
         Inherits ExactControl
 
         Public Property InnerHTML As String
@@ -151,7 +151,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     ''' <summary>A label and the field's input controls.</summary>
-    Public Class CardField
+    Partial Public Class CardField
         Inherits ExactControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
@@ -161,7 +161,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class ButtonBar
+    Partial Public Class ButtonBar
         Inherits ContainerControl
 
         Public ReadOnly Property Buttons As ControlCollection
@@ -175,7 +175,7 @@ Namespace Exact.Web.UI.Controls
     ''' A button: it opens navigateURL, or posts the page with a data-source action (Action="Save",
     ''' "SaveNew", "Delete"), or runs the client Script it is given, or else simply posts the page.
     ''' </summary>
-    Public Class Button
+    Partial Public Class Button
         Inherits ExactControl
 
         Public Property navigateURL As String
@@ -199,7 +199,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class BCErrorMessages
+    Partial Public Class BCErrorMessages
         Inherits ExactControl
 
         Public Enum BCErrorMessagesMode
@@ -209,7 +209,7 @@ Namespace Exact.Web.UI.Controls
             Information
         End Enum
 
-        Public Class ErrorList
+        Partial Public Class ErrorList
             Inherits List(Of String)
 
             Public Overloads Sub Add(message As String, Optional isHtml As Boolean = False)
@@ -231,7 +231,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     ''' <summary>An input with a value, validity and a validation message.</summary>
-    Public MustInherit Class BaseValidatedControl
+    Partial Public MustInherit Class BaseValidatedControl
         Inherits ExactControl
 
         Public Overridable Property Value As Object
@@ -263,7 +263,7 @@ Namespace Exact.Web.UI.Controls
         End Function
     End Class
 
-    Public Class InputField
+    Partial Public Class InputField
         Inherits BaseValidatedControl
 
         Public Property Hidden As Boolean
@@ -273,7 +273,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class MemoField
+    Partial Public Class MemoField
         Inherits BaseValidatedControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
@@ -281,7 +281,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class DateField
+    Partial Public Class DateField
         Inherits BaseValidatedControl
 
         Protected Overrides Sub LoadPosted()
@@ -295,7 +295,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class DateRange
+    Partial Public Class DateRange
         Inherits BaseValidatedControl
 
         Public Property ValueFrom As Object
@@ -322,7 +322,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class CheckBox
+    Partial Public Class CheckBox
         Inherits BaseValidatedControl
 
         Public Overrides Property Value As Object
@@ -346,7 +346,7 @@ Namespace Exact.Web.UI.Controls
 
     ''' <summary>A list of choices; the items may stand in the markup as ex:ListItem elements.</summary>
     <ParseChildren(True, "ListItems")>
-    Public MustInherit Class ListControlBase
+    Partial Public MustInherit Class ListControlBase
         Inherits BaseValidatedControl
 
         <PersistenceMode(PersistenceMode.InnerDefaultProperty)>
@@ -360,7 +360,7 @@ Namespace Exact.Web.UI.Controls
         End Function
     End Class
 
-    Public Class ComboBox
+    Partial Public Class ComboBox
         Inherits ListControlBase
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
@@ -377,7 +377,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     ''' <summary>The operators of a filter (equal, like, ...), as the numbers of Exact.Data.Operators.</summary>
-    Public Class ImageButtonList
+    Partial Public Class ImageButtonList
         Inherits ListControlBase
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
@@ -389,7 +389,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class RadioButtonList
+    Partial Public Class RadioButtonList
         Inherits ListControlBase
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
@@ -402,7 +402,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     ''' <summary>Its value is the array of the ticked items' values, or Nothing.</summary>
-    Public Class CheckBoxList
+    Partial Public Class CheckBoxList
         Inherits ListControlBase
 
         Protected Overrides Sub LoadPosted()
@@ -419,7 +419,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    Public Class ListViewColumn
+    Partial Public Class ListViewColumn
         Inherits ExactControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
@@ -431,7 +431,7 @@ Namespace Exact.Web.UI.Controls
     ''' rows through RowStart, RowCell..., RowEnd). A column header click sorts by that column.
     ''' </summary>
     <ParseChildren(False)>
-    Public Class ListView
+    Partial Public Class ListView
         Inherits ExactControl
 
         Public Event Query As EventHandler
@@ -521,10 +521,10 @@ Namespace Exact.Web.UI.Controls
     ''' BCAction=0 for a new one) into the page's fields whose IDs are props of Entity, and saves,
     ''' deletes or starts a new record from its buttons (the posted BCAction).
     ''' </summary>
-    Public Class BCDataSource
+    Partial Public Class BCDataSource
         Inherits ExactControl
 
-        Public Class UpdateEventArgs
+        Partial Public Class UpdateEventArgs
             Inherits EventArgs
             Public Property Cancel As Boolean
         End Class
@@ -635,7 +635,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     ''' <summary>The host's people search list: rows of an SQL query (key, name), with their links.</summary>
-    Public Class SearchListView
+    Partial Public Class SearchListView
         Inherits ExactControl
 
         Public Event TranslateData As EventHandler
@@ -674,12 +674,12 @@ End Namespace
 
 Namespace Exact.SearchList.BaseProvider
 
-    Public Class LinkDetails
+    Partial Public Class LinkDetails
         Public Property Name As String
         Public Property Href As String
     End Class
 
-    Public Class EntityResultRow
+    Partial Public Class EntityResultRow
         Public Property Name As String
         Public Property Links As New List(Of LinkDetails)
     End Class

@@ -6,7 +6,7 @@ Imports Exact.Data
 
 Namespace Exact.Web.UI.Page
 
-    Public Class Base
+    Partial Public Class Base
         Inherits System.Web.UI.Page
 
         Public Enum BCActions
@@ -82,7 +82,7 @@ Namespace Exact.Web.UI.Page
     End Class
 
     ''' <summary>Extends a host page: the host calls AfterLoad after the page's own Load.</summary>
-    Public Class ApplicationExtensionBase
+    Partial Public Class ApplicationExtensionBase
         Protected page As Base
         Protected env As Environment
         Protected conn As EDLConnection
