@@ -82,6 +82,7 @@ Namespace Exact.Repository
             Next
             Dim key = columns.First(Function(c) c.Key)
             If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
+            RunDefaults()
         End Sub
 
         Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
@@ -106,6 +107,7 @@ Namespace Exact.Repository
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
+            If Not RunRules(If(isNew, EREditMode.emAddNew, EREditMode.Modified)) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
                     Errors.Add(env.Term.ConstructTerm(1795, "Mandatory", 0, ":" & c.Name))
@@ -129,6 +131,7 @@ Namespace Exact.Repository
         End Function
 
         Public Function Delete() As Boolean
+            RunDelete()
             env.Connection.ExecUnsecure("delete from " & Entity & " where " & KeyName & " = @P1", props(KeyName).Value)
             Return True
         End Function
