@@ -1,6 +1,7 @@
 ' Stand-in for the host ERP's program. "serve --port N" serves out/web on 127.0.0.1 through
-' System.Web's own hosting; "job Namespace.Class" runs one scheduled job as the host's scheduler
-' would. The database App_Data/host.db is made at the first start from App_Data/sql.
+' System.Web's own hosting, and a SQL Server stand-in on 127.0.0.1 ("--sql-port N", default 1433);
+' "job Namespace.Class" runs one scheduled job as the host's scheduler would. The database
+' App_Data/host.db is made at the first start from App_Data/sql.
 Imports System.IO
 Imports System.Net
 Imports System.Web.Hosting
@@ -13,13 +14,22 @@ Module Program
             Dim port = 8080
             Dim i = Array.IndexOf(args, "--port")
             If i >= 0 AndAlso i + 1 < args.Length Then port = CInt(args(i + 1))
+            Dim sqlPort = 1433
+            Dim j = Array.IndexOf(args, "--sql-port")
+            If j >= 0 AndAlso j + 1 < args.Length Then sqlPort = CInt(args(j + 1))
             Exact.Data.HostDatabase.EnsureCreated()
+            Try
+                SqlServer.TdsServer.Start(sqlPort)
+                Console.WriteLine("SQL Server stand-in on 127.0.0.1," & sqlPort)
+            Catch ex As Net.Sockets.SocketException
+                Console.Error.WriteLine("SQL Server stand-in not started on 127.0.0.1," & sqlPort & ": " & ex.Message)
+            End Try
             Serve(root, port)
             Return 0
         ElseIf args.Length >= 2 AndAlso args(0) = "job" Then
             Return RunJob(args(1))
         End If
-        Console.Error.WriteLine("usage: Host.exe serve [--port N] | Host.exe job <Namespace.Class>")
+        Console.Error.WriteLine("usage: Host.exe serve [--port N] [--sql-port N] | Host.exe job <Namespace.Class>")
         Return 2
     End Function
 

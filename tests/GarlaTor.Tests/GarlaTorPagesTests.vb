@@ -60,10 +60,25 @@ Public Class GarlaTorPagesTests
         Assert.Equal({"Connectie 1: Naam Synergy voor connectie is gereserveerd",
                       "Connectie 2: Naam 'Globe100' voor connectie is gereserveerd voor een Globe connectie voor divisie '100'.",
                       "Connectie 3: Verplicht Connectie"}, web.Messages())
-        web.Get("GarlaTorSettings.aspx")
-        web.Post(Fields("Action", "1"))
-        web.Post(Fields("Action", "2", "DelegationEnabledPersonalCard", "1"))
-        Assert.Empty(web.Messages())
+        Dim sql = SqlServer.TdsServer.Start(0)
+        Dim hostDatabase As String
+        Try
+            hostDatabase = "Server=127.0.0.1," & sql.Port & ";Database=host;User Id=sa;Password=x;"
+            web.Get("GarlaTorSettings.aspx")
+            web.Post(Fields("Action", "1"))
+            web.Post(Fields("Action", "2", "ifConnName1", "Reporting", "ifConnString1", hostDatabase, "ifConnName2", "reporting", "ifConnString2", hostDatabase))
+            Assert.Equal({"Naam 'reporting' reeds in gebruik."}, web.Messages())
+            web.Get("GarlaTorSettings.aspx")
+            web.Post(Fields("Action", "1"))
+            web.Post(Fields("Action", "2", "ifConnName1", "Reporting", "ifConnString1", hostDatabase, "DelegationEnabledPersonalCard", "1"))
+            Assert.Empty(web.Messages())
+        Finally
+            sql.Stop()
+        End Try
+        Dim env As New Exact.Core.Environment()
+        Assert.StartsWith("Reporting".PadRight(30), env.Setting(Exact.Core.SettingType.Company, "AlreTorConnection1"))
+        Assert.DoesNotContain("Database=host", env.Setting(Exact.Core.SettingType.Company, "AlreTorConnection1"))
+        Assert.Equal(hostDatabase, New GarlaTor.General.ConnectionStringHelper().GetConnectionStringByName(env, "reporting").ConnectionString)
         Dim page = web.Get("GarlaTorSettings.aspx")
         Assert.Matches("id=""DelegationEnabledPersonalCard""[^>]* checked", page)
         Assert.DoesNotMatch("id=""DelegationEnabledSearchResults""[^>]* checked", page)
