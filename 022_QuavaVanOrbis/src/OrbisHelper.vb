@@ -12,6 +12,7 @@ Partial Public Class OrbisHelper
         Queue = 0
         Synch = 1
         Asynch = 2
+        Other = Queue
     End Enum
 
     Private _server As String

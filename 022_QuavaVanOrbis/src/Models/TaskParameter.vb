@@ -9,6 +9,8 @@ Public Class TaskParameter
         ''' The value 3 equals Input Or Output (1 Or 2).
         ''' </summary>
         InputOutput = 3
+        Receive = Output
+        Answer = 4
     End Enum
 
     Public Property Name As String
