@@ -83,6 +83,10 @@ Public Class ActionParam
         Environment = 3
     End Enum
 
+    Public Enum RequestTypes
+        ITS_Word
+    End Enum
+
 #End Region
 
 End Class

@@ -17,10 +17,10 @@ Public Module ActionHelpers
         Dim params As New List(Of ActionParam)
 
         ' Add parameters for the CRM example action.
-        params.Add(New ActionParam With {.Name = "Type", .Value = ActionParam.RequestTypes.ITS_Word, .ParamType = ActionParam.ParamTypes.Value})
-        params.Add(New ActionParam With {.Name = "Description", .Value = "Omschrijving van verzoek", .ParamType = ActionParam.ParamTypes.Value})
-        params.Add(New ActionParam With {.Name = "CustomerID", .Value = "[cmp_wwn]", .ParamType = ActionParam.ParamTypes.DbValue})
-        params.Add(New ActionParam With {.Name = "ProjectNumber", .Value = "[ProjectNumber]", .ParamType = ActionParam.ParamTypes.DbValue})
+        params.Add(New ActionParam With {.Name = "Type", .Value = ActionParam.RequestTypes.ITS_Word, .ParamType = ActionParam.ParamTypes.ConstantValue})
+        params.Add(New ActionParam With {.Name = "Description", .Value = "Omschrijving van verzoek", .ParamType = ActionParam.ParamTypes.ConstantValue})
+        params.Add(New ActionParam With {.Name = "CustomerID", .Value = "[cmp_wwn]", .ParamType = ActionParam.ParamTypes.FieldCode})
+        params.Add(New ActionParam With {.Name = "ProjectNumber", .Value = "[ProjectNumber]", .ParamType = ActionParam.ParamTypes.FieldCode})
 
         Dim xml = Params2XML(params)
         Dim paramort = XML2Params(xml)

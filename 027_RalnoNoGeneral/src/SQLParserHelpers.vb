@@ -43,9 +43,9 @@ Public Class SQLParserHelpers
         ' Temporary and Permanently connections always run in a transaction. Every other type only
         ' joins an existing one. CommitTransaction is False for all.
         If ConnectionString.ConnectionType = ConnectionString.ConnectionTypes.Temporary OrElse ConnectionString.ConnectionType = ConnectionString.ConnectionTypes.Permanently Then
-            easyCommand.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.AlwaysUse
+            easyCommand.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.ExactTransaction
         Else
-            easyCommand.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.UseExistingNeverCreate
+            easyCommand.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.None
         End If
     End Sub
 
@@ -647,7 +647,7 @@ Public Class SQLParserHelpers
             easyCommand.ParamValues = Nothing
             ' The describe call always runs with UseExistingNeverCreate. The previous setting is
             ' put back afterwards because easyCommand is shared by every call on this instance.
-            easyCommand.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.UseExistingNeverCreate
+            easyCommand.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.None
             Dim resultds = easyMenu.GetDataSet(env, easyCommand)
 
             easyCommand.UseTransaction = BackedupTransactionType

@@ -142,7 +142,7 @@ Public Class DocumentGenerator
         fetchDataInfo.Connection = Me.useConn
         fetchDataInfo.Sql = Me.Definition.SQLQuery(Me.env, Me.Definition.Connection)
         fetchDataInfo.CommitTransaction = False
-        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_transaction_to_create_objects_in_SqlServer
+        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction
         RetData = easyMenu.GetDataSet(env, fetchDataInfo)
         If Not RetData Is Nothing AndAlso RetData.Tables.Count > 0 AndAlso IsNothing(RetData.Tables("Main")) Then
             RetData.Tables(0).TableName = "Main"
@@ -581,11 +581,11 @@ Public Class DocumentGenerator
                 fetchDataInfo.Connection = Me.useConn
                 fetchDataInfo.Sql = list.SQLQuery(env, list.Connection)
                 fetchDataInfo.CommitTransaction = False
-                If useConn.ConnectionType = ConnectionString.ConnectionTypes.OleDb OrElse useConn.ConnectionType = ConnectionString.ConnectionTypes.Microsoft_SQLServer Then
+                If useConn.ConnectionType = ConnectionString.ConnectionTypes.OleDb OrElse useConn.ConnectionType = ConnectionString.ConnectionTypes.Custom Then
                     ' Do not use use transaction for OleDb, Dataserver
-                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_no_transaction
+                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.None
                 Else
-                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_transaction_to_create_objects_in_SqlServer
+                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction
                 End If
 
                 Dim dsList As DataSet = easyMenu.GetDataSet(env, fetchDataInfo)
@@ -947,7 +947,7 @@ Public Class DocumentGenerator
             newPar.Name = par.Name
             newPar.ParamType = par.ParamType
             newPar.Value = Nothing
-            If par.ParamType = Actions.ActionParam.ParamTypes.Action_Parameter Then
+            If par.ParamType = Actions.ActionParam.ParamTypes.ConstantValue Then
                 newPar.Value = par.Value
                 If newPar.Value.GetType Is TypeMustBeString Then
                     ' Find fields in DocSaveData
@@ -964,7 +964,7 @@ Public Class DocumentGenerator
                         End If
                     Next
                 End If
-            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Environment_Var Then
+            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Environment Then
                 ' Find environment
                 If par.Value = "0" Then
                     newPar.Value = env.FormatDateTime(DateTime.Now, DateTimeFormat.Oracle_ShortDate)
@@ -1024,10 +1024,10 @@ Public Class DocumentGenerator
                 Else
                     Throw New Exception("Not supported environment var: " & par.Value)
                 End If
-            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Column_from_Query Then
+            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.FieldCode Then
                 ' Value is Column name for value in DocSaveData
                 If DocSaveData.DataTable.Columns.Contains(par.Value) Then newPar.Value = DocSaveData.DataTable.Rows(0).Item(par.Value)
-            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Value_in_XML Then
+            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.NotSet Then
                 Continue For
             End If
             If Not newPar.Value Is Nothing Then ReturnAction.Add(newPar)
@@ -1348,7 +1348,7 @@ Public Class DocumentGenerator
         Dim RetValue As Integer = 0
 
         Dim qb As New QueryBuilder(conn)
-        If useConn.ConnectionType = ConnectionString.ConnectionTypes.Microsoft_SQLServer Then
+        If useConn.ConnectionType = ConnectionString.ConnectionTypes.Custom Then
             With qb
                 .AppendSelect("ID, Document as Attachment, HID, Subject, Filename as AttachmentFileName")
                 .AppendFrom("BacoDiscussions")
@@ -1377,7 +1377,7 @@ Public Class DocumentGenerator
         fetchDataInfo.CommitTransaction = False
         fetchDataInfo.ParamNames = New List(Of String) From {"@P" & "1"}
         fetchDataInfo.ParamValues = New List(Of Object) From {DocumentID}
-        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_no_transaction
+        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.None
         Dim ds As DataSet = easyMenu.GetDataSet(env, fetchDataInfo)
 
         If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then

@@ -11,6 +11,8 @@ Namespace Exact.Core
         Custom
         Company
         User
+        Company_Setting
+        Sub_Level
     End Enum
 
     Partial Public Class LicenseInfo

@@ -19,6 +19,14 @@ Namespace Exact.Data
         Rows = 64
         FirstColumn = 2048
         DataSet = 8192
+        ReturnScalar = 16
+        uniValue = 16
+        FirstValue = 16
+        ReturnFirstRecord = 32
+        SingleRow = 32
+        ' Read without locks, or inside the open transaction: their callers read one column as a list.
+        noLock = 2048 Or 256
+        UseTransaction = 2048 Or 512
     End Enum
 
     Public Enum JoinType
@@ -27,6 +35,7 @@ Namespace Exact.Data
         InnerJoin
         Left
         LeftOuterJoin
+        LeftJoin
     End Enum
 
     Public Enum Operators
@@ -37,6 +46,19 @@ Namespace Exact.Data
         StartsWith = 4
         Greater = 5
         Less = 6
+        GreaterThan = 5
+        NotEqual_ = 3
+        NotEquals = 3
+        [In] = 8
+        In_ = 8
+        inRange = 8
+        IsNull = 9
+        IsNotNull = 10
+        NotIn_ = 11
+        notInRange = 11
+        IsEmpty = 12
+        Empty = 12
+        IsNotEmpty = 13
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -107,7 +129,10 @@ Namespace Exact.Data
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
-            (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)")
+            (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
+            (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
+            (New Regex("\bsys\.foreign_keys\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as object_id, m.name as parent_object_id, p.""table"" as referenced_object_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table' group by m.name, p.id)"),
+            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')")
         }
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
@@ -305,6 +330,7 @@ Namespace Exact.Data
         Private Function Run(sql As String, parameters As Dictionary(Of String, Object), options As EDLQueryOptions, isQuery As Boolean) As Object
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
+            If DescribeStatement(sql, special) Then Return special
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(sql)
                 If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner
@@ -341,6 +367,9 @@ Namespace Exact.Data
             Do While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 reader.GetValues(values)
+                For k = 0 To values.Length - 1
+                    If TypeOf values(k) Is DBNull Then values(k) = Nothing
+                Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
             Loop
@@ -444,7 +473,7 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendFrom(table As String)
-            froms.Add(", " & table)
+            froms.Add(If(froms.Count = 0, table, ", " & table))
         End Sub
 
         Public Sub AppendFrom(join As JoinType, table As String, onClause As String)
@@ -474,6 +503,10 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendWhere(column As String, op As Operators, value As Object)
+            If op >= Operators.In OrElse (TypeOf value Is Array AndAlso Not TypeOf value Is Byte()) Then
+                wheres.Add(ListCondition(column, op, value))
+                Return
+            End If
             If op = Operators.Like OrElse op = Operators.IsInList_Like Then
                 Dim s = CStr(value)
                 If Not s.Contains("%") Then s = "%" & s & "%"

@@ -10,10 +10,13 @@ Namespace Exact.Repository
         Updating
         ForUpdate
         Optimistic
+        EditLock
+        Update
     End Enum
 
     Public Enum EREditOptions
         None
+        EditOnly
     End Enum
 
     Partial Public Class Prop
@@ -32,15 +35,18 @@ Namespace Exact.Repository
         Private ReadOnly columns As List(Of (Name As String, Type As String, NotNull As Boolean, HasDefault As Boolean, Key As Boolean))
         Private ReadOnly props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
         Private isNew As Boolean
+        Private ReadOnly table As String
 
         Public Sub New(env As Environment, entity As String)
             Me.env = env
             Me.Entity = entity
-            columns = env.Connection.TableColumns(entity)
+            table = TableOf(entity)
+            columns = env.Connection.TableColumns(table)
             If columns.Count = 0 Then Throw New ArgumentException("Unknown entity: " & entity)
             For Each c In columns
-                props(c.Name) = New Prop With {.Name = c.Name}
+                props(c.Name) = New Prop With {.Name = c.Name, .BasicType = BasicTypeOf(c.Type)}
             Next
+            AddRegisteredProps()
         End Sub
 
         Public ReadOnly Property Entity As String
@@ -82,11 +88,13 @@ Namespace Exact.Repository
             Next
             Dim key = columns.First(Function(c) c.Key)
             If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
+            NextHumanID()
+            If TypeOf a Is String Then Prop(CStr(a)).Value = b
             RunDefaults()
         End Sub
 
         Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
-            Dim row = env.Connection.QueryUnsecure("select * from " & Entity & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
+            Dim row = env.Connection.QueryUnsecure("select * from " & table & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
             If row Is Nothing Then Return False
             isNew = False
             For i = 0 To columns.Count - 1
@@ -107,7 +115,7 @@ Namespace Exact.Repository
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
-            If Not RunRules(If(isNew, EREditMode.emAddNew, EREditMode.Modified)) Then Return False
+            If Not RunRules(If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
                     Errors.Add(env.Term.ConstructTerm(1795, "Mandatory", 0, ":" & c.Name))
@@ -117,12 +125,12 @@ Namespace Exact.Repository
             Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
-                env.Connection.ExecUnsecure("insert into " & Entity & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
+                env.Connection.ExecUnsecure("insert into " & table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
                 If props(KeyName).Value Is Nothing Then props(KeyName).Value = env.Connection.QueryUnsecure("select last_insert_rowid()", Nothing, EDLQueryOptions.SingleValue)
                 isNew = False
             Else
                 values.Add(props(KeyName).Value)
-                env.Connection.ExecUnsecure("update " & Entity & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
+                env.Connection.ExecUnsecure("update " & table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
             For Each p In props.Values
                 p.Original = p.Value
@@ -132,7 +140,7 @@ Namespace Exact.Repository
 
         Public Function Delete() As Boolean
             RunDelete()
-            env.Connection.ExecUnsecure("delete from " & Entity & " where " & KeyName & " = @P1", props(KeyName).Value)
+            env.Connection.ExecUnsecure("delete from " & table & " where " & KeyName & " = @P1", props(KeyName).Value)
             Return True
         End Function
     End Class

@@ -15,6 +15,9 @@ Namespace Models
             Synergy
             Globe
             Custom
+            Temporary
+            Permanently
+            OleDb
         End Enum
     End Class
 End Namespace

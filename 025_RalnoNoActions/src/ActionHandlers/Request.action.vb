@@ -14,7 +14,7 @@ Namespace ActionHandlers
             Me.env = env
         End Sub
 
-        Public Sub SingleDocumentAction(ByRef Document As RalnoNo.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
+        Public Sub SingleDocumentAction(ByRef Document As RalnoNo.Actions.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
             Dim req As New Exact.Repository.BusinessComponent(env, "Request")
             Try
                 req.Delete(Params.SingleOrDefault(Function(x) x.Name = "ID").Value)
@@ -37,7 +37,7 @@ Namespace ActionHandlers
             'Name, Datatype, Mandatory, Caption, CaptionTermID
             mPossibleActionParams.Add(New PossibleActionParam With {.Name = "ID", .DataType = PossibleActionParam.DataTypes.Guid, .Mandatory = True, .Caption = "Request", .CaptionTermID = 16})
         End Sub
-        Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
+        Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.Actions.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
             ' No implementation, no multiple document action
         End Sub
 
@@ -63,7 +63,7 @@ Namespace ActionHandlers
             Me.env = env
         End Sub
 
-        Public Sub SingleDocumentAction(ByRef Document As RalnoNo.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
+        Public Sub SingleDocumentAction(ByRef Document As RalnoNo.Actions.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
             Dim addDocument As List(Of BinaryDocument) = Nothing
             Dim Request As New Exact.Repository.BusinessComponent(env, "Request")
 
@@ -106,7 +106,7 @@ Namespace ActionHandlers
         End Sub
 
         Private mPossibleActionParams As List(Of PossibleActionParam) = Nothing
-        Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
+        Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.Actions.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
             ' No implementation, no multiple document action
         End Sub
 
@@ -132,7 +132,7 @@ Namespace ActionHandlers
             Me.env = env
         End Sub
 
-        Public Sub SingleDocumentAction(ByRef Document As RalnoNo.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
+        Public Sub SingleDocumentAction(ByRef Document As RalnoNo.Actions.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
             Dim addDocument As List(Of BinaryDocument) = Nothing
             Dim Request As New Exact.Repository.BusinessComponent(env, "Request")
 
@@ -176,7 +176,7 @@ Namespace ActionHandlers
         End Sub
 
         Private mPossibleActionParams As List(Of PossibleActionParam) = Nothing
-        Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
+        Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.Actions.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
             ' No implementation, no multiple document action
         End Sub
 

@@ -38,7 +38,7 @@ Public Class SendEmail
     ''' </summary>
     ''' <param name="Document">An individual, single document</param>
     ''' <param name="Params">A list of parameters for this action.</param>
-    Public Sub SingleDocumentAction(ByRef Document As RalnoNo.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
+    Public Sub SingleDocumentAction(ByRef Document As RalnoNo.Actions.BinaryDocument, ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.SingleDocumentAction
 
         Dim userName As String = GetValue(Params, "ToName")
         Dim userMail As String = GetValue(Params, "ToEmail")
@@ -197,7 +197,7 @@ Public Class SendEmail
     ''' </summary>
     ''' <param name="Document">Collection of documents</param>
     ''' <param name="Params">A list of parameters for this action.</param>
-    Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
+    Public Sub MultipleDocumentsAction(ByRef Document As System.Collections.Generic.List(Of RalnoNo.Actions.BinaryDocument), ByRef Params As System.Collections.Generic.List(Of RalnoNo.Actions.ActionParam)) Implements RalnoNo.Actions.IAction.MultipleDocumentsAction
         ' No implementation, no multiple document action
     End Sub
 
