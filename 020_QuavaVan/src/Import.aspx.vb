@@ -10,6 +10,7 @@ Imports GarlaTor.General
 Imports GarlaTor.General.Models
 Imports QuavaVan.General
 Imports QuavaVan.General.Models
+Imports LicenseHelper = QuavaVan.General.LicenseHelper
 
 Imports Exact.Web.UI.Controls
 
@@ -359,13 +360,13 @@ Public Class QuavaVanImport
 
             ' These codes must match the ones in lvConfirm_OnGetData and the ddTest lookup keys.
             ' Warning is stored as "E".
-            If Def.MessageType = Models.Verification.Types.Warning Then
+            If Def.MessageType = Models.Verification.Types.Error Then
                 bcDef.Prop("MessageType").Value = "E"
 
             ElseIf Def.MessageType = Models.Verification.Types.Information Then
                 bcDef.Prop("MessageType").Value = "I"
 
-            ElseIf Def.MessageType = Models.Verification.Types.Prompt Then
+            ElseIf Def.MessageType = Models.Verification.Types.PopUp Then
                 bcDef.Prop("MessageType").Value = "P"
 
             Else
@@ -373,10 +374,10 @@ Public Class QuavaVanImport
             End If
 
 
-            If Def.MessageTiming = Models.Verification.Timings.Select Then
+            If Def.MessageTiming = Models.Verification.Timings.AfterSave Then
                 bcDef.Prop("MessageTiming").Value = "S"
 
-            ElseIf Def.MessageTiming = Models.Verification.Timings.ImmediatelyAfterTest Then
+            ElseIf Def.MessageTiming = Models.Verification.Timings.Display Then
                     bcDef.Prop("MessageTiming").Value = "D"
 
             Else
@@ -398,19 +399,19 @@ Public Class QuavaVanImport
             ' an existing row keeps its previous ActionData.
             If Def.Action = Models.Verification.Actions.Message Then
                 bcDef.Prop("Action").Value = "M"
-            ElseIf Def.Action = Models.Verification.Actions.OpenVerification Then
+            ElseIf Def.Action = Models.Verification.Actions.Orbis Then
                 bcDef.Prop("Action").Value = "O"
                 bcDef.Prop("ActionData").Value = Def.ActionData
-            ElseIf Def.Action = Models.Verification.Actions.GotoStep Then
+            ElseIf Def.Action = Models.Verification.Actions.StoredProcedure Then
                 bcDef.Prop("Action").Value = "S"
                 bcDef.Prop("ActionData").Value = Def.ActionData
             ElseIf Def.Action = Models.Verification.Actions.ExecuteTable Then
                 bcDef.Prop("Action").Value = "T"
                 bcDef.Prop("ActionData").Value = Def.ActionData
                 bcDef.Prop("ExecuteTable").Value = Serializers.Object2Xml(Def.ExecuteTable, True)
-            ElseIf Def.Action = Models.Verification.Actions.AccountExists Then
+            ElseIf Def.Action = Models.Verification.Actions.AccessDenied Then
                 bcDef.Prop("Action").Value = "A"
-            ElseIf Def.Action = Models.Verification.Actions.OpenWebApplication Then
+            ElseIf Def.Action = Models.Verification.Actions.EasyWordMerge Then
                 bcDef.Prop("Action").Value = "W"
                 bcDef.Prop("ActionData").Value = Def.ActionData
             ElseIf Def.Action = Models.Verification.Actions.N8n Then
@@ -519,15 +520,15 @@ Public Class QuavaVanImport
                 If String.IsNullOrWhiteSpace(_Def.Action_Value) Then
                     If _Def.Action = Models.Verification.Actions.Message Then
                         _Def.Action_Value = "M"
-                    ElseIf _Def.Action = Models.Verification.Actions.OpenVerification Then
+                    ElseIf _Def.Action = Models.Verification.Actions.Orbis Then
                         _Def.Action_Value = "O"
-                    ElseIf _Def.Action = Models.Verification.Actions.GotoStep Then
+                    ElseIf _Def.Action = Models.Verification.Actions.StoredProcedure Then
                         _Def.Action_Value = "S"
                     ElseIf _Def.Action = Models.Verification.Actions.ExecuteTable Then
                         _Def.Action_Value = "T"
-                    ElseIf _Def.Action = Models.Verification.Actions.AccountExists Then
+                    ElseIf _Def.Action = Models.Verification.Actions.AccessDenied Then
                         _Def.Action_Value = "A"
-                    ElseIf _Def.Action = Models.Verification.Actions.OpenWebApplication Then
+                    ElseIf _Def.Action = Models.Verification.Actions.EasyWordMerge Then
                         _Def.Action_Value = "W"
                     ElseIf _Def.Action = Models.Verification.Actions.N8n Then
                         _Def.Action_Value = "N"
@@ -537,11 +538,11 @@ Public Class QuavaVanImport
                 End If
 
                 If String.IsNullOrWhiteSpace(_Def.MessageType_Value) Then
-                    If _Def.MessageType = Models.Verification.Types.Warning Then
+                    If _Def.MessageType = Models.Verification.Types.Error Then
                         _Def.MessageType_Value = "E"
                     ElseIf _Def.MessageType = Models.Verification.Types.Information Then
                         _Def.MessageType_Value = "I"
-                    ElseIf _Def.MessageType = Models.Verification.Types.Prompt Then
+                    ElseIf _Def.MessageType = Models.Verification.Types.PopUp Then
                         _Def.MessageType_Value = "P"
                     Else
                         Throw New NotImplementedException()
@@ -549,9 +550,9 @@ Public Class QuavaVanImport
                 End If
 
                 If String.IsNullOrWhiteSpace(_Def.MessageTiming_Value) Then
-                    If _Def.MessageTiming = Models.Verification.Timings.Select Then
+                    If _Def.MessageTiming = Models.Verification.Timings.AfterSave Then
                         _Def.MessageTiming_Value = "S"
-                    ElseIf _Def.MessageTiming = Models.Verification.Timings.ImmediatelyAfterTest Then
+                    ElseIf _Def.MessageTiming = Models.Verification.Timings.Display Then
                         _Def.MessageTiming_Value = "D"
                     Else
                         Throw New NotImplementedException()

@@ -104,7 +104,7 @@ Public Class QuavaVanExport
             ElseIf FilterType.Value = "I" Then
                 filter.Type = Models.Verification.Types.Information
             ElseIf FilterType.Value = "P" Then
-                filter.Type = Models.Verification.Types.Placeholder
+                filter.Type = Models.Verification.Types.PopUp
             Else
                 ' An unknown code throws instead of quietly dropping the filter. During an export
                 ' the Catch in Page_Load shows the message.
@@ -114,9 +114,9 @@ Public Class QuavaVanExport
 
         If FilterDisplayOptions.Value IsNot Nothing Then
             If FilterDisplayOptions.Value = "D" Then
-                filter.Timing = Models.Verification.Timings.Directly
+                filter.Timing = Models.Verification.Timings.Display
             ElseIf FilterDisplayOptions.Value = "S" Then
-                filter.Timing = Models.Verification.Timings.UponSave
+                filter.Timing = Models.Verification.Timings.AfterSave
             Else
                 Throw New NotImplementedException($"Not implemented: filter timing {FilterDisplayOptions.Value}")
             End If
@@ -126,15 +126,15 @@ Public Class QuavaVanExport
             If FilterAction.Value = "M" Then
                 filter.Action = Models.Verification.Actions.Message
             ElseIf FilterAction.Value = "O" Then
-                filter.Action = Models.Verification.Actions.OpenWebPage
+                filter.Action = Models.Verification.Actions.Orbis
             ElseIf FilterAction.Value = "S" Then
-                filter.Action = Models.Verification.Actions.DisplayWebPagePartial
+                filter.Action = Models.Verification.Actions.StoredProcedure
             ElseIf FilterAction.Value = "T" Then
-                filter.Action = Models.Verification.Actions.DisplayWebPageTab
+                filter.Action = Models.Verification.Actions.ExecuteTable
             ElseIf FilterAction.Value = "A" Then
-                filter.Action = Models.Verification.Actions.ExecuteFunction
+                filter.Action = Models.Verification.Actions.AccessDenied
             ElseIf FilterAction.Value = "W" Then
-                filter.Action = Models.Verification.Actions.Workflow
+                filter.Action = Models.Verification.Actions.EasyWordMerge
             ElseIf FilterAction.Value = "N" Then
                 filter.Action = Models.Verification.Actions.N8n
             Else
@@ -280,13 +280,13 @@ Public Class QuavaVanExport
                 If verification.Action = Models.Verification.Actions.Message Then
                     .RowCell(verification.Message)
                     .RowCell(ddTestMessageTypes(verification.MessageType_Value).Caption)
-                ElseIf verification.Action = Models.Verification.Actions.OpenWebPage Then
+                ElseIf verification.Action = Models.Verification.Actions.Orbis Then
                     .RowCell(verification.ActionDataObject.Name)
                     .RowCellSpace(1)
-                ElseIf verification.Action = Models.Verification.Actions.DisplayWebPagePartial OrElse verification.Action = Models.Verification.Actions.DisplayWebPageTab Then
+                ElseIf verification.Action = Models.Verification.Actions.StoredProcedure OrElse verification.Action = Models.Verification.Actions.ExecuteTable Then
                     .RowCell(verification.ActionDataObject.Name)
                     .RowCellSpace(1)
-                ElseIf verification.Action = Models.Verification.Actions.Workflow Then
+                ElseIf verification.Action = Models.Verification.Actions.EasyWordMerge Then
                     .RowCell(verification.ActionDataObject.Name)
                     .RowCellSpace(1)
                 ElseIf verification.Action = Models.Verification.Actions.N8n Then
@@ -342,7 +342,7 @@ Public Class QuavaVanExport
         If ExportID.Value Is Nothing Then
             If cCheck.Value IsNot Nothing Then
                 'get all selected Ids from the grid
-                For Each id In CType(cCheck.Value, IEnumerable)
+                For Each id As Object In CType(cCheck.Value, IEnumerable)
                     exportIDs.Add(id)
                 Next
             End If

@@ -4,6 +4,8 @@ Imports Exact.Web.UI.Controls
 Imports QuavaVan.General
 Imports QuavaVan.General.Models
 Imports QuavaVan.General.Queries
+Imports LicenseHelper = QuavaVan.General.LicenseHelper
+Imports UIHelpers = QuavaVan.General.UIHelpers
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports System.Web.Script.Serialization
@@ -594,7 +596,7 @@ Public Class QuavaVanVerification
                 folderName = $"{parent} / {orbisTasks.Name}"
             End If
 
-            ActionDetails.ListItems.Add(UIHelpers.AddListItem("0", , folderName))
+            ActionDetails.ListItems.Add(UIHelpers.AddListItem("0", 0, folderName, 0, "", ListItemStyles.Header))
 
             If orbisTasks.Tasks IsNot Nothing Then
                 For Each t As Orbis.Models.Task In orbisTasks.Tasks
@@ -604,7 +606,7 @@ Public Class QuavaVanVerification
                     If t.Disabled Then
                         taskName = $"{taskName} ({term.String(9076, "Disabled")} !)"
                     End If
-                    ActionDetails.ListItems.Add(UIHelpers.AddListItem(t.ID, , taskName, , "", ListItemStyles.Sub))
+                    ActionDetails.ListItems.Add(UIHelpers.AddListItem(t.ID, 0, taskName, 0, "", ListItemStyles.Sub))
 
                     If selectedTaskID.HasValue AndAlso selectedTaskID.Value = t.ID Then
                         ' Parameters are fetched only for the selected task and marked as read

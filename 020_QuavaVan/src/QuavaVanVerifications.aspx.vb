@@ -236,23 +236,23 @@ Partial Public Class QuavaVanVerifications
 
                 ' Only ShowMessage fills both the message and type cells. Other actions show their
                 ' target's name in the message cell and leave the type cell blank.
-                If v.Action = Models.Verification.Actions.ShowMessage Then
+                If v.Action = Models.Verification.Actions.Message Then
                     .RowCell(v.Message, "", True)
 
                     .RowCell(Me.ddTestMessageTypes(v.MessageType_Value).Caption, "", True)
-                ElseIf v.Action = Models.Verification.Actions.OrbisTask Then
+                ElseIf v.Action = Models.Verification.Actions.Orbis Then
                     .RowCell(v.ActionDataObject.Name, "", True)
 
                     .RowCellSpace(1, "")
-                ElseIf v.Action = Models.Verification.Actions.StoredProcedure OrElse v.Action = Models.Verification.Actions.SuggestionStoredProcedure Then
+                ElseIf v.Action = Models.Verification.Actions.StoredProcedure OrElse v.Action = Models.Verification.Actions.ExecuteTable Then
                     .RowCell(v.ActionDataObject.Name, "", True)
 
                     .RowCellSpace(1, "")
-                ElseIf v.Action = Models.Verification.Actions.WordMerge Then
+                ElseIf v.Action = Models.Verification.Actions.EasyWordMerge Then
                     .RowCell(v.ActionDataObject.Name, "", True)
 
                     .RowCellSpace(1, "")
-                ElseIf v.Action = Models.Verification.Actions.N8nWebhook Then
+                ElseIf v.Action = Models.Verification.Actions.N8n Then
                     .RowCell(Me.N8nOmschrijving(v.ActionDataObject), "", True)
                     .RowCellSpace(1, "")
                 Else
@@ -262,7 +262,7 @@ Partial Public Class QuavaVanVerifications
 
                 .RowCell(Me.ddTestMessageTimings(v.MessageTiming_Value).Caption, "", True)
 
-                If v.Action = Models.Verification.Actions.ShowMessage Then
+                If v.Action = Models.Verification.Actions.Message Then
                     .RowCell(Me.ddTestMessageFormats(v.MessageFormat_Value).Caption, "", True)
                 Else
                     .RowCellSpace(1, "")
@@ -312,25 +312,25 @@ Partial Public Class QuavaVanVerifications
 
         If Me.FilterAction.Value IsNot Nothing Then
             If Me.FilterAction.Value = "M" Then
-                qc.Action = Models.Verification.Actions.ShowMessage
+                qc.Action = Models.Verification.Actions.Message
 
             ElseIf Me.FilterAction.Value = "O" Then
-                qc.Action = Models.Verification.Actions.OrbisTask
+                qc.Action = Models.Verification.Actions.Orbis
 
             ElseIf Me.FilterAction.Value = "S" Then
                 qc.Action = Models.Verification.Actions.StoredProcedure
 
             ElseIf Me.FilterAction.Value = "T" Then
-                qc.Action = Models.Verification.Actions.SuggestionStoredProcedure
+                qc.Action = Models.Verification.Actions.ExecuteTable
 
             ElseIf Me.FilterAction.Value = "A" Then
-                qc.Action = Models.Verification.Actions.Alert
+                qc.Action = Models.Verification.Actions.AccessDenied
 
             ElseIf Me.FilterAction.Value = "W" Then
-                qc.Action = Models.Verification.Actions.WordMerge
+                qc.Action = Models.Verification.Actions.EasyWordMerge
 
             ElseIf Me.FilterAction.Value = "N" Then
-                qc.Action = Models.Verification.Actions.N8nWebhook
+                qc.Action = Models.Verification.Actions.N8n
 
             Else
                 ' Any letter not mapped here fails the whole page, so new DDTests action codes

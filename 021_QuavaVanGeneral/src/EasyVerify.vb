@@ -34,6 +34,10 @@ Public Class EasyVerify
         Me.SessionID = Guid.NewGuid
     End Sub
 
+    Public Sub New(ByRef env As Exact.Core.Environment)
+        Me.New(env, Nothing)
+    End Sub
+
     ''' <summary>
     ''' Display is used when a page is shown and shows messages on it. Repository is used on
     ''' save and raises messages as an error.
@@ -41,6 +45,7 @@ Public Class EasyVerify
     Public Enum Modes
         Display
         Repository
+        afterwrite = Repository
     End Enum
 
     ''' <summary>
@@ -136,7 +141,7 @@ Public Class EasyVerify
 
         For Each verification In verifications
             'Verification mode?
-            If settings.VerifyMode = Modes.Repository AndAlso verification.MessageTiming = Models.Verification.Timings.ShowDialog Then Continue For
+            If settings.VerifyMode = Modes.Repository AndAlso verification.MessageTiming = Models.Verification.Timings.Display Then Continue For
             If settings.VerifyMode = Modes.Display AndAlso verification.MessageTiming = Models.Verification.Timings.AfterSave Then Continue For
 
             'Right type of action?
@@ -155,7 +160,7 @@ Public Class EasyVerify
                 ' True after a criteria error.
                 If IsAdmin AndAlso Not String.IsNullOrWhiteSpace(CriteriaError) Then useractions.Add(CriteriaError)
                 'Criteria met
-                If verification.Action = Models.Verification.Actions.DisplayMessage Then '--------------------------------------------------------------------
+                If verification.Action = Models.Verification.Actions.Message Then '--------------------------------------------------------------------
                     'Display message
                     'turn prop values into texts
                     Dim replaced As Object
@@ -874,7 +879,7 @@ Public Class EasyVerify
                 ' instead of 1234,5.
                 Case ERBasicType.HID, ERBasicType.Money, ERBasicType.Number, ERBasicType.Integer
                     'Force decimal separator to a period for JSON
-                    Return Convert.ToDecimal(value).ToString(Globalization.CultureInfo.InvariantCulture)
+                    Return Convert.ToDecimal(value).ToString(System.Globalization.CultureInfo.InvariantCulture)
 
                 Case Else
                     'String
@@ -1090,7 +1095,7 @@ Public Class EasyVerify
         }
 
         ' Overrides the transaction type from the initializer; this value is the one used.
-        query.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Fully
+        query.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction
         Try
             Dim ds As DataSet = q.GetDataSet(env, query)
             ' No data set, no table or no row means the criteria is not met.

@@ -98,13 +98,13 @@ Public Module EasyWordMergeHelper
         Dim result As New Text.StringBuilder
 
 
-        If mergeresult.Result = RalnoNo.Merge.MergeResults.Results.DefinitionError Then
+        If mergeresult.Result = RalnoNo.Merge.MergeResults.Results.NoDefinition Then
             env.LogError(Web.HttpContext.Current, env.Term.ConstructTerm(20005, "Missing", 421008, ":WordMerge Definition"))
             errors.AppendLine(env.Term.ConstructTerm(20005, "Missing", 421008, ":WordMerge Definition"))
-        ElseIf mergeresult.Result = RalnoNo.Merge.MergeResults.Results.NoData Then
+        ElseIf mergeresult.Result = RalnoNo.Merge.MergeResults.Results.NoDataFound Then
             env.LogError(Web.HttpContext.Current, env.Term.String(421055, "No data found to generate a document."))
             errors.AppendLine(env.Term.String(421055, "No data found to generate a document."))
-        ElseIf mergeresult.Result = RalnoNo.Merge.MergeResults.Results.Error Then
+        ElseIf mergeresult.Result = RalnoNo.Merge.MergeResults.Results.Errors Then
 
             Dim strErrors As New Text.StringBuilder
             For Each strError In mergeresult.Errors
@@ -113,7 +113,7 @@ Public Module EasyWordMergeHelper
             env.LogError(Web.HttpContext.Current, strErrors.ToString)
             errors.Append(strErrors)
 
-        ElseIf mergeresult.Result = RalnoNo.Merge.MergeResults.Results.OK Then
+        ElseIf mergeresult.Result = RalnoNo.Merge.MergeResults.Results.Generated Then
 
             Dim strMerge As New System.Text.StringBuilder
             strMerge.AppendLine(String.Format(env.Term.String(421259, "{0} documents created"), mergeresult.Documents.Count))

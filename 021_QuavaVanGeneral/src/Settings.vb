@@ -124,7 +124,7 @@ Public Module Settings
         ' Demo mode is the inverse of a valid Verify licence: a missing or invalid licence means
         ' demo. The result is cached the same way as the EasyWordMerge check.
         If session Is Nothing OrElse session("EasyVerifyIsDemo") Is Nothing Then
-            Dim license As LicenseModule = (New GarlaTor.General.LicenseHelper(env)).GetLicenseModule(Modules.Verify)
+            Dim license As LicenseModule = (New GarlaTor.General.LicenseHelper(env)).GetLicenseModule(Modules.EasyVerify)
             If license IsNot Nothing AndAlso license.IsValid Then
                 If session Is Nothing Then Return False
                 session("EasyVerifyIsDemo") = False

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Runtime.CompilerServices;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
+using Operators = Microsoft.VisualBasic.CompilerServices.Operators;
 using Exact.Data;
 using Exact.Common;
 using Exact.Core;

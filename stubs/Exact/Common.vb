@@ -11,6 +11,15 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
+        General
+        Standard
+        Develop
+        Administrative
+        Base
+        All
+        Admin
+        Light
+        Enduser
     End Enum
 
     Public Enum DateTimeFormat
@@ -19,6 +28,7 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        DateTime
     End Enum
 
     Partial Public Class Language

@@ -13,6 +13,8 @@ Namespace Exact.Core
         User
         Company_Setting
         Sub_Level
+        PerCompany
+        Solution
     End Enum
 
     Partial Public Class LicenseInfo
@@ -109,7 +111,7 @@ Namespace Exact.Core
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
             Dim d = CDate(value)
             Select Case format
-                Case Exact.Common.DateTimeFormat.Time : Return d.ToString("yyyy-MM-dd HH:mm")
+                Case Exact.Common.DateTimeFormat.Time, Exact.Common.DateTimeFormat.DateTime : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.ISODateOnly : Return d.ToString("yyyy-MM-dd")
                 Case Else : Return d.ToString("yyyy-MM-dd")
             End Select

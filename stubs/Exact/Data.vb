@@ -27,6 +27,9 @@ Namespace Exact.Data
         ' Read without locks, or inside the open transaction: their callers read one column as a list.
         noLock = 2048 Or 256
         UseTransaction = 2048 Or 512
+        SingleRecord = 32
+        ' Terms of all languages: its callers read one column as a list.
+        UseGlobalTerms = 2048 Or 1024
     End Enum
 
     Public Enum JoinType
@@ -36,6 +39,7 @@ Namespace Exact.Data
         Left
         LeftOuterJoin
         LeftJoin
+        LEFTOUTER = LeftOuterJoin
     End Enum
 
     Public Enum Operators
@@ -59,6 +63,7 @@ Namespace Exact.Data
         IsEmpty = 12
         Empty = 12
         IsNotEmpty = 13
+        GreaterOrEqual = 14
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -493,6 +498,7 @@ Namespace Exact.Data
                 Case Operators.StartsWith : Return column & " like " & p & " || '%'"
                 Case Operators.NotEqual : Return column & " <> " & p
                 Case Operators.Greater : Return column & " > " & p
+                Case Operators.GreaterOrEqual : Return column & " >= " & p
                 Case Operators.Less : Return column & " < " & p
                 Case Else : Return column & " = " & p
             End Select

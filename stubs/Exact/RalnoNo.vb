@@ -17,6 +17,14 @@ Namespace Exact.Repository
         DateTime
         Guid
         Binary
+        Blob = Binary
+        Picture
+        HID
+        Number = [Double]
+        Money
+        conString = [String]
+        conBoolean = [Boolean]
+        conBinary = Binary
     End Enum
 
     Partial Public Class Prop
@@ -48,7 +56,7 @@ Namespace Exact.Repository
 
         ''' <summary>Props beyond the table, named by "prop Entity Name" registrations; they are never written.</summary>
         Private Sub AddRegisteredProps()
-            For Each name In Registrations.Names("prop", Entity)
+            For Each name As String In Registrations.Names("prop", Entity)
                 props(name) = New Prop With {.Name = name}
             Next
         End Sub
@@ -86,6 +94,7 @@ Namespace Exact.Core
         Information
         [Error]
         Error_Message
+        Exception
     End Enum
 
     Partial Public NotInheritable Class Registrations

@@ -12,6 +12,8 @@ Namespace Exact.Repository
         Optimistic
         EditLock
         Update
+        WriteNoWait
+        LockDiscard
     End Enum
 
     Public Enum EREditOptions
@@ -33,7 +35,7 @@ Namespace Exact.Repository
 
         Private ReadOnly env As Environment
         Private ReadOnly columns As List(Of (Name As String, Type As String, NotNull As Boolean, HasDefault As Boolean, Key As Boolean))
-        Private ReadOnly props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
         Private isNew As Boolean
         Private ReadOnly table As String
 
@@ -102,6 +104,7 @@ Namespace Exact.Repository
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
+            DefaultRegisteredProps()
             Return True
         End Function
 
@@ -110,7 +113,7 @@ Namespace Exact.Repository
         End Function
 
         ''' <summary>Writes the record; False, with Errors filled, when a mandatory prop is empty.</summary>
-        Public Function Update(Optional reserved As Boolean = False) As Boolean
+        Public Function Update(Optional SaveMessagesAsError As Boolean = False) As Boolean
             Errors.Clear()
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now

@@ -13,6 +13,12 @@ Namespace Exact.Web.UI.Controls
     Public Enum ListItemStyles
         Normal
         Group
+        Standard = Normal
+        [Sub] = Normal
+        Indent = Normal
+        Header = Group
+        Disabled = Group
+        Bold = Group
     End Enum
 
     Public Enum BCDataSourceAction
@@ -22,6 +28,11 @@ Namespace Exact.Web.UI.Controls
         Save = 3
         SaveNew = 4
         Delete = 5
+        None = [New]
+        Edit = SetActive
+        Insert = Save
+        Update = Save
+        Copy = 7
     End Enum
 
     Public Enum ListViewMode
@@ -207,6 +218,12 @@ Namespace Exact.Web.UI.Controls
             Warning
             Alert
             Information
+            ErrorDisplay = [Error]
+            Page = [Error]
+            List = [Error]
+            SuccessInfo = Information
+            InfoBox = Information
+            Info = Information
         End Enum
 
         Partial Public Class ErrorList
@@ -367,9 +384,9 @@ Namespace Exact.Web.UI.Controls
             writer.Write("<select" & InputAttributes() & "><option value=""""></option>")
             For Each item In ListItems
                 If item.ListItemStyle = ListItemStyles.Group Then
-                    writer.Write("<option disabled>" & Enc(item.Caption) & "</option>")
+                    writer.Write("<option disabled>" & Enc(item.FullCaption) & "</option>")
                 Else
-                    writer.Write("<option value=""" & Enc(item.Value) & """" & If(Selected(item), " selected", "") & ">" & Enc(item.Caption) & "</option>")
+                    writer.Write("<option value=""" & Enc(item.Value) & """" & If(Selected(item), " selected", "") & ">" & Enc(item.FullCaption) & "</option>")
                 End If
             Next
             writer.Write("</select>")
@@ -561,6 +578,7 @@ Namespace Exact.Web.UI.Controls
         End Property
 
         Public Function Prop(name As String) As Prop
+            If component Is Nothing Then component = New BusinessComponent(Env, Entity)
             Return component.Prop(name)
         End Function
 
@@ -605,7 +623,7 @@ Namespace Exact.Web.UI.Controls
                 Case BCDataSourceAction.Save, BCDataSourceAction.SaveNew
                     Dim args As New UpdateEventArgs
                     RaiseEvent BeforeUpdate(Me, args)
-                    If args.Cancel Then Return
+                    If args.Cancel OrElse Errors.Count > 0 Then ShowErrors(Errors) : Return
                     Dim wasNew = component.IsNewRecord
                     If Not component.Update() Then
                         ShowErrors(component.Errors)

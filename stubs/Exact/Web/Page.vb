@@ -20,6 +20,8 @@ Namespace Exact.Web.UI.Page
             Standard
             Green
             QuestionMark
+            Custom
+            Checked
         End Enum
 
         Protected env As Environment
