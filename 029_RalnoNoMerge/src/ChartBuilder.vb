@@ -47,7 +47,7 @@ Public Class ChartBuilder
         Next
     End Sub
 
-    Private Sub DrawChart(ByRef builder As Aspose.Words.DocumentBuilder, ByRef ChartField As Aspose.Words.Fields.FieldMergeField, ChartDef As RalnoNo.General.Chart, ByRef MergeData As DataSet, Errors As List(Of String))
+    Private Sub DrawChart(ByRef builder As Aspose.Words.DocumentBuilder, ByRef ChartField As Aspose.Words.Fields.FieldMergeField, ChartDef As Chart, ByRef MergeData As DataSet, Errors As List(Of String))
         Dim rows = GetRows(ChartDef, MergeData)
         If rows Is Nothing OrElse rows.Count = 0 Then Exit Sub
 
@@ -86,7 +86,7 @@ Public Class ChartBuilder
     ''' Returns Nothing when there is no data set or no table for the list. MaxRows of zero or less
     ''' means all rows. With MaxRows 10 and 25 rows, only the first 10 are used.
     ''' </summary>
-    Private Function GetRows(ChartDef As RalnoNo.General.Chart, ByRef MergeData As DataSet) As List(Of DataRow)
+    Private Function GetRows(ChartDef As Chart, ByRef MergeData As DataSet) As List(Of DataRow)
         If MergeData Is Nothing OrElse Not MergeData.Tables.Contains(ChartDef.ListName) Then Return Nothing
 
         Dim rowSet = MergeData.Tables(ChartDef.ListName).Rows.Cast(Of DataRow)()
@@ -159,7 +159,7 @@ Public Class ChartBuilder
         Return Double.TryParse(sb.ToString(), Globalization.NumberStyles.Float, Globalization.CultureInfo.InvariantCulture, Result)
     End Function
 
-    Private Sub ApplySeriesColor(ByRef Series As Aspose.Words.Drawing.Charts.ChartSeries, SeriesDef As RalnoNo.General.ChartSeries)
+    Private Sub ApplySeriesColor(ByRef Series As Aspose.Words.Drawing.Charts.ChartSeries, SeriesDef As ChartSeries)
         ' An invalid or empty colour leaves the default fill.
         If Not Functions.IsValidHtmlColor(SeriesDef.Color) Then Exit Sub
         Series.Format.Fill.ForeColor = System.Drawing.ColorTranslator.FromHtml(SeriesDef.Color.Trim())
@@ -181,7 +181,7 @@ Public Class ChartBuilder
         Next
     End Sub
 
-    Private Sub ApplyDataLabels(ByRef Series As Aspose.Words.Drawing.Charts.ChartSeries, ChartDef As RalnoNo.General.Chart)
+    Private Sub ApplyDataLabels(ByRef Series As Aspose.Words.Drawing.Charts.ChartSeries, ChartDef As Chart)
         If Not ChartDef.ShowDataLabels Then Return
 
         Series.DataLabels.ShowValue = True
@@ -189,7 +189,7 @@ Public Class ChartBuilder
         If Not String.IsNullOrWhiteSpace(ChartDef.DataLabelFormat) Then Series.DataLabels.NumberFormat.FormatCode = ChartDef.DataLabelFormat
     End Sub
 
-    Private Sub ApplyTitle(ByRef WordChart As Aspose.Words.Drawing.Charts.Chart, ChartDef As RalnoNo.General.Chart)
+    Private Sub ApplyTitle(ByRef WordChart As Aspose.Words.Drawing.Charts.Chart, ChartDef As Chart)
         If String.IsNullOrWhiteSpace(ChartDef.Title) Then
             WordChart.Title.Show = False
         Else
@@ -198,7 +198,7 @@ Public Class ChartBuilder
         End If
     End Sub
 
-    Private Sub ApplyLegend(ByRef WordChart As Aspose.Words.Drawing.Charts.Chart, ChartDef As RalnoNo.General.Chart)
+    Private Sub ApplyLegend(ByRef WordChart As Aspose.Words.Drawing.Charts.Chart, ChartDef As Chart)
         ' Position codes are T, L and R. Any other value, including empty, puts the legend at the
         ' bottom.
         If Not ChartDef.ShowLegend Then
@@ -218,7 +218,7 @@ Public Class ChartBuilder
         End Select
     End Sub
 
-    Private Sub ApplyAxisTitles(ByRef WordChart As Aspose.Words.Drawing.Charts.Chart, ChartDef As RalnoNo.General.Chart)
+    Private Sub ApplyAxisTitles(ByRef WordChart As Aspose.Words.Drawing.Charts.Chart, ChartDef As Chart)
         ' Axis titles are skipped for types that the single-series check reports.
         If Enums.IsSingleSeriesChartType(ChartDef.ChartType) Then Exit Sub
 

@@ -690,7 +690,7 @@ Public Class DocumentGenerator
             Return RetValue
         End If
 
-        If pDefinition.Status = Merge.Definition.DefinitionStatus.Draft OrElse pDefinition.Status = Merge.Definition.DefinitionStatus.Archived Then
+        If pDefinition.Status = Merge.Definition.DefinitionStatus.Development OrElse pDefinition.Status = Merge.Definition.DefinitionStatus.Archived Then
             RetValue.Result = MergeResults.Results.Errors
             RetValue.Errors.Add(Me.env.Term.ConstructTerm(20006, "Invalid", 4332, ":Status"))
             Return RetValue
@@ -774,7 +774,7 @@ Public Class DocumentGenerator
                         End If
 
                         ' Handle Action with 'Document created' trigger
-                        HandleActions(Action.ActionMoment.EachNewDocument, doc, RetValue.Notifications)
+                        HandleActions(Action.ActionMoment.SingleDocument, doc, RetValue.Notifications)
                         teller += 1
                     Next
 
@@ -907,7 +907,7 @@ Public Class DocumentGenerator
                 Dim actParams As List(Of RalnoNo.Actions.ActionParam) = InitActionParameters(act, DocSaveData)
 
                 ' Check what type of action must be called based on ActionMoment
-                If ActionMoment = Action.ActionMoment.EachNewDocument Then
+                If ActionMoment = Action.ActionMoment.SingleDocument Then
                     currentAction.SingleDocumentAction(DocSaveData.Document, actParams)
                 ElseIf ActionMoment = Action.ActionMoment.MultipleDocuments Then
                     currentAction.MultipleDocumentsAction(New List(Of RalnoNo.Actions.BinaryDocument) From {DocSaveData.Document}, actParams)
@@ -1561,7 +1561,7 @@ Public Class DocumentGenerator
         Return ConvertDocumentsTo(Format, docs)
     End Function
 
-    Public Function ConvertDocumentTo(ByRef Document As RalnoNo.Actions.BinaryDocument) As RalnoNo.Actions.BinaryDocument
+    Public Function ConvertDocumentTo(ByRef Document As RalnoNo.Actions.BinaryDocument) As RalnoNo.Actions.BinaryDocument Implements Actions.IMerge.ConvertDocumentTo
         If Definition.SelectedOutputFormat Is Nothing Then Return Nothing
         Return ConvertDocumentTo(Definition.SelectedOutputFormat.Format, Document)
     End Function

@@ -209,15 +209,15 @@ Public Class OutputFormat
     Private Sub InitFormat(formatChar As String)
         mFormatDatabaseChar = formatChar
         Select Case formatChar
-            Case "0" : Me.Format = Enums.DocumentFormat.Word
-            Case "1" : Me.Format = Enums.DocumentFormat.PDF
-            Case "2" : Me.Format = Enums.DocumentFormat.HTML
+            Case "0" : Me.Format = Actions.Enums.DocumentFormat.Docx
+            Case "1" : Me.Format = Actions.Enums.DocumentFormat.PDF
+            Case "2" : Me.Format = Actions.Enums.DocumentFormat.HTML
             Case Else
                 Throw New Exception("Unknown Outputformat: " & formatChar)
         End Select
     End Sub
     <XmlIgnore()>
-    Public Property Format As Enums.DocumentFormat
+    Public Property Format As Actions.Enums.DocumentFormat
     ''' <summary>
     ''' Extension without a leading dot. An unmapped format gives an empty string here, while
     ''' ContentType throws for the same value.
@@ -225,11 +225,11 @@ Public Class OutputFormat
     <XmlIgnore()>
     Public ReadOnly Property FormatByName As String
         Get
-            If Format = Enums.DocumentFormat.Word Then
+            If Format = Actions.Enums.DocumentFormat.Docx Then
                 Return "docx"
-            ElseIf Format = Enums.DocumentFormat.PDF Then
+            ElseIf Format = Actions.Enums.DocumentFormat.PDF Then
                 Return "pdf"
-            ElseIf Format = Enums.DocumentFormat.HTML Then
+            ElseIf Format = Actions.Enums.DocumentFormat.HTML Then
                 Return "html"
             Else
                 Return ""
@@ -244,11 +244,11 @@ Public Class OutputFormat
     <XmlIgnore()>
     Public ReadOnly Property ContentType As String
         Get
-            If Format = Enums.DocumentFormat.Word Then
+            If Format = Actions.Enums.DocumentFormat.Docx Then
                 Return "application/vnd.openxmlformats-officedocument.wordprocessingml.document"
-            ElseIf Format = Enums.DocumentFormat.PDF Then
+            ElseIf Format = Actions.Enums.DocumentFormat.PDF Then
                 Return "Application/pdf"
-            ElseIf Format = Enums.DocumentFormat.HTML Then
+            ElseIf Format = Actions.Enums.DocumentFormat.HTML Then
                 Return "text/html"
             Else
                 Throw New Exception("Not implemented: ContenType for format " & CInt(Format))

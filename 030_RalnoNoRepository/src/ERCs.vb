@@ -121,19 +121,19 @@ Public Class RalnoNoDefLists
                     Case ValidateSQLQueryException.TypeEnum.AliasAlreadyInUse
                         sb.AppendLine(String.Format(term.String(421017, "- Column {0}: alias {1} already in use."), InvalidColumn.ColumnNr, InvalidColumn.AliasName))
 
-                    Case ValidateSQLQueryException.TypeEnum.ColumnNameNotDetermined
+                    Case ValidateSQLQueryException.TypeEnum.AliasColumnNameCouldNotBeDetermined
                         sb.AppendLine(String.Format(term.String(421064, "- Column {0}: Original column name (for use in WHERE-clause) could not be determinded."), InvalidColumn.AliasName))
 
                     Case ValidateSQLQueryException.TypeEnum.AliasMissing
                         sb.AppendLine(String.Format(term.String(421016, "- Column {0}: alias is missing"), InvalidColumn.ColumnNr))
 
-                    Case ValidateSQLQueryException.TypeEnum.AliasFirstCharacterInvalid
+                    Case ValidateSQLQueryException.TypeEnum.AliasMustStartWithALetter
                         sb.AppendLine(String.Format(term.String(421069, "- Column {0}: Alias must start with a letter."), InvalidColumn.AliasName))
 
                     Case ValidateSQLQueryException.TypeEnum.AliasTooLong
                         sb.AppendLine(String.Format(term.String(421021, "- Column {0}: too long, maximum length is 128 characters."), InvalidColumn.AliasName))
 
-                    Case ValidateSQLQueryException.TypeEnum.AliasWithEnter
+                    Case ValidateSQLQueryException.TypeEnum.AliasWithEnterNotSupported
                         sb.AppendLine(String.Format(term.String(421070, "- Column {0}: - Column {0}: Alias with an 'enter' is not supported."), InvalidColumn.ColumnNr))
                 End Select
 
@@ -210,19 +210,19 @@ Public Class RalnoNoDefLists
                     Case ValidateSQLQueryException.TypeEnum.AliasAlreadyInUse
                         sb.AppendLine(String.Format(term.String(421017, "- Column {0}: alias {1} already in use."), InvalidColumn.ColumnNr, InvalidColumn.AliasName))
 
-                    Case ValidateSQLQueryException.TypeEnum.ColumnNameNotDetermined
+                    Case ValidateSQLQueryException.TypeEnum.AliasColumnNameCouldNotBeDetermined
                         sb.AppendLine(String.Format(term.String(421064, "- Column {0}: Original column name (for use in WHERE-clause) could not be determinded."), InvalidColumn.AliasName))
 
                     Case ValidateSQLQueryException.TypeEnum.AliasMissing
                         sb.AppendLine(String.Format(term.String(421016, "- Column {0}: alias is missing"), InvalidColumn.ColumnNr))
 
-                    Case ValidateSQLQueryException.TypeEnum.AliasFirstCharacterInvalid
+                    Case ValidateSQLQueryException.TypeEnum.AliasMustStartWithALetter
                         sb.AppendLine(String.Format(term.String(421069, "- Column {0}: Alias must start with a letter."), InvalidColumn.AliasName))
 
                     Case ValidateSQLQueryException.TypeEnum.AliasTooLong
                         sb.AppendLine(String.Format(term.String(421021, "- Column {0}: too long, maximum length is 128 characters."), InvalidColumn.AliasName))
 
-                    Case ValidateSQLQueryException.TypeEnum.AliasWithEnter
+                    Case ValidateSQLQueryException.TypeEnum.AliasWithEnterNotSupported
                         sb.AppendLine(String.Format(term.String(421070, "- Column {0}: - Column {0}: Alias with an 'enter' is not supported."), InvalidColumn.ColumnNr))
                 End Select
 

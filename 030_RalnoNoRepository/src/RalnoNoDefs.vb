@@ -8,7 +8,7 @@ Imports RalnoNo.General.Enums
 Imports System.Data.OleDb
 Imports Exact.Data.Oracle
 Imports Exact.Data.SQLServer
-Imports RalnoNo.Repository.DataHelper
+Imports RalnoNo.General.DataHelper
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports Exact.Core
@@ -142,17 +142,17 @@ Public Class RalnoNoDefs
             Dim sb As New StringBuilder()
             For Each vqExc As SQLParserHelpers.ValidateSQLQueryException In e.Errors
                 Select Case vqExc.Type
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasAlreadyExists
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasAlreadyInUse
                         sb.AppendLine(String.Format(Term.String(421017, "- Column {0}: alias {1} already in use."), vqExc.ColumnNr, vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.ColumnNameCouldNotBeDetermined
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasColumnNameCouldNotBeDetermined
                         sb.AppendLine(String.Format(Term.String(421064, "- Column {0}: Original column name (for use in WHERE-clause) could not be determinded."), vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.MissingAliasName
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasMissing
                         sb.AppendLine(String.Format(Term.String(421016, "- Column {0}: alias is missing"), vqExc.ColumnNr))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.NameMustStartWithLetter
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasMustStartWithALetter
                         sb.AppendLine(String.Format(Term.String(421069, "- Column {0}: Alias must start with a letter."), vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.NameTooLong
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasTooLong
                         sb.AppendLine(String.Format(Term.String(421021, "- Column {0}: too long, maximum length is 128 characters."), vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasWithEnter
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasWithEnterNotSupported
                         sb.AppendLine(String.Format(Term.String(421070, "- Column {0}: - Column {0}: Alias with an 'enter' is not supported."), vqExc.ColumnNr))
                 End Select
             Next
@@ -475,17 +475,17 @@ Public Class RalnoNoDefs
             Dim sb As New StringBuilder()
             For Each vqExc As SQLParserHelpers.ValidateSQLQueryException In e.Errors
                 Select Case vqExc.Type
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasAlreadyExists
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasAlreadyInUse
                         sb.AppendLine(String.Format(Term.String(421017, "- Column {0}: alias {1} already in use."), vqExc.ColumnNr, vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.ColumnNameCouldNotBeDetermined
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasColumnNameCouldNotBeDetermined
                         sb.AppendLine(String.Format(Term.String(421064, "- Column {0}: Original column name (for use in WHERE-clause) could not be determinded."), vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.MissingAliasName
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasMissing
                         sb.AppendLine(String.Format(Term.String(421016, "- Column {0}: alias is missing"), vqExc.ColumnNr))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.NameMustStartWithLetter
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasMustStartWithALetter
                         sb.AppendLine(String.Format(Term.String(421069, "- Column {0}: Alias must start with a letter."), vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.NameTooLong
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasTooLong
                         sb.AppendLine(String.Format(Term.String(421021, "- Column {0}: too long, maximum length is 128 characters."), vqExc.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasWithEnter
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasWithEnterNotSupported
                         sb.AppendLine(String.Format(Term.String(421070, "- Column {0}: - Column {0}: Alias with an 'enter' is not supported."), vqExc.ColumnNr))
                 End Select
             Next

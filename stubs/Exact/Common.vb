@@ -19,6 +19,9 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        Oracle_ShortDate
+        SQLServer_HHNN
+        Date_LDML_dd_MMMM_yyyy
     End Enum
 
     Partial Public Class Language

@@ -111,6 +111,9 @@ Namespace Exact.Core
             Select Case format
                 Case Exact.Common.DateTimeFormat.Time : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.ISODateOnly : Return d.ToString("yyyy-MM-dd")
+                Case Exact.Common.DateTimeFormat.Oracle_ShortDate : Return d.ToString("dd-MM-yyyy")
+                Case Exact.Common.DateTimeFormat.SQLServer_HHNN : Return d.ToString("HH:mm")
+                Case Exact.Common.DateTimeFormat.Date_LDML_dd_MMMM_yyyy : Return d.ToString("dd MMMM yyyy")
                 Case Else : Return d.ToString("yyyy-MM-dd")
             End Select
         End Function
@@ -138,7 +141,7 @@ Namespace Exact.Core
         End Function
 
         ''' <summary>Joins texts: one starting with ':' follows as ": x", one starting with '-' as " - x".</summary>
-        Public Function ConstructTerm(id1 As Integer, text1 As String, id2 As Integer, text2 As String, Optional id3 As Integer = 0, Optional text3 As String = Nothing) As String
+        Public Function ConstructTerm(id1 As Integer, text1 As String, Optional id2 As Integer = 0, Optional text2 As String = Nothing, Optional id3 As Integer = 0, Optional text3 As String = Nothing) As String
             Return Join(Join([String](id1, text1), [String](id2, text2)), [String](id3, text3))
         End Function
 

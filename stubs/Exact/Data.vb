@@ -24,6 +24,7 @@ Namespace Exact.Data
         FirstValue = 16
         ReturnFirstRecord = 32
         SingleRow = 32
+        SingleRecord = 32
         ' Read without locks, or inside the open transaction: their callers read one column as a list.
         noLock = 2048 Or 256
         UseTransaction = 2048 Or 512
@@ -97,7 +98,7 @@ Namespace Exact.Data
                 If File.Exists(temp) Then File.Delete(temp)
                 Using cn As New SqliteConnection(ConnectionString(temp))
                     cn.Open()
-                    Dim files = Directory.GetFiles(Path.Combine(WebRoot, "App_Data", "sql"), "*.sql").OrderBy(Function(f) If(Path.GetFileName(f).StartsWith("Host"), "0", "1") & Path.GetFileName(f))
+                    Dim files = Directory.GetFiles(Path.Combine(WebRoot, "App_Data", "sql"), "*.sql").OrderBy(Function(f) If(Path.GetFileName(f) = "Host.sql", "0", If(Path.GetFileName(f).StartsWith("Host"), "1", "2")) & Path.GetFileName(f))
                     For Each f In files
                         For Each statement In Regex.Split(File.ReadAllText(f), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
                             If statement.Trim().Length = 0 Then Continue For
@@ -127,6 +128,7 @@ Namespace Exact.Data
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
+            (New Regex("\bvarbinary\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "blob"),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),

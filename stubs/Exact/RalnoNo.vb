@@ -382,7 +382,9 @@ Namespace Exact.Data
             wheres.Add(column & " = " & AddValue(value))
         End Sub
 
-        Public Sub AppendWhereParameter(column As String, parameterNumber As Integer)
+        ''' <summary>A condition on a positional parameter; without its number, on the next one.</summary>
+        Public Sub AppendWhereParameter(column As String, Optional parameterNumber As Integer = 0)
+            If parameterNumber = 0 Then parameterNumber = wheres.Count + 1
             wheres.Add(column & " = @P" & parameterNumber)
         End Sub
 

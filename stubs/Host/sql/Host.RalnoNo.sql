@@ -1,0 +1,81 @@
+-- Host tables and columns that RalnoNo's merge reads and writes: documents and their attachments,
+-- the people's details that a merge offers as person and manager fields, and the codes behind them.
+create table BacoDiscussions (ID uniqueidentifier not null primary key, HID int not null, Subject nvarchar(255) null, Type int not null, Version int null,
+  Document varbinary(max) null, Filename nvarchar(255) null, ProjectNr nvarchar(30) null, Class_01 nvarchar(30) null, Item nvarchar(30) null,
+  Associate uniqueidentifier null, AccContactID uniqueidentifier null, SecurityLevel int not null default 10, Person int null, OpportunityID int null,
+  Tags nvarchar(max) null, SysCreated datetime null, SysModified datetime null);
+create table Attachments (ID uniqueidentifier not null primary key, Entity nvarchar(40) not null, EntityType int not null, VersionID int null,
+  Attachment varbinary(max) null, AttachmentFileName nvarchar(255) null, AttachmentFileExtension nvarchar(10) null);
+create table RequestTasks (RequestID int not null, EmpID int not null);
+
+alter table BacoDiscussionFixedTypes add It_UseNumber int not null default 0;
+alter table BacoDiscussionFixedTypes add Fi_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Opportunity_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Sms_Contract_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Sms_Config_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add VersionType char(1) not null default 'N';
+alter table BacoDiscussionFixedTypes add Pr_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add As_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add It_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Ac_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Re_Use int not null default 0;
+insert into BacoDiscussionFixedGroups (ID, Description) values (1, 'General');
+insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (1, 1, 'Template');
+insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (2, 1, 'Letter');
+
+alter table humres add usr_id nvarchar(20) null;
+alter table humres add repto_id int null;
+alter table humres add initialen nvarchar(10) null;
+alter table humres add first_name nvarchar(50) null;
+alter table humres add middle_name nvarchar(20) null;
+alter table humres add sur_name nvarchar(50) null;
+alter table humres add mail nvarchar(100) null;
+alter table humres add telnr_werk nvarchar(30) null;
+alter table humres add signature varbinary(max) null;
+alter table humres add freefield1 nvarchar(60) null;
+alter table humres add freefield2 nvarchar(60) null;
+alter table humres add freefield3 nvarchar(60) null;
+alter table humres add freefield4 nvarchar(60) null;
+alter table humres add freefield5 nvarchar(60) null;
+alter table humres add freefield6 nvarchar(60) null;
+alter table humres add freefield7 nvarchar(60) null;
+alter table humres add freefield8 nvarchar(60) null;
+alter table humres add freefield9 nvarchar(60) null;
+alter table humres add freefield10 nvarchar(60) null;
+alter table humres add freefield11 nvarchar(60) null;
+alter table humres add freefield12 nvarchar(60) null;
+alter table humres add freefield13 nvarchar(60) null;
+alter table humres add freefield14 nvarchar(60) null;
+alter table humres add freefield15 nvarchar(60) null;
+alter table humres add freefield16 bit not null default 0;
+alter table humres add freefield17 bit not null default 0;
+alter table humres add freefield18 bit not null default 0;
+alter table humres add freefield19 bit not null default 0;
+alter table humres add freefield20 bit not null default 0;
+alter table humres add costcenter nvarchar(8) null;
+alter table humres add kstdr_code nvarchar(8) null;
+alter table humres add job_title nvarchar(8) null;
+alter table humres add task nvarchar(60) null;
+alter table humres add loc nvarchar(8) null;
+alter table humres add kamer nvarchar(20) null;
+alter table humres add predcode nvarchar(4) null;
+create table pred (predcode nvarchar(4) not null primary key, aan_oms nvarchar(60) null);
+create table hrjbtl (job_title nvarchar(8) not null primary key, descr50 nvarchar(50) null, job_grp nvarchar(8) null, vert_grp nvarchar(8) null);
+create table kstpl (kstplcode nvarchar(8) not null primary key, oms25_0 nvarchar(25) null);
+create table kstdr (kstdrcode nvarchar(8) not null primary key, oms25_0 nvarchar(25) null);
+create table hrloc (loc nvarchar(8) not null primary key, descr50 nvarchar(50) null);
+create table hrfree (filetype char(2) not null, reckey nvarchar(8) not null, descr60 nvarchar(60) null);
+insert into pred (predcode, aan_oms) values ('MR', 'Dear Sir');
+insert into hrjbtl (job_title, descr50, job_grp, vert_grp) values ('ADM', 'Administrator', 'OFF', 'GEN');
+insert into kstpl (kstplcode, oms25_0) values ('100', 'Head office');
+insert into kstdr (kstdrcode, oms25_0) values ('10', 'General');
+insert into hrloc (loc, descr50) values ('HQ', 'Headquarters');
+insert into hrfree (filetype, reckey, descr60) values ('JG', 'OFF', 'Office');
+insert into hrfree (filetype, reckey, descr60) values ('VG', 'GEN', 'General');
+update humres set usr_id = 'admin', initialen = 'A.', first_name = 'Ada', sur_name = 'Admin', mail = 'admin@example.com', telnr_werk = '0100',
+  predcode = 'MR', job_title = 'ADM', costcenter = '100', kstdr_code = '10', loc = 'HQ' where res_id = 1;
+
+-- The business components that stand for EbcComponents' descriptions of tables and columns.
+create table EbcComponents (CompId int not null primary key, TermId int not null default 0, Description nvarchar(100) null, ComponentTypeId int not null default 0, BaseTable nvarchar(60) null);
+create table EbcComponentRelations (CompId1 int not null, CompId2 int not null, CompRelationTypeId int not null default 0);
+create table EbcProps (CompId int not null, PropName nvarchar(60) not null, CaptionTermId int not null default 0, Caption nvarchar(100) null, CaptionSuffixTermID int not null default 0, CaptionSuffix nvarchar(100) null);
