@@ -17,6 +17,7 @@ Namespace Exact.Data
         ScalarQuery = 32
         Row = 32
         Rows = 64
+        Record = 128
         FirstColumn = 2048
         DataSet = 8192
         ReturnScalar = 16
@@ -133,6 +134,7 @@ Namespace Exact.Data
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
             (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
+            (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
             (New Regex("\bsys\.foreign_keys\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as object_id, m.name as parent_object_id, p.""table"" as referenced_object_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table' group by m.name, p.id)"),
             (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')")
         }
@@ -261,7 +263,7 @@ Namespace Exact.Data
         End Function
 
         Public Function Query(builder As QueryBuilder, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
-            Return Run(builder.ToSql(), Merge(parameters, builder.Values), options, True)
+            Return Run(builder.ToSql(), Merge(parameters, builder.Values), builder.ShapeOf(options), True)
         End Function
 
         Public Function QueryUnsecure(sql As String, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
@@ -340,6 +342,8 @@ Namespace Exact.Data
                     Dim v = kv.Value
                     If v Is Nothing Then v = DBNull.Value
                     If TypeOf v Is Guid Then v = v.ToString()
+                    Dim g As Guid
+                    If TypeOf v Is String AndAlso CStr(v).Length >= 32 AndAlso Guid.TryParse(CStr(v), g) Then v = g.ToString()
                     If TypeOf v Is Boolean Then v = If(CBool(v), 1, 0)
                     cmd.Parameters.Add(New SqliteParameter(kv.Key, v))
                 Next
@@ -355,14 +359,12 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing.
+        ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing and a GUID its text.
         ''' </summary>
         Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
                 Dim ds As New DataSet
-                Dim table As New DataTable("Table")
-                table.Load(reader)
-                ds.Tables.Add(table)
+                ds.Tables.Add(LoadTable(reader))
                 Return ds
             End If
             Dim rows As New List(Of Object())
@@ -371,6 +373,7 @@ Namespace Exact.Data
                 reader.GetValues(values)
                 For k = 0 To values.Length - 1
                     If TypeOf values(k) Is DBNull Then values(k) = Nothing
+                    If TypeOf values(k) Is Guid Then values(k) = values(k).ToString()
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
@@ -379,6 +382,7 @@ Namespace Exact.Data
             If (options And EDLQueryOptions.ExistsCheck) <> 0 Then Return True
             If (options And EDLQueryOptions.SingleValue) <> 0 Then Return rows(0)(0)
             If (options And EDLQueryOptions.Row) <> 0 Then Return rows(0)
+            If (options And EDLQueryOptions.Record) <> 0 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
             If (options And EDLQueryOptions.FirstColumn) <> 0 Then Return rows.Select(Function(r) r(0)).ToArray()
             Dim columns = rows(0).Length
             If (options And EDLQueryOptions.Rows) = 0 AndAlso rows.Count = 1 AndAlso columns = 1 Then Return rows(0)(0)

@@ -53,8 +53,14 @@ Namespace Exact.Repository
             Next
         End Sub
 
-        ''' <summary>A new record of an entity with a human ID (HID) gets the next free number.</summary>
-        Private Sub NextHumanID()
+        ''' <summary>A new record starts with its columns' defaults and, with a human ID (HID), the next free number.</summary>
+        Private Sub NewRecordValues()
+            Dim defaults = env.Connection.QueryUnsecure("select name, dflt_value from pragma_table_info(@P1) where dflt_value is not null and pk = 0", table, EDLQueryOptions.Rows)
+            If defaults IsNot Nothing Then
+                For i = 0 To UBound(defaults)
+                    props(CStr(defaults(i, 0))).Value = env.Connection.QueryUnsecure("select " & CStr(defaults(i, 1)), Nothing, EDLQueryOptions.SingleValue)
+                Next
+            End If
             If Not columns.Any(Function(c) c.Name.Equals("HID", StringComparison.OrdinalIgnoreCase)) Then Return
             Dim max = env.Connection.QueryUnsecure("select max(HID) from " & table, Nothing, EDLQueryOptions.SingleValue)
             props("HID").Value = If(max Is Nothing, 1, CInt(max) + 1)
@@ -218,6 +224,16 @@ Namespace Exact.Data
 
     Partial Public Class QueryBuilder
         Private parameterCount As Integer
+        Private keyLookup As Boolean
+
+        ''' <summary>
+        ''' Without options a builder's rows come as a 2-D array; a look-up by a key parameter
+        ''' (AppendWhereParameter without a number) gives its one record, or that record's one value.
+        ''' </summary>
+        Friend Function ShapeOf(options As EDLQueryOptions) As EDLQueryOptions
+            If options <> EDLQueryOptions.None Then Return options
+            Return If(keyLookup, EDLQueryOptions.Record, EDLQueryOptions.Rows)
+        End Function
 
         Public ReadOnly Property SQL As String
             Get
@@ -227,6 +243,7 @@ Namespace Exact.Data
 
         ''' <summary>A condition on the next positional parameter (@P1, @P2, ... in the order appended).</summary>
         Public Sub AppendWhereParameter(column As String, Optional dataType As EDLDataType = EDLDataType.String)
+            keyLookup = True
             parameterCount += 1
             wheres.Add(column & " = @P" & parameterCount)
         End Sub
@@ -413,6 +430,26 @@ Namespace Exact.Data
     End Class
 
     Partial Public Class EDLConnection
+        ''' <summary>A result as a table whose integer columns are Int32 (as the server's int), bigint ones Int64.</summary>
+        Private Shared Function LoadTable(reader As IDataReader) As DataTable
+            Dim table As New DataTable("Table")
+            For i = 0 To reader.FieldCount - 1
+                Dim type = reader.GetFieldType(i)
+                If type Is GetType(Long) AndAlso Not reader.GetDataTypeName(i).ToLowerInvariant().Contains("bigint") Then type = GetType(Integer)
+                If type Is GetType(Object) Then type = GetType(String)
+                table.Columns.Add(reader.GetName(i), type)
+            Next
+            Do While reader.Read()
+                Dim row = table.NewRow()
+                For i = 0 To reader.FieldCount - 1
+                    Dim v = reader.GetValue(i)
+                    row(i) = If(TypeOf v Is DBNull, DBNull.Value, Convert.ChangeType(v, table.Columns(i).DataType))
+                Next
+                table.Rows.Add(row)
+            Loop
+            Return table
+        End Function
+
         Public Function Query(builder As UnionBuilder, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
             Return Run(builder.ToSql(), Merge(parameters, builder.Values), options, True)
         End Function

@@ -87,8 +87,8 @@ Namespace Exact.Repository
                 p.Value = Nothing : p.Original = Nothing
             Next
             Dim key = columns.First(Function(c) c.Key)
-            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
-            NextHumanID()
+            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString()
+            NewRecordValues()
             If TypeOf a Is String Then Prop(CStr(a)).Value = b
             RunDefaults()
         End Sub
