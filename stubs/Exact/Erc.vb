@@ -115,7 +115,7 @@ Namespace Exact.Repository
             PushProps()
         End Sub
 
-        ''' <summary>Validation and processing by the rules before a write; False with Errors filled when they refuse.</summary>
+        ''' <summary>Validation by the rules before a write; False with Errors filled when they refuse.</summary>
         Private Function RunRules(mode As EREditMode) As Boolean
             If Rules.Count = 0 Then Return True
             PushProps()
@@ -125,6 +125,12 @@ Namespace Exact.Repository
                 Next
             Next
             If Errors.Count > 0 Then Return False
+            PullProps()
+            Return True
+        End Function
+
+        ''' <summary>Processing by the rules once the record is written; False with Errors filled when one fails.</summary>
+        Private Function RunProcess(mode As EREditMode) As Boolean
             Try
                 For Each erc In Rules.OfType(Of IErcProcess)()
                     erc.Process(mode)
@@ -133,7 +139,6 @@ Namespace Exact.Repository
                 Errors.Add(ex.Message)
                 Return False
             End Try
-            PullProps()
             Return True
         End Function
 

@@ -122,6 +122,7 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
+            Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
             Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
@@ -132,6 +133,7 @@ Namespace Exact.Repository
                 values.Add(props(KeyName).Value)
                 env.Connection.ExecUnsecure("update " & table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
+            If Not RunProcess(mode) Then Return False
             For Each p In props.Values
                 p.Original = p.Value
             Next
