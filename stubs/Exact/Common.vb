@@ -29,6 +29,9 @@ Namespace Exact.Common
         ISODateOnly
         Unformatted
         DateTime
+        Oracle_ShortDate
+        SQLServer_HHNN
+        Date_LDML_dd_MMMM_yyyy
     End Enum
 
     Partial Public Class Language

@@ -43,50 +43,25 @@ Namespace Exact.Repository
     End Class
 
     Partial Public MustInherit Class ERCBase
-        ''' <summary>The entity that an after-write rule serves.</summary>
+        ''' <summary>The entity that the rule serves.</summary>
         Protected Friend m_relationValue As String
     End Class
 
     ''' <summary>
-    ''' Rules whose processing runs after the record is written ("erc-after-write <Entity> <Class>,
-    ''' <Assembly>" lines): they validate the props before the write, and their Process runs after
-    ''' it, inside the write's transaction, with the props, the key (KeyValue) and what changed; one
-    ''' that throws undoes the write and its message is the save's error. Props beyond the table
-    ''' ("prop" lines) take these rules' defaults when a record is loaded, or the value that a
-    ''' "lookup <Entity> <Prop> <SourceProp> <SQL with @P1>" line reads for the record's source prop.
+    ''' The write and the rules' processing after it are one transaction: a rule that throws undoes
+    ''' the write, and its message is the save's error. The rules are handed the props again once
+    ''' written, with the key (KeyValue) of a new record. Props beyond the table ("prop" lines) take
+    ''' the rules' defaults when a record is loaded, or the value that a "lookup <Entity> <Prop>
+    ''' <SourceProp> <SQL with @P1>" line reads for the record's source prop.
     ''' </summary>
     Partial Public Class BusinessComponent
-        Private afterWrite As List(Of Object)
-        Private afterWriteMode As EREditMode
-        Private afterWriteKey As Object
-
-        Private ReadOnly Property AfterWriteRules As List(Of Object)
-            Get
-                If afterWrite Is Nothing Then
-                    afterWrite = New List(Of Object)
-                    For Each t In Registrations.Find("erc-after-write", Entity)
-                        Dim erc = CType(Activator.CreateInstance(t), ERCBase)
-                        erc.Attach(env)
-                        erc.m_relationValue = Entity
-                        afterWrite.Add(erc)
-                    Next
-                End If
-                Return afterWrite
-            End Get
-        End Property
-
-        Private Sub PushTo(erc As Object)
-            For Each p In Props.Values
-                If TypeOf erc Is IErcProp Then CType(erc, IErcProp).Value(p.Name) = p.Value
-                If TypeOf erc Is IErcPropDirty Then CType(erc, IErcPropDirty).Dirty(p.Name) = Not Equals(p.Value, p.Original)
-            Next
-            If TypeOf erc Is IErcProp Then CType(erc, IErcProp).Value("KeyValue") = Props(KeyName).Value
-        End Sub
+        Private writeWasNew As Boolean
+        Private writeKey As Object
 
         Private Sub DefaultRegisteredProps()
             Dim names = Registrations.Names("prop", Entity)
-            For Each erc In AfterWriteRules.OfType(Of IErcDefault)()
-                PushTo(erc)
+            If Rules.OfType(Of IErcDefault)().Any() Then PushProps()
+            For Each erc In Rules.OfType(Of IErcDefault)()
                 For Each n In names
                     Props(n).Value = erc.Default(n)
                 Next
@@ -99,6 +74,24 @@ Namespace Exact.Repository
                 Props(n).Original = Props(n).Value
             Next
         End Sub
+
+        Private Sub BeginWrite()
+            writeWasNew = isNew
+            writeKey = Props(KeyName).Value
+            env.Connection.ExecUnsecure("save tran BCWrite")
+        End Sub
+
+        Private Function EndWrite(mode As EREditMode) As Boolean
+            If Rules.Count > 0 Then PushProps()
+            If Not RunProcess(mode) Then
+                env.Connection.ExecUnsecure("rollback tran BCWrite")
+                isNew = writeWasNew
+                Props(KeyName).Value = writeKey
+                Return False
+            End If
+            env.Connection.ExecUnsecure("commit tran BCWrite")
+            Return True
+        End Function
 
         Public ReadOnly Property Name As String
             Get

@@ -89,8 +89,8 @@ Namespace Exact.Repository
                 p.Value = Nothing : p.Original = Nothing
             Next
             Dim key = columns.First(Function(c) c.Key)
-            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
-            NextHumanID()
+            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString()
+            NewRecordValues()
             If TypeOf a Is String Then Prop(CStr(a)).Value = b
             RunDefaults()
         End Sub
@@ -125,6 +125,8 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
+            BeginWrite()
+            Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
             Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
@@ -135,6 +137,7 @@ Namespace Exact.Repository
                 values.Add(props(KeyName).Value)
                 env.Connection.ExecUnsecure("update " & table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
+            If Not EndWrite(mode) Then Return False
             For Each p In props.Values
                 p.Original = p.Value
             Next
