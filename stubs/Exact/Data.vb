@@ -135,6 +135,10 @@ Namespace Exact.Data
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
             (New Regex("\bvarbinary\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "blob"),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
+            (New Regex("INFORMATION_SCHEMA\.TABLES", RegexOptions.IgnoreCase), "(select name as TABLE_NAME, 'BASE TABLE' as TABLE_TYPE from sqlite_master where type = 'table')"),
+            (New Regex("INFORMATION_SCHEMA\.ROUTINES", RegexOptions.IgnoreCase), "(select 'dbo' as ROUTINE_SCHEMA, Name as ROUTINE_NAME, 'PROCEDURE' collate nocase as ROUTINE_TYPE from HostProcedures where Name not like 'sp\_%' escape '\')"),
+            (New Regex("INFORMATION_SCHEMA\.PARAMETERS", RegexOptions.IgnoreCase), "(select 'dbo' as SPECIFIC_SCHEMA, ProcedureName as SPECIFIC_NAME, '@' || Name as PARAMETER_NAME, Position as ORDINAL_POSITION, DataType as DATA_TYPE, MaxLength as CHARACTER_MAXIMUM_LENGTH, Mode as PARAMETER_MODE from HostProcedureParameters)"),
+            (New Regex("\bOBJECT_ID\s*\(\s*([\w.]+)\s*\+\s*'\.'\s*\+\s*([\w.]+)\s*\)", RegexOptions.IgnoreCase), "object_id($1 || '.' || $2)"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
             (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
@@ -145,6 +149,8 @@ Namespace Exact.Data
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
         Public Shared Function ToSqlite(sql As String) As String
+            Dim definition = ProcedureDefinition(sql)
+            If definition IsNot Nothing Then Return definition
             For Each r In Rules
                 sql = r.Pattern.Replace(sql, r.Replacement)
             Next
@@ -339,6 +345,7 @@ Namespace Exact.Data
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
             If DescribeStatement(sql, special) Then Return special
+            If ProcedureCall(sql, parameters, options, special) Then Return special
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(sql)
                 If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner
@@ -386,7 +393,7 @@ Namespace Exact.Data
             If (options And EDLQueryOptions.ExistsCheck) <> 0 Then Return True
             If (options And EDLQueryOptions.SingleValue) <> 0 Then Return rows(0)(0)
             If (options And EDLQueryOptions.Row) <> 0 Then Return rows(0)
-            If (options And EDLQueryOptions.Record) <> 0 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
+            If (options And EDLQueryOptions.Record) <> 0 AndAlso rows.Count = 1 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
             If (options And EDLQueryOptions.FirstColumn) <> 0 Then Return rows.Select(Function(r) r(0)).ToArray()
             Dim columns = rows(0).Length
             If (options And EDLQueryOptions.Rows) = 0 AndAlso rows.Count = 1 AndAlso columns = 1 Then Return rows(0)(0)

@@ -3,6 +3,7 @@
 ' suffixes, ... Plain behaviour only.
 Imports Exact.Core
 Imports Exact.Data
+Imports System.Text.RegularExpressions
 Imports System.Web.UI
 
 Namespace Exact.Repository
@@ -221,6 +222,12 @@ End Namespace
 Namespace Exact.Web.UI.Controls
 
     Partial Public Class InputField
+        ''' <summary>A page that is opened (not posted) gives a field the query value of its name.</summary>
+        Protected Overrides Sub OnInit(e As EventArgs)
+            MyBase.OnInit(e)
+            If Page IsNot Nothing AndAlso Not Page.IsPostBack AndAlso Value Is Nothing AndAlso Page.Request.QueryString(ID) IsNot Nothing Then Value = Page.Request.QueryString(ID)
+        End Sub
+
         Public Property InputSize As Integer
         Public Property MaxLength As Integer
 
@@ -261,23 +268,41 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ComboBox
-        Private mListValues As String
-
-        ''' <summary>The items as a query of value, caption and (optionally) caption term.</summary>
+        ''' <summary>SQL whose rows (value, caption[, caption term]) become the items.</summary>
         Public Property ListValues As String
+
+        ''' <summary>Without an empty choice, a combo box that holds no value has its first item.</summary>
+        Public Property AllowEmpty As Boolean = True
+
+        Public Overrides Property Value As Object
             Get
-                Return mListValues
+                If MyBase.Value Is Nothing AndAlso Not AllowEmpty Then Return ListItems.Where(Function(i) i.ListItemStyle <> ListItemStyles.Group).Select(Function(i) i.Value).FirstOrDefault()
+                Return MyBase.Value
             End Get
-            Set(sql As String)
-                mListValues = sql
-                ListItems.Clear()
-                Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(sql, Nothing, Exact.Data.EDLQueryOptions.Rows)
-                If rows Is Nothing Then Return
-                For i = 0 To UBound(rows)
-                    ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1)), If(UBound(rows, 2) > 1 AndAlso rows(i, 2) IsNot Nothing, CInt(rows(i, 2)), 0)))
-                Next
+            Set(v As Object)
+                MyBase.Value = v
             End Set
         End Property
+
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            If String.IsNullOrEmpty(ListValues) Then Return
+            ListItems.Clear()
+            Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(ListValues, Nothing, Exact.Data.EDLQueryOptions.Rows)
+            If rows Is Nothing Then Return
+            For i = 0 To UBound(rows)
+                ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1)), If(UBound(rows, 2) > 1 AndAlso rows(i, 2) IsNot Nothing, CInt(rows(i, 2)), 0)))
+            Next
+        End Sub
+    End Class
+
+    Partial Public MustInherit Class ListControlBase
+        ''' <summary>A value and an item's value are the same text, or the same GUID in another form.</summary>
+        Private Shared Function SameValue(a As Object, b As Object) As Boolean
+            Dim g1, g2 As Guid
+            If Guid.TryParse(CStr(a), g1) AndAlso Guid.TryParse(CStr(b), g2) Then Return g1 = g2
+            Return String.Equals(CStr(a), CStr(b), StringComparison.OrdinalIgnoreCase)
+        End Function
     End Class
 
     Partial Public Class ListView
@@ -311,6 +336,166 @@ Namespace Exact.Web.UI.Controls
     Partial Public Class BCDataSource
         ''' <summary>Errors that the page adds before the save; a save with errors is refused and shows them.</summary>
         Public ReadOnly Property Errors As New List(Of String)
+    End Class
+
+End Namespace
+
+Namespace Exact.Data
+
+    ''' <summary>
+    ''' The host database's stored procedures. "create procedure name @p type, ... as body" keeps the
+    ''' procedure in HostProcedures and its parameters in HostProcedureParameters (they show in
+    ''' INFORMATION_SCHEMA.ROUTINES and PARAMETERS); "exec name @P1, ..." or "exec name @p = @P1, ..."
+    ''' runs its body: statements ending in ";", with "declare", "set @v =" and "select @v =" for
+    ''' variables, "exec (text)" for SQL built at run time, and the parameters and variables bound by
+    ''' name. The result is the last select's.
+    ''' </summary>
+    Partial Public NotInheritable Class TSql
+        Private Shared ReadOnly CreateProcedure As New Regex("^(?:\s*--[^\n]*\n)*\s*create\s+proc(?:edure)?\s+(?:\[?dbo\]?\.)?\[?(\w+)\]?(.*?)\bas\b(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Private Shared ReadOnly ParameterDeclaration As New Regex("@(\w+)\s+(\w+)(?:\s*\(\s*(\d+|max)\s*\))?(\s+out(?:put)?)?", RegexOptions.IgnoreCase)
+
+        ''' <summary>The catalog rows of a "create procedure" statement; Nothing for another statement.</summary>
+        Friend Shared Function ProcedureDefinition(sql As String) As String
+            Dim m = CreateProcedure.Match(sql)
+            If Not m.Success Then Return Nothing
+            Dim name = Quote(m.Groups(1).Value)
+            Dim result As New Text.StringBuilder
+            result.Append("delete from HostProcedureParameters where ProcedureName = " & name & "; delete from HostProcedures where Name = " & name & "; ")
+            result.Append("insert into HostProcedures (Name, Body) values (" & name & ", " & Quote(m.Groups(3).Value.Trim()) & "); ")
+            Dim position = 0
+            For Each p As Match In ParameterDeclaration.Matches(m.Groups(2).Value)
+                position += 1
+                Dim length = If(p.Groups(3).Success, If(p.Groups(3).Value.ToLowerInvariant() = "max", "-1", p.Groups(3).Value), "null")
+                result.Append("insert into HostProcedureParameters (ProcedureName, Name, Position, DataType, MaxLength, Mode) values (" & name & ", " & Quote(p.Groups(1).Value) & ", " & position & ", " & Quote(p.Groups(2).Value.ToLowerInvariant()) & ", " & length & ", " & If(p.Groups(4).Success, "'INOUT'", "'IN'") & "); ")
+            Next
+            Return result.ToString()
+        End Function
+
+        Private Shared Function Quote(text As String) As String
+            Return "'" & text.Replace("'", "''") & "'"
+        End Function
+
+        ''' <summary>Splits a text at a separator that stands outside quotes and brackets.</summary>
+        Friend Shared Function SplitOutside(text As String, separator As Char) As List(Of String)
+            Dim parts As New List(Of String)
+            Dim depth = 0, inQuote = False, start = 0
+            For i = 0 To text.Length - 1
+                Dim c = text(i)
+                If c = "'"c Then
+                    inQuote = Not inQuote
+                ElseIf Not inQuote AndAlso c = "("c Then
+                    depth += 1
+                ElseIf Not inQuote AndAlso c = ")"c Then
+                    depth -= 1
+                ElseIf Not inQuote AndAlso depth = 0 AndAlso c = separator Then
+                    parts.Add(text.Substring(start, i - start))
+                    start = i + 1
+                End If
+            Next
+            parts.Add(text.Substring(start))
+            Return parts.Select(Function(p) p.Trim()).Where(Function(p) p.Length > 0).ToList()
+        End Function
+    End Class
+
+    Partial Public Class EDLConnection
+        Private Shared ReadOnly ExecProcedure As New Regex("^\s*exec(?:ute)?\s+(?!\()(?:\[?dbo\]?\.)?\[?(\w+)\]?(.*?);?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+
+        ''' <summary>"exec name arguments": runs a procedure's body; False when the text is no such call.</summary>
+        Private Function ProcedureCall(sql As String, parameters As Dictionary(Of String, Object), options As EDLQueryOptions, ByRef result As Object) As Boolean
+            Dim m = ExecProcedure.Match(sql)
+            If Not m.Success OrElse m.Groups(1).Value.Equals("sp_executesql", StringComparison.OrdinalIgnoreCase) Then Return False
+            Dim name = m.Groups(1).Value
+            Dim body = Run("select Body from HostProcedures where Name = @P1", New Dictionary(Of String, Object) From {{"@P1", name}}, EDLQueryOptions.SingleValue, True)
+            If body Is Nothing Then Throw New InvalidOperationException("Could not find stored procedure '" & name & "'.")
+            Dim declared = CType(If(Run("select Name from HostProcedureParameters where ProcedureName = @P1 order by Position", New Dictionary(Of String, Object) From {{"@P1", name}}, EDLQueryOptions.FirstColumn, True), New Object() {}), Object())
+            Dim variables As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+            For Each p In declared
+                variables("@" & CStr(p)) = Nothing
+            Next
+            Dim arguments = TSql.SplitOutside(m.Groups(2).Value, ","c)
+            For i = 0 To arguments.Count - 1
+                Dim named = Regex.Match(arguments(i), "^@(\w+)\s*=\s*(.+)$", RegexOptions.Singleline)
+                If Not named.Success AndAlso i >= declared.Length Then Throw New InvalidOperationException("Procedure " & name & " has too many arguments specified.")
+                Dim target = If(named.Success, "@" & named.Groups(1).Value, "@" & CStr(declared(i)))
+                If Not variables.ContainsKey(target) Then Throw New InvalidOperationException(target & " is not a parameter for procedure " & name & ".")
+                Dim value = If(named.Success, named.Groups(2).Value, arguments(i)).Trim()
+                variables(target) = If(parameters.ContainsKey(value), parameters(value), Run("select " & value, parameters, EDLQueryOptions.SingleValue, True))
+            Next
+            result = RunBody(CStr(body), variables, options)
+            Return True
+        End Function
+
+        Private Function RunBody(body As String, variables As Dictionary(Of String, Object), options As EDLQueryOptions) As Object
+            body = Regex.Replace(body, "^\s*begin\b|\bend\s*;?\s*$", "", RegexOptions.IgnoreCase)
+            Dim result As Object = Nothing
+            For Each statement In TSql.SplitOutside(body, ";"c)
+                Dim m = Regex.Match(statement, "^declare\s+(@\w+)\s+[\w\s(),]+?(?:=\s*(.+))?$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If m.Success Then
+                    variables(m.Groups(1).Value) = If(m.Groups(2).Success, Run("select " & m.Groups(2).Value, variables, EDLQueryOptions.SingleValue, True), Nothing)
+                    Continue For
+                End If
+                m = Regex.Match(statement, "^(set|select)\s+(@\w+)\s*=\s*(.+)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If m.Success Then
+                    variables(m.Groups(2).Value) = Run("select " & m.Groups(3).Value, variables, EDLQueryOptions.SingleValue, True)
+                    Continue For
+                End If
+                m = Regex.Match(statement, "^exec(?:ute)?\s*\((.+)\)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+                If m.Success Then
+                    Run(CStr(Run("select " & m.Groups(1).Value, variables, EDLQueryOptions.SingleValue, True)), variables, EDLQueryOptions.None, False)
+                ElseIf statement.StartsWith("select", StringComparison.OrdinalIgnoreCase) Then
+                    result = Run(statement, variables, options, True)
+                Else
+                    Run(statement, variables, EDLQueryOptions.None, False)
+                End If
+            Next
+            Return result
+        End Function
+    End Class
+
+    ' T-SQL functions that the procedures call, made available to SQLite.
+    <Mono.Data.Sqlite.SqliteFunction(Name:="concat", Arguments:=-1, FuncType:=Mono.Data.Sqlite.FunctionType.Scalar)>
+    Partial Public Class ConcatFunction
+        Inherits Mono.Data.Sqlite.SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            Return String.Concat(args.Select(Function(a) If(a Is Nothing OrElse TypeOf a Is DBNull, "", Convert.ToString(a, Globalization.CultureInfo.InvariantCulture))))
+        End Function
+    End Class
+
+    <Mono.Data.Sqlite.SqliteFunction(Name:="quotename", Arguments:=1, FuncType:=Mono.Data.Sqlite.FunctionType.Scalar)>
+    Partial Public Class QuoteNameFunction
+        Inherits Mono.Data.Sqlite.SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If args(0) Is Nothing OrElse TypeOf args(0) Is DBNull Then Return DBNull.Value
+            Return "[" & CStr(args(0)).Replace("]", "]]") & "]"
+        End Function
+    End Class
+
+    ''' <summary>OBJECT_ID of a procedure's name: a number of its own, the same for each spelling of the name.</summary>
+    <Mono.Data.Sqlite.SqliteFunction(Name:="object_id", Arguments:=1, FuncType:=Mono.Data.Sqlite.FunctionType.Scalar)>
+    Partial Public Class ObjectIdFunction
+        Inherits Mono.Data.Sqlite.SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If args(0) Is Nothing OrElse TypeOf args(0) Is DBNull Then Return DBNull.Value
+            Dim name = Regex.Replace(CStr(args(0)).ToLowerInvariant(), "[\[\]]|^dbo\.", "")
+            Dim hash As Long = 17
+            For Each c In name
+                hash = (hash * 31 + AscW(c)) And &H3FFFFFFFL
+            Next
+            Return CInt(hash)
+        End Function
+    End Class
+
+    <Mono.Data.Sqlite.SqliteFunction(Name:="string_agg", Arguments:=2, FuncType:=Mono.Data.Sqlite.FunctionType.Aggregate)>
+    Partial Public Class StringAggFunction
+        Inherits Mono.Data.Sqlite.SqliteFunction
+        Public Overrides Sub [Step](args() As Object, stepNumber As Integer, ByRef contextData As Object)
+            If args(0) Is Nothing OrElse TypeOf args(0) Is DBNull Then Return
+            contextData = If(contextData Is Nothing, "", CStr(contextData) & CStr(args(1))) & CStr(args(0))
+        End Sub
+
+        Public Overrides Function Final(contextData As Object) As Object
+            Return If(contextData, DBNull.Value)
+        End Function
     End Class
 
 End Namespace

@@ -372,8 +372,8 @@ Namespace Exact.Web.UI.Controls
         Protected Function Selected(item As ListItem) As Boolean
             Dim v = Value
             If v Is Nothing Then Return False
-            If TypeOf v Is Array Then Return CType(v, Array).Cast(Of Object).Any(Function(x) String.Equals(CStr(x), CStr(item.Value), StringComparison.OrdinalIgnoreCase))
-            Return String.Equals(CStr(v), CStr(item.Value), StringComparison.OrdinalIgnoreCase)
+            If TypeOf v Is Array Then Return CType(v, Array).Cast(Of Object).Any(Function(x) SameValue(x, item.Value))
+            Return SameValue(v, item.Value)
         End Function
     End Class
 

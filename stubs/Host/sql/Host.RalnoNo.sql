@@ -75,7 +75,3 @@ insert into hrfree (filetype, reckey, descr60) values ('VG', 'GEN', 'General');
 update humres set usr_id = 'admin', initialen = 'A.', first_name = 'Ada', sur_name = 'Admin', mail = 'admin@example.com', telnr_werk = '0100',
   predcode = 'MR', job_title = 'ADM', costcenter = '100', kstdr_code = '10', loc = 'HQ' where res_id = 1;
 
--- The business components that stand for EbcComponents' descriptions of tables and columns.
-create table EbcComponents (CompId int not null primary key, TermId int not null default 0, Description nvarchar(100) null, ComponentTypeId int not null default 0, BaseTable nvarchar(60) null);
-create table EbcComponentRelations (CompId1 int not null, CompId2 int not null, CompRelationTypeId int not null default 0);
-create table EbcProps (CompId int not null, PropName nvarchar(60) not null, CaptionTermId int not null default 0, Caption nvarchar(100) null, CaptionSuffixTermID int not null default 0, CaptionSuffix nvarchar(100) null);

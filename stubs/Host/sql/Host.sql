@@ -17,7 +17,12 @@ insert into Taal (taalcode, oms_org, oms_native) values ('NL', 'Dutch', 'Nederla
 create table Terms (ID int not null, LanguageCode nvarchar(2) not null, Description nvarchar(255) null);
 create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null);
 
-create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) not null, DatabaseChar nvarchar(10) not null, Description nvarchar(100) null, TermID int not null default 0);
+create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) not null, DatabaseChar nvarchar(10) not null, Description nvarchar(100) null, TermID int not null default 0, SeqNr int not null default 0);
+
+-- The business components (entities) and their props, as the host describes them.
+create table EbcComponents (CompId int not null primary key, TermId int not null default 0, Description nvarchar(100) null, ComponentTypeId int not null default 0, BaseTable nvarchar(60) null, ComponentName nvarchar(128) null, GroupId int null);
+create table EbcComponentRelations (CompId1 int not null, CompId2 int not null, CompRelationTypeId int not null default 0);
+create table EbcProps (CompId int not null, PropName nvarchar(60) not null, CaptionTermId int not null default 0, Caption nvarchar(100) null, CaptionSuffixTermID int not null default 0, CaptionSuffix nvarchar(100) null, PropTypeId int null);
 
 create table HrRoleDefs (ID int not null primary key, Description nvarchar(100) null, Type int not null default 0);
 create table AbsenceMainTypes (ID int not null primary key, Description nvarchar(100) null, DescriptionTermID int not null default 0);

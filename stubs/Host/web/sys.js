@@ -12,3 +12,15 @@ function SysListSort(list, column, desc) { SysSet(list + '$sort', column); SysSe
 function SysCloseModalPopup() { window.close(); }
 function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit(); }
 function ResizeColumnLayout() { }
+function SysAlert(type, text) { alert(text.replace(/\\r\\n/g, '\n')); }
+// The few jQuery calls that the add-ons make: $('#id').insertBefore($('selector')), once the page is read.
+function $(selector) {
+  return { selector: selector, insertBefore: function (target) {
+    var move = function () {
+      var t = document.querySelector(target.selector);
+      if (t) Array.prototype.forEach.call(document.querySelectorAll(selector), function (e) { t.parentNode.insertBefore(e, t); });
+    };
+    if (document.readyState === 'loading') document.addEventListener('DOMContentLoaded', move); else move();
+    return this;
+  } };
+}

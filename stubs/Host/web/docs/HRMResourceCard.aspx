@@ -6,6 +6,7 @@
 <form id="Baco" runat="server">
   <h1>Employee <asp:Label ID="lblName" runat="server" /></h1>
   <ex:ButtonBar ID="Buttonbar1" runat="server" />
+  <div id="csPicture"></div>
   <asp:PlaceHolder ID="phCard" runat="server" />
 </form>
 </body>
