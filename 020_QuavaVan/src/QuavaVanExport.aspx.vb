@@ -1,5 +1,6 @@
 Imports QuavaVan.General
 Imports QuavaVan.General.Models
+Imports GarlaTor.General.Models
 Imports QuavaVan.General.Queries
 Imports Exact.Common
 Imports Exact.Core

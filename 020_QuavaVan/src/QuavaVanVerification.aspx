@@ -1,4 +1,4 @@
-<%@ Page Inherits="QuavaVan.QuavaVanVerification" %>
+<%@ Page Inherits="QuavaVan.QuavaVanVerification" EnableViewState="false" %>
 <!DOCTYPE html>
 <html>
 <head><title>Easy Verify - Verification</title>

@@ -13,7 +13,7 @@ Partial Public Class QuavaVanVerifications
     Private ddTestMessageFormats As Dictionary(Of String, General.Models.DDTest) = Nothing
     Private ddTestMessageTimings As Dictionary(Of String, General.Models.DDTest) = Nothing
     Private ddTestActions As Dictionary(Of String, General.Models.DDTest) = Nothing
-    Private mCategories As List(Of General.Models.Category) = Nothing
+    Private mCategories As List(Of GarlaTor.General.Models.Category) = Nothing
     Private mPages As List(Of General.Models.PageInfo) = Nothing
     Private mData As List(Of General.Models.Verification) = Nothing
 
@@ -225,7 +225,7 @@ Partial Public Class QuavaVanVerifications
                     .RowCellSpace(1, "")
                 Else
                     ' The Any check above guarantees a match here, so cat is never Nothing.
-                    Dim cat As General.Models.Category = Me.mCategories.SingleOrDefault(Function(x) x.ID = v.CategoryID)
+                    Dim cat As GarlaTor.General.Models.Category = Me.mCategories.SingleOrDefault(Function(x) x.ID = v.CategoryID)
                     .RowCell(cat.Description, "", True)
                 End If
 

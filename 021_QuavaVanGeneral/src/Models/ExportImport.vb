@@ -4,6 +4,6 @@ Namespace Models
     ''' </summary>
     Public Class ExportImport
         Public Property Verifications As New List(Of Verification)
-        Public Property Categories As New List(Of Category)
+        Public Property Categories As New List(Of GarlaTor.General.Models.Category)
     End Class
 End Namespace

@@ -15,8 +15,8 @@ Namespace Queries
         ''' Returns categories sorted by description, or Nothing rather than an empty list when the
         ''' table has no rows.
         ''' </summary>
-        Public Function GetAllCategories() As List(Of Models.Category)
-            Dim retVal As List(Of Models.Category) = Nothing
+        Public Function GetAllCategories() As List(Of GarlaTor.General.Models.Category)
+            Dim retVal As List(Of GarlaTor.General.Models.Category) = Nothing
             Dim qry As New QueryBuilder(conn)
             qry.Select = "ID, Description"
             qry.From = "GarlaTorCategories"
@@ -24,10 +24,10 @@ Namespace Queries
             Dim result As Object = conn.Query(qry)
             If result IsNot Nothing Then
 
-                retVal = New List(Of Models.Category)()
+                retVal = New List(Of GarlaTor.General.Models.Category)()
                 For i As Integer = 0 To UBound(result)
                     ' ID must hold a GUID; Guid.Parse throws FormatException otherwise.
-                    retVal.Add(New Models.Category With {
+                    retVal.Add(New GarlaTor.General.Models.Category With {
                         .ID = Guid.Parse(result(i, 0).ToString()),
                         .Description = result(i, 1)
                     })

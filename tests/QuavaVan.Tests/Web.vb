@@ -1,0 +1,53 @@
+Imports System.Text.RegularExpressions
+Imports System.Web
+
+''' <summary>The pages' forms as a browser posts them.</summary>
+Friend Module Web
+    Friend Const RequestPage As String = "{6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a02}"
+    Friend Const EmployeePage As String = "{6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a01}"
+
+    Friend Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+
+    ''' <summary>Saves a new rule with the card: an active message on saving a request, unless the pairs say otherwise.</summary>
+    Friend Sub NewRule(web As HostSession, ParamArray pairs As String())
+        Dim form = Fields("BCAction", "Save", "PageID", RequestPage, "Action", "M", "MessageTiming", "S", "MessageType", "E", "MessageFormat", "T", "Connection", "Synergy", "SortOrder", "0", "Active", "1")
+        For Each kv In Fields(pairs)
+            form(kv.Key) = kv.Value
+        Next
+        web.Get("QuavaVanVerification.aspx?BCAction=0")
+        web.Post(form)
+    End Sub
+
+    Friend Sub SaveRequest(web As HostSession, description As String, Optional id As Integer = 0)
+        web.Get(If(id = 0, "WflRequest.aspx?BCAction=0", "WflRequest.aspx?BCAction=1&ID=" & id))
+        web.Post(Fields("BCAction", "Save", "Description", description, "EmpID", "2", "Type", "1"))
+    End Sub
+
+    Friend Function Query(sql As String) As Object()
+        Return CType(New Exact.Core.Environment().Connection.QueryUnsecure(sql, Nothing, Exact.Data.EDLQueryOptions.FirstColumn), Object())
+    End Function
+
+    Friend Function Values(html As String, pattern As String) As List(Of String)
+        Return Regex.Matches(html, pattern).Cast(Of Match).Select(Function(m) HttpUtility.HtmlDecode(m.Groups(1).Value)).ToList()
+    End Function
+
+    ''' <summary>Posts the last page's hidden fields and the pairs, whose names may repeat (check boxes of a list).</summary>
+    Friend Sub PostRepeated(web As HostSession, ParamArray pairs As String())
+        Dim names = pairs.Where(Function(x, i) i Mod 2 = 0).ToList()
+        Dim body As New List(Of String)
+        For Each m As Match In Regex.Matches(web.Html, "<input type=""hidden"" name=""([^""]+)""(?: id=""[^""]*"")? value=""([^""]*)""")
+            If Not names.Contains(m.Groups(1).Value) Then body.Add(HttpUtility.UrlEncode(m.Groups(1).Value) & "=" & HttpUtility.UrlEncode(HttpUtility.HtmlDecode(m.Groups(2).Value)))
+        Next
+        For i = 0 To pairs.Length - 1 Step 2
+            body.Add(HttpUtility.UrlEncode(pairs(i)) & "=" & HttpUtility.UrlEncode(pairs(i + 1)))
+        Next
+        Dim page = CStr(GetType(HostSession).GetField("lastPage", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(web))
+        GetType(HostSession).GetMethod("Send", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(web, New Object() {"POST", page, "application/x-www-form-urlencoded", Text.Encoding.UTF8.GetBytes(String.Join("&", body))})
+    End Sub
+End Module
