@@ -37,4 +37,59 @@ Public Class QuavaVanPagesTests
         Next
         Assert.Equal({"Long trips/1", "Long trips (Copy 1)/0", "Long trips (Copy)/0"}, Query("select concat(Description, '/', Active) from QuavaVanVerifications order by Description").Cast(Of String))
     End Sub
+    <Fact>
+    Public Sub AMessageRuleBlocksTheSaveOfARequestAndAnotherShowsOnTheEmployeeCard()
+        NewRule(web, "Description", "Blocked requests", "Criteria", "@Description = 'Blocked'", "Message", "Request @Description refused")
+        SaveRequest(web, "Blocked")
+        Assert.Equal({"Easy Verify Demo Mode - Request Blocked refused"}, web.Messages())
+        SaveRequest(web, "Fine")
+        Assert.Empty(web.Messages())
+        Assert.Equal({"Fine"}, Query("select Description from Absences").Cast(Of String))
+        NewRule(web, "Description", "Ann", "PageID", EmployeePage, "MessageTiming", "D", "MessageType", "I", "Criteria", "@fullname like 'Ann%'", "Message", "Mind @fullname")
+        Assert.Contains("$('#errmsgEasyVerify1').insertBefore($('#csPicture'));", web.Get("HRMResourceCard.aspx?ID=2"))
+        Assert.Contains("Easy Verify Demo Mode - Mind Ann Example", web.Messages())
+        web.Get("HRMResourceCard.aspx?ID=3")
+        Assert.DoesNotContain("errmsgEasyVerify", web.Html)
+    End Sub
+
+    <Fact>
+    Public Sub AnN8nRulePostsTheSavedRequestToItsWebhookWithTheConnectionsHeader()
+        Dim hook = Global.N8n.WebhookServer.Start(0, "X-Key", "secret")
+        Try
+            web.Get("QuavaVanSettings.ascx")
+            web.Post(Fields("Action", "1"))
+            web.Post(Fields("Action", "2", "Disable", "1", "N8nEnabled", "1", "N8nTimeout", "10", "N8nName1", "Local", "N8nUrl1", "http://127.0.0.1:" & hook.Port & "/", "N8nHeaderName1", "X-Key", "N8nHeaderValue1", "secret"))
+            Assert.Empty(web.Messages().Where(Function(m) Not m.Contains("licen") AndAlso Not m.Contains("contact")))
+            NewRule(web, "Description", "To n8n", "Action", "N", "N8nConnection", "Local", "N8nPath", "webhook/request", "N8nBody", "{""id"": @ID, ""description"": ""@Description"", ""changed"": @_Description_Changed}")
+            SaveRequest(web, "Trip to Delft")
+            Assert.Empty(web.Messages())
+            Assert.Equal({"/webhook/request {""id"": 1, ""description"": ""Trip to Delft"", ""changed"": 1}"}, hook.Received.Select(Function(r) r.Path & " " & r.Body))
+            Assert.Equal("secret", hook.Received.Single().Headers("X-Key"))
+        Finally
+            hook.Stop()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub AProcedureRuleChangesTheSavedRequestThroughItsWorkTable()
+        web.Get("QuavaVanTable.aspx")
+        web.Post(Fields("Action", "1", "ComponentName", "Request"))
+        Assert.Contains("Created _AlreTor_Request", web.Messages())
+        Assert.Contains(">_AlreTor_Request<", web.Get("QuavaVanTables.aspx"))
+        Call New Exact.Core.Environment().Connection.ExecUnsecure("create procedure dbo.spCheckRequest @ID int, @SessionID uniqueidentifier as insert into _AlreTor_Request (ID, RequestComments, _BCAction, _Session) values (@ID, concat('Checked: ', (select Description from Absences where ID = @ID)), 1, @SessionID);")
+        Dim rule = Fields("Description", "Check requests", "PageID", RequestPage, "Action", "T", "MessageTiming", "S", "Connection", "Synergy", "SortOrder", "0", "Active", "1", "Criteria", "@RequestComments is null")
+        web.Get("QuavaVanVerification.aspx?BCAction=0")
+        web.Post(rule)
+        rule("ActionDetails") = Values(web.Html, "<option value=""(\d+)"">dbo.spCheckRequest<").Single()
+        web.Post(rule)
+        Assert.Equal({"@_SessionID"}, Values(web.Html, "id=""Param2""[^>]*value=""([^""]*)"""))
+        For Each kv In Fields("BCAction", "Save", "Param1", "@ID", "Param2", "@_SessionID", "ExecuteTables", "_AlreTor_Request")
+            rule(kv.Key) = kv.Value
+        Next
+        web.Post(rule)
+        SaveRequest(web, "Trip to Delft")
+        Assert.Empty(web.Messages())
+        Assert.Equal({"Checked: Trip to Delft"}, Query("select RequestComments from Absences").Cast(Of String))
+        Assert.Equal({1}, Query("select _Status from _AlreTor_Request").Select(Function(v) CInt(v)))
+    End Sub
 End Class

@@ -260,6 +260,8 @@ Namespace Exact.Web.UI.Controls
         Protected Overrides Sub OnInit(e As EventArgs)
             MyBase.OnInit(e)
             If Page IsNot Nothing AndAlso Page.IsPostBack Then
+                ' A field that the page makes and fills while it loads keeps its value when the form did not hold it yet.
+                If Value IsNot Nothing AndAlso Page.Request.Form(UniqueID) Is Nothing Then Return
                 LoadPosted()
             ElseIf ValidationDefault IsNot Nothing Then
                 Value = ValidationDefault
