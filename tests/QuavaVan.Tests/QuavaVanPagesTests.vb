@@ -92,4 +92,70 @@ Public Class QuavaVanPagesTests
         Assert.Equal({"Checked: Trip to Delft"}, Query("select RequestComments from Absences").Cast(Of String))
         Assert.Equal({1}, Query("select _Status from _AlreTor_Request").Select(Function(v) CInt(v)))
     End Sub
+    <Fact>
+    Public Sub TwoExportedRulesImportUnderTheChosenConnectionWithTheirCategory()
+        Dim env As New Exact.Core.Environment()
+        Dim category = GarlaTor.General.Queries.CategoriesImport.EnsureCategory(env, Guid.NewGuid(), "Travel")
+        NewRule(web, "Description", "Blocked", "CategoryID", category.ToString("B"), "Criteria", "@Description = 'Blocked'", "Message", "No")
+        NewRule(web, "Description", "Ann", "PageID", EmployeePage, "MessageTiming", "D", "Message", "Mind")
+        web.Get("QuavaVanExport.aspx")
+        PostRepeated(web, {"DoExport", "1"}.Concat(Values(web.Html, "name=""cCheck"" value=""([^""]+)""").SelectMany(Function(id) {"cCheck", id})).ToArray())
+        ' The harness's request thread goes on after Response.End, so the page follows the file.
+        Dim file = web.Html.Substring(0, web.Html.IndexOf("</ExportImport>") + "</ExportImport>".Length)
+        Assert.Equal(2, Regex.Matches(file, "<Verification>").Count)
+
+        HostSession.FreshDatabase()
+        Dim other As New HostSession()
+        Dim helper As New GarlaTor.General.ConnectionStringHelper()
+        Dim otherEnv As New Exact.Core.Environment()
+        otherEnv.Setting(Exact.Core.SettingType.Custom, "AlreTorConnection1") = "Reporting".PadRight(30) & helper.EncryptConnectionString("Server=127.0.0.1,1;Database=host;", "Reporting")
+        other.Get("Import.aspx")
+        other.Post(New Dictionary(Of String, String), "FileAttachment", Text.Encoding.UTF8.GetBytes(file))
+        Dim checks = Values(other.Html, "name=""cCheck"" value=""([^""]+)""")
+        Assert.Equal(2, checks.Count)
+        PostRepeated(other, checks.SelectMany(Function(id) {"cCheck", id}).Concat(Values(other.Html, "<select name=""(UseConn\w+)""").SelectMany(Function(n) {n, "Reporting"})).ToArray())
+        Assert.Equal({"Ann/Reporting", "Blocked/Reporting"}, Query("select concat(Description, '/', Connection) from QuavaVanVerifications order by Description").Cast(Of String))
+        Assert.Equal({"Travel"}, Query("select c.Description from GarlaTorCategories c inner join QuavaVanVerifications v on v.CategoryID = c.ID").Cast(Of String))
+    End Sub
+
+    <Fact>
+    Public Sub TheOrbisServerIsKeptEncryptedTestedAndAnOrbisRuleQueuesItsTaskOnSave()
+        Dim store = IO.Path.Combine(HostSession.WebRoot, "App_Data", "orbis", "test-" & Guid.NewGuid().ToString("N") & ".xml")
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(store))
+        IO.File.WriteAllText(store, "<TaskServer><User Name=""bpa"" Password=""pw"" /><Folder Name=""Requests""><Task ID=""7"" Name=""Archive request"" Disabled=""false""><Variable Name=""Request"" Value="""" Flags=""1"" /><Variable Name=""Result"" Value="""" Flags=""2"" /></Task></Folder></TaskServer>")
+        Dim server = IO.Path.GetFileNameWithoutExtension(store)
+        Try
+            web.Get("QuavaVanSettings.ascx")
+            Assert.Contains("CREATE ASSEMBLY QuavaVanRegExFunctions", web.Html)
+            web.Post(Fields("Action", "1"))
+            web.Post(Fields("Action", "2", "Disable", "1", "OrbisEnabled", "1", "OrbisServer", server, "OrbisUser", "bpa", "OrbisPass", "wrong"))
+            Assert.Contains("Login failed for user bpa", String.Join(" ", web.Messages()))
+            web.Post(Fields("Action", "2", "Disable", "1", "OrbisEnabled", "1", "OrbisServer", server, "OrbisUser", "bpa", "OrbisPass", "pw"))
+            Dim stored = CStr(New Exact.Core.Environment().Setting(Exact.Core.SettingType.Solution, "QuavaVanOrbisServer"))
+            Assert.NotEqual(server, stored)
+            Assert.Equal(server, QuavaVan.General.OrbisHelper.DecryptOrbisValue(stored))
+
+            Dim rule = Fields("Description", "Archive", "PageID", RequestPage, "Action", "O", "MessageTiming", "S", "Connection", "Synergy", "SortOrder", "0", "Active", "1", "ActionDetails", "7")
+            web.Get("QuavaVanVerification.aspx?BCAction=0")
+            web.Post(rule)
+            Assert.Contains(">Archive request<", web.Html)
+            Assert.Equal({"Param1"}, Values(web.Html, "<input type=""text"" id=""(Param\d)"""))
+            rule("BCAction") = "Save"
+            rule("Param1") = "@Description"
+            web.Post(rule)
+            SaveRequest(web, "Trip to Delft")
+            Assert.Contains("<Run Task=""7"" Type=""Queue""", IO.File.ReadAllText(store))
+            Assert.Contains("<Variable Name=""Request"" Value=""Trip to Delft"" />", IO.File.ReadAllText(store))
+        Finally
+            IO.File.Delete(store)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ThePropertyPickerListsTheComponentsPropsAndTheCategoryPagesOpenGarlaTors()
+        Dim picker = web.Get("QuavaVanInsertProp.aspx?PageID=" & RequestPage & "&Action=T")
+        Assert.Equal({"Description", "FreeTextField_03", "RequestComments", "_RequestComments_Changed = 1", "_Description_Changed = 1", "Prev_Description", "Prev_RequestComments", "_CurrentUser", "_SessionID"}.OrderBy(Function(x) x), Values(picker, "data-key=""([^""]+)""").OrderBy(Function(x) x))
+        Assert.Contains("<title>Easy - Categories", web.Get("QuavaVanCategories.aspx"))
+        Assert.Contains("Easy - Category", web.Get("QuavaVanCategory.aspx"))
+    End Sub
 End Class
