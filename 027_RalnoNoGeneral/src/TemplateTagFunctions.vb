@@ -71,7 +71,7 @@ Public Module TemplateTagFunctions
             .AppendWhereParameter("DefID", 1)
             ' A null BinaryType becomes '', which is not in the set, so such rows are
             ' excluded.
-            .AppendWhere("IsNull(BinaryType, '')", Operators.In, {"F", "M", "E"})
+            .AppendWhere("IsNull(BinaryType, '')", Operators.NotIn_, {"F", "M", "E"})
             ' A null IntegerType counts as a value column.
             .AppendWhere("IsNull(IntegerType, 'V')", "V") 'Only Values.
             .OrderBy = "Alias"

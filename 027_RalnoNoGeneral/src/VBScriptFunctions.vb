@@ -50,7 +50,7 @@ Public Module VBScriptFunctions
                 .AppendWhereParameter("DefID", EDLDataType.String)
                 ' Only columns whose BinaryType is F, M, E or null, and whose IntegerType is V or
                 ' null, are included.
-                .AppendWhere("IsNull(BinaryType, '')", Operators.In_, New String() {"F", "M", "E"})
+                .AppendWhere("IsNull(BinaryType, '')", Operators.NotIn_, New String() {"F", "M", "E"})
                 .AppendWhere("IsNull(IntegerType, 'V')", "V")
                 .OrderBy = "Alias"
             End With

@@ -351,7 +351,7 @@ Namespace Exact.Data
                     Return cmd.ExecuteNonQuery()
                 End If
                 Using reader = cmd.ExecuteReader()
-                    Return Shape(reader, options)
+                    Return Shape(reader, options, cmd.CommandText)
                 End Using
             End Using
         End Function
@@ -361,10 +361,10 @@ Namespace Exact.Data
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
         ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing and a GUID its text.
         ''' </summary>
-        Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions) As Object
+        Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions, Optional sql As String = Nothing) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
                 Dim ds As New DataSet
-                ds.Tables.Add(LoadTable(reader))
+                ds.Tables.Add(LoadTable(reader, sql))
                 Return ds
             End If
             Dim rows As New List(Of Object())

@@ -242,10 +242,14 @@ Namespace Exact.Data
         End Property
 
         ''' <summary>A condition on the next positional parameter (@P1, @P2, ... in the order appended).</summary>
-        Public Sub AppendWhereParameter(column As String, Optional dataType As EDLDataType = EDLDataType.String)
-            keyLookup = True
+        Public Sub AppendWhereParameter(column As String, dataType As EDLDataType)
             parameterCount += 1
             wheres.Add(column & " = @P" & parameterCount)
+        End Sub
+
+        Public Sub AppendWhereParameter(column As String)
+            AppendWhereParameter(column, EDLDataType.String)
+            keyLookup = True
         End Sub
 
         Public Sub AppendWhere(column As String, op As Operators)
@@ -430,11 +434,15 @@ Namespace Exact.Data
     End Class
 
     Partial Public Class EDLConnection
-        ''' <summary>A result as a table whose integer columns are Int32 (as the server's int), bigint ones Int64.</summary>
-        Private Shared Function LoadTable(reader As IDataReader) As DataTable
+        ''' <summary>
+        ''' A result as a table whose integer columns are Int32 (as the server's int), bigint ones
+        ''' Int64; without rows, a column that is an integer literal ("1 as [name]") is an int too.
+        ''' </summary>
+        Private Shared Function LoadTable(reader As IDataReader, sql As String) As DataTable
             Dim table As New DataTable("Table")
             For i = 0 To reader.FieldCount - 1
                 Dim type = reader.GetFieldType(i)
+                If String.IsNullOrEmpty(reader.GetDataTypeName(i)) AndAlso sql IsNot Nothing AndAlso Regex.IsMatch(sql, "[\s,]-?\d+\s+as\s+\[?" & Regex.Escape(reader.GetName(i)) & "\]?(\s|$)", RegexOptions.IgnoreCase) Then type = GetType(Long)
                 If type Is GetType(Long) AndAlso Not reader.GetDataTypeName(i).ToLowerInvariant().Contains("bigint") Then type = GetType(Integer)
                 If type Is GetType(Object) Then type = GetType(String)
                 table.Columns.Add(reader.GetName(i), type)
