@@ -58,6 +58,7 @@ Namespace Exact.Repository
     Partial Public Class BusinessComponent
         Private writeWasNew As Boolean
         Private writeKey As Object
+        Private writeTransaction As EDLTransaction
 
         Private Sub DefaultRegisteredProps()
             Dim names = Registrations.Names("prop", Entity)
@@ -79,18 +80,26 @@ Namespace Exact.Repository
         Private Sub BeginWrite()
             writeWasNew = isNew
             writeKey = Props(KeyName).Value
-            env.Connection.ExecUnsecure("save tran BCWrite")
+            If Rules.OfType(Of IErcProcess)().Any() Then writeTransaction = env.Connection.CreateTransaction(System.Data.IsolationLevel.ReadCommitted)
+        End Sub
+
+        Private Sub CancelWrite()
+            If writeTransaction Is Nothing Then Return
+            writeTransaction.Rollback()
+            writeTransaction = Nothing
+            isNew = writeWasNew
+            Props(KeyName).Value = writeKey
         End Sub
 
         Private Function EndWrite(mode As EREditMode) As Boolean
-            If Rules.Count > 0 Then PushProps()
+            If writeTransaction Is Nothing Then Return RunProcess(mode)
+            PushProps()
             If Not RunProcess(mode) Then
-                env.Connection.ExecUnsecure("rollback tran BCWrite")
-                isNew = writeWasNew
-                Props(KeyName).Value = writeKey
+                CancelWrite()
                 Return False
             End If
-            env.Connection.ExecUnsecure("commit tran BCWrite")
+            writeTransaction.Commit()
+            writeTransaction = Nothing
             Return True
         End Function
 

@@ -125,8 +125,9 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
-            BeginWrite()
             Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
+            BeginWrite()
+            Try
             Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
@@ -137,6 +138,10 @@ Namespace Exact.Repository
                 values.Add(props(KeyName).Value)
                 env.Connection.ExecUnsecure("update " & table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
+            Catch
+                CancelWrite()
+                Throw
+            End Try
             If Not EndWrite(mode) Then Return False
             For Each p In props.Values
                 p.Original = p.Value
