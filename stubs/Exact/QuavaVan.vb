@@ -1,6 +1,8 @@
 ' Stand-in for the parts of the host ERP's SDK that QuavaVan (020-023) calls: entity props as the
-' SDK's code names them (ERProperty), rules that run after the write, tools, list items with
-' suffixes, ... Plain behaviour only.
+' SDK's code names them (ERProperty), a save and its rules' processing as one transaction, props
+' read from other tables, stored procedures of the host database, tools, and the page and control
+' members of QuavaVan's pages (list items with suffixes, combo boxes from SQL, check-box columns,
+' images). Plain behaviour only.
 Imports Exact.Core
 Imports Exact.Data
 Imports System.Text.RegularExpressions
@@ -52,8 +54,8 @@ Namespace Exact.Repository
     ''' The write and the rules' processing after it are one transaction: a rule that throws undoes
     ''' the write, and its message is the save's error. The rules are handed the props again once
     ''' written, with the key (KeyValue) of a new record. Props beyond the table ("prop" lines) take
-    ''' the rules' defaults when a record is loaded, or the value that a "lookup <Entity> <Prop>
-    ''' <SourceProp> <SQL with @P1>" line reads for the record's source prop.
+    ''' the rules' defaults when a record is loaded, or the value that a line "lookup Entity Prop
+    ''' SourceProp SQL" reads with the record's source prop as @P1.
     ''' </summary>
     Partial Public Class BusinessComponent
         Private writeWasNew As Boolean
@@ -65,7 +67,8 @@ Namespace Exact.Repository
             If Rules.OfType(Of IErcDefault)().Any() Then PushProps()
             For Each erc In Rules.OfType(Of IErcDefault)()
                 For Each n In names
-                    Props(n).Value = erc.Default(n)
+                    Dim d = erc.Default(n)
+                    If d IsNot Nothing Then Props(n).Value = d
                 Next
             Next
             For Each lookup In Registrations.Names("lookup", Entity)
