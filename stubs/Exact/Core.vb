@@ -11,6 +11,12 @@ Namespace Exact.Core
         Custom
         Company
         User
+        System
+        Universal
+        General
+        GeneralSetting
+        Synergy
+        _Local
     End Enum
 
     Partial Public Class LicenseInfo

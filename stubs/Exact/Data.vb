@@ -19,6 +19,13 @@ Namespace Exact.Data
         Rows = 64
         FirstColumn = 2048
         DataSet = 8192
+        SingleRow = 32
+        SingleColumn = 2048
+        PreferNoLocking = 128
+        LoadFromExecutables = 32 Or 256
+        ForceMasterOnly = 32 Or 512
+        Generic = 32 Or 1024
+        EmptyIsNull = 4096
     End Enum
 
     Public Enum JoinType
@@ -27,6 +34,7 @@ Namespace Exact.Data
         InnerJoin
         Left
         LeftOuterJoin
+        LeftJoin
     End Enum
 
     Public Enum Operators
@@ -37,6 +45,11 @@ Namespace Exact.Data
         StartsWith = 4
         Greater = 5
         Less = 6
+        Equals = 0
+        NotLike = 7
+        InList = 8
+        GreaterThanOrEqual = 9
+        SmallerThanOrEqual = 10
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -75,7 +88,7 @@ Namespace Exact.Data
                 If File.Exists(temp) Then File.Delete(temp)
                 Using cn As New SqliteConnection(ConnectionString(temp))
                     cn.Open()
-                    Dim files = Directory.GetFiles(Path.Combine(WebRoot, "App_Data", "sql"), "*.sql").OrderBy(Function(f) If(Path.GetFileName(f).StartsWith("Host"), "0", "1") & Path.GetFileName(f))
+                    Dim files = Directory.GetFiles(Path.Combine(WebRoot, "App_Data", "sql"), "*.sql").OrderBy(Function(f) If(Path.GetFileName(f) = "Host.sql", "0", If(Path.GetFileName(f).StartsWith("Host"), "1", "2")) & Path.GetFileName(f))
                     For Each f In files
                         For Each statement In Regex.Split(File.ReadAllText(f), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
                             If statement.Trim().Length = 0 Then Continue For
@@ -112,6 +125,7 @@ Namespace Exact.Data
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
         Public Shared Function ToSqlite(sql As String) As String
+            sql = MoreForms(sql)
             For Each r In Rules
                 sql = r.Pattern.Replace(sql, r.Replacement)
             Next
@@ -341,6 +355,9 @@ Namespace Exact.Data
             Do While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 reader.GetValues(values)
+                For i = 0 To values.Length - 1
+                    If TypeOf values(i) Is DBNull Then values(i) = Nothing
+                Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
             Loop
@@ -448,7 +465,7 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendFrom(join As JoinType, table As String, onClause As String)
-            Dim word = If(join = JoinType.Left OrElse join = JoinType.LeftOuterJoin, "left join", "inner join")
+            Dim word = If(join = JoinType.Left OrElse join = JoinType.LeftOuterJoin OrElse join = JoinType.LeftJoin, "left join", "inner join")
             froms.Add(word & " " & table & " on " & onClause)
         End Sub
 
@@ -465,6 +482,9 @@ Namespace Exact.Data
                 Case Operators.NotEqual : Return column & " <> " & p
                 Case Operators.Greater : Return column & " > " & p
                 Case Operators.Less : Return column & " < " & p
+                Case Operators.NotLike : Return column & " not like " & p
+                Case Operators.GreaterThanOrEqual : Return column & " >= " & p
+                Case Operators.SmallerThanOrEqual : Return column & " <= " & p
                 Case Else : Return column & " = " & p
             End Select
         End Function
@@ -473,7 +493,16 @@ Namespace Exact.Data
             wheres.Add(column & " = " & AddValue(value))
         End Sub
 
+        ''' <summary>A value Nothing compares with NULL (is null, is not null); InList takes an array.</summary>
         Public Sub AppendWhere(column As String, op As Operators, value As Object)
+            If value Is Nothing Then
+                wheres.Add(column & If(op = Operators.NotLike OrElse op = Operators.NotEqual, " is not null", " is null"))
+                Return
+            End If
+            If op = Operators.InList Then
+                wheres.Add(column & " in (" & String.Join(", ", CType(value, IEnumerable).Cast(Of Object).Select(Function(v) AddValue(v))) & ")")
+                Return
+            End If
             If op = Operators.Like OrElse op = Operators.IsInList_Like Then
                 Dim s = CStr(value)
                 If Not s.Contains("%") Then s = "%" & s & "%"

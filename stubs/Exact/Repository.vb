@@ -10,10 +10,13 @@ Namespace Exact.Repository
         Updating
         ForUpdate
         Optimistic
+        Edit
+        RowForUpdate
     End Enum
 
     Public Enum EREditOptions
         None
+        Normal
     End Enum
 
     Partial Public Class Prop
@@ -36,11 +39,12 @@ Namespace Exact.Repository
         Public Sub New(env As Environment, entity As String)
             Me.env = env
             Me.Entity = entity
-            columns = env.Connection.TableColumns(entity)
+            columns = env.Connection.TableColumns(Table)
             If columns.Count = 0 Then Throw New ArgumentException("Unknown entity: " & entity)
             For Each c In columns
                 props(c.Name) = New Prop With {.Name = c.Name}
             Next
+            AddRegisteredProps()
         End Sub
 
         Public ReadOnly Property Entity As String
@@ -86,7 +90,7 @@ Namespace Exact.Repository
         End Sub
 
         Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
-            Dim row = env.Connection.QueryUnsecure("select * from " & Entity & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
+            Dim row = env.Connection.QueryUnsecure("select * from " & Table & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
             If row Is Nothing Then Return False
             isNew = False
             For i = 0 To columns.Count - 1
@@ -94,6 +98,7 @@ Namespace Exact.Repository
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
+            LoadRegisteredProps()
             Return True
         End Function
 
@@ -114,16 +119,17 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
-            Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
+            Dim written = columns.Where(Function(c) Not (isNew AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
-                env.Connection.ExecUnsecure("insert into " & Entity & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
+                env.Connection.ExecUnsecure("insert into " & Table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
                 If props(KeyName).Value Is Nothing Then props(KeyName).Value = env.Connection.QueryUnsecure("select last_insert_rowid()", Nothing, EDLQueryOptions.SingleValue)
                 isNew = False
             Else
                 values.Add(props(KeyName).Value)
-                env.Connection.ExecUnsecure("update " & Entity & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
+                env.Connection.ExecUnsecure("update " & Table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
+            SaveRegisteredProps()
             For Each p In props.Values
                 p.Original = p.Value
             Next
@@ -132,7 +138,7 @@ Namespace Exact.Repository
 
         Public Function Delete() As Boolean
             RunDelete()
-            env.Connection.ExecUnsecure("delete from " & Entity & " where " & KeyName & " = @P1", props(KeyName).Value)
+            env.Connection.ExecUnsecure("delete from " & Table & " where " & KeyName & " = @P1", props(KeyName).Value)
             Return True
         End Function
     End Class

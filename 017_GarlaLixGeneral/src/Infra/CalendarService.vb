@@ -181,7 +181,7 @@ Public Class CalendarService
           }
         If Not dec_events.ContainsKey(r.EmployeeID) Then dec_events.Add(r.EmployeeID, New List(Of Models.Calendar.Event.EventDecline))
         dec_events(r.EmployeeID).Add(e)
-      ElseIf r.QueAction = Settings.QueActions.Create Then 'create
+      ElseIf r.QueAction = Settings.QueActions.[New] Then 'create
         Dim e As New Models.Calendar.Event.EventCreate With
           {
             .RequestID = r.RequestID

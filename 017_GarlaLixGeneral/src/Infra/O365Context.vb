@@ -30,6 +30,7 @@ Public Class O365Context
     Private ReadOnly _persistToken As Boolean
 
     Private _token As AuthToken
+    Private ReadOnly _loginUrl As String
     Private ReadOnly _tokenLock As Object = New Object()
 
     ''' <summary>
@@ -42,6 +43,9 @@ Public Class O365Context
         _isEmail = isEmail
         _token = token
         _persistToken = persistToken
+        ' The host settings GarlaLixGraphUrl and GarlaLixLoginUrl point the calls elsewhere.
+        If info IsNot Nothing Then info.GraphUrl = env.Setting(SettingType.System, "GarlaLixGraphUrl", info.GraphUrl)
+        _loginUrl = env.Setting(SettingType.System, "GarlaLixLoginUrl", "https://login.microsoftonline.com")
     End Sub
 
     ''' <summary>
@@ -138,7 +142,7 @@ Public Class O365Context
         }
         formContent = New FormUrlEncodedContent(values)
         Using client As New HttpClient()
-            Dim response = Await client.PostAsync($"https://login.microsoftonline.com/{_info.TenantId}/oauth2/v2.0/token", formContent)
+            Dim response = Await client.PostAsync($"{_loginUrl}/{_info.TenantId}/oauth2/v2.0/token", formContent)
 
             Dim responseString = Await response.Content.ReadAsStringAsync()
             ' Only a success status is read as an AuthToken. Any other body is read as an

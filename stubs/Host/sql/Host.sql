@@ -22,7 +22,7 @@ create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) no
 create table HrRoleDefs (ID int not null primary key, Description nvarchar(100) null, Type int not null default 0);
 create table AbsenceMainTypes (ID int not null primary key, Description nvarchar(100) null, DescriptionTermID int not null default 0);
 create table AbsenceTypes (ID int not null primary key, MainType int not null, Description nvarchar(100) null, DescriptionTermID int not null default 0, Active bit not null default 1);
-create table Absences (ID int identity(1,1) primary key, Type int null, EmpID int null, Description nvarchar(255) null, FreeTextField_03 nvarchar(255) null, RequestComments nvarchar(max) null, SysCreated datetime null, SysModified datetime null);
+create table Absences (ID uniqueidentifier not null primary key, Type int null, EmpID int null, Description nvarchar(255) null, FreeTextField_03 nvarchar(255) null, RequestComments nvarchar(max) null, SysCreated datetime null, SysModified datetime null);
 create table BacoDiscussionFixedGroups (ID int not null primary key, Description nvarchar(100) null);
 create table BacoDiscussionFixedTypes (TypeID int not null primary key, GroupID int not null, Description nvarchar(100) null, Active bit not null default 1);
 

@@ -13,5 +13,6 @@ Public Enum Modules
     EasyGlobeXtender
     EasyO365_Calendar = 99998
     EasyO365_Email = 99999
+    EasyO365CSSolution = EasyO365
 End Enum
 End Namespace

@@ -5,10 +5,15 @@ Namespace Models.Settings
         Public Property ClientSecret As String
         Public Property TenantId As String
         Public Property ApiVersion As Integer = 1
+        ''' <summary>
+        ''' Graph's address; the host setting GarlaLixGraphUrl points it elsewhere (see O365Context).
+        ''' </summary>
+        <Xml.Serialization.XmlIgnore>
+        Public Property GraphUrl As String = "https://graph.microsoft.com"
 
         Public ReadOnly Property ApiUrl As String
             Get
-                Dim value As String = "https://graph.microsoft.com/v{0}.0"
+                Dim value As String = GraphUrl & "/v{0}.0"
 
                 Return String.Format(value, ApiVersion)
             End Get

@@ -1,0 +1,104 @@
+-- Stand-in for the host ERP's tables and columns that GarlaLix reads and writes: requests with
+-- their workflow tasks and files, request types and fields, employees' mail and free fields,
+-- accounts and contacts, documents with their mail data and pictures, and a few seed rows.
+alter table Absences add HID int null;
+alter table Absences add Status int not null default 0;
+alter table Absences add StartDate datetime null;
+alter table Absences add EndDate datetime null;
+alter table Absences add Priority int not null default 3;
+alter table Absences add Private bit not null default 0;
+alter table Absences add Hours float null;
+alter table Absences add EntryGuid uniqueidentifier null;
+alter table Absences add CustomerID uniqueidentifier null;
+alter table Absences add CustomerContactID uniqueidentifier null;
+alter table Absences add DocumentID uniqueidentifier null;
+alter table Absences add Creator int null;
+alter table Absences add Modifier int null;
+alter table Absences add FreeTextField_01 nvarchar(255) null;
+alter table Absences add FreeTextField_02 nvarchar(255) null;
+alter table Absences add FreeTextField_04 nvarchar(255) null;
+alter table Absences add FreeTextField_05 nvarchar(255) null;
+create table RequestTasks (ID int identity(1,1) primary key, RequestID uniqueidentifier not null, EmpID int not null, WorkflowRead bit not null default 0);
+-- The host numbers its requests and gives each new one a workflow task for its employee.
+create trigger AbsencesNew after insert on Absences begin
+    update Absences set HID = (select coalesce(max(HID), 0) + 1 from Absences) where ID = new.ID and HID is null;
+    insert into RequestTasks (RequestID, EmpID, WorkflowRead) select new.ID, new.EmpID, 0 where new.EmpID is not null;
+end;
+create table Attachments (ID uniqueidentifier not null primary key, Entity uniqueidentifier not null, EntityType int not null, AttachmentFileName nvarchar(255) null, Attachment image null);
+
+alter table AbsenceTypes add UseInCalendar bit not null default 1;
+alter table AbsenceTypes add PlanAbsence bit not null default 0;
+alter table AbsenceTypes add BalanceUse int not null default 1;
+create table RequestFields (ID int not null primary key, Property nvarchar(60) not null, Description nvarchar(100) null);
+create table RequestFieldOptions (RequestType int not null, FieldID int not null, Edit_Open bit not null default 1, Edit_Approved bit not null default 1, Edit_Realized bit not null default 0, Edit_Processed bit not null default 0, EditOption_1 int null, Mandatory_Open bit not null default 0, Mandatory_Approved bit not null default 0, Selection nvarchar(max) null, RefType int null, SelectionOption_1 int null, IsLeadingAccount bit not null default 0, Position int not null default 0, Front bit not null default 0);
+alter table RequestFieldLabels add RequestType int null;
+alter table RequestFieldLabels add FieldID int null;
+
+alter table humres add mail nvarchar(255) null;
+alter table humres add emp_type char(1) not null default 'E';
+alter table humres add freefield16 bit not null default 0;
+alter table humres add freefield17 bit not null default 0;
+alter table humres add freefield18 bit not null default 0;
+alter table humres add freefield19 bit not null default 0;
+alter table humres add freefield20 bit not null default 0;
+create table HRFreeFields (CompanyNr nvarchar(3) not null, YesNoField1 nvarchar(60) null, YesNoField2 nvarchar(60) null, YesNoField3 nvarchar(60) null, YesNoField4 nvarchar(60) null, YesNoField5 nvarchar(60) null);
+
+create table cicmpy (cmp_wwn uniqueidentifier not null primary key, cmp_name nvarchar(100) null);
+create table cicntp (cnt_id uniqueidentifier not null primary key, cmp_wwn uniqueidentifier not null, FullName nvarchar(100) null, cnt_email nvarchar(255) null, active_y bit not null default 1, sysmodified datetime null);
+
+create table BacoDiscussions (ID uniqueidentifier not null primary key, HID int null, Type int not null, ParentID uniqueidentifier null, Subject nvarchar(255) null, Body nvarchar(max) null, Person int null, CreatedBy int null, CreatedByFullname nvarchar(100) null, ModifiedBy int null, ModifiedByFullName nvarchar(100) null, Associate uniqueidentifier null, cnt_id uniqueidentifier null, IsEmail bit not null default 0, CreatedDate datetime null default current_timestamp, SysCreated datetime null, SysModified datetime null);
+create trigger BacoDiscussionsNew after insert on BacoDiscussions when new.HID is null begin
+    update BacoDiscussions set HID = (select coalesce(max(HID), 0) + 1 from BacoDiscussions) where ID = new.ID;
+end;
+create table MailMessages (DocumentID uniqueidentifier not null primary key, MailConversationID nvarchar(max) null, MailConversationIndex nvarchar(max) null, MailSubject nvarchar(255) null, MailFrom nvarchar(255) null, MailOnBehalf nvarchar(255) null, MailTo nvarchar(max) null, MailCC nvarchar(max) null, MailSentOn datetime null);
+create table DocumentPictures (ID nvarchar(40) not null primary key, DocumentID uniqueidentifier null, FileName nvarchar(255) null, Picture image null);
+alter table BacoDiscussionFixedTypes add AllowScripting bit not null default 0;
+alter table BacoDiscussionFixedTypes add Ac_Selection nvarchar(max) null;
+alter table BacoDiscussionFixedTypes add Ac_Use int not null default 1;
+alter table BacoDiscussionFixedTypes add As_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add As_Default nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Fi_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add It_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add It_Default nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Opportunity_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Opportunity_Default nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Sms_Contract_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Sms_Contract_Default nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Sms_Config_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Sms_Config_Default nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Pr_Use int not null default 0;
+alter table BacoDiscussionFixedTypes add Pr_Default nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Re_Use int not null default 1;
+alter table BacoDiscussionFixedTypes add Re_Type nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Re_Status nvarchar(60) null;
+alter table BacoDiscussionFixedTypes add Re_Selection nvarchar(max) null;
+alter table BacoDiscussionFixedTypes add AllowReplies bit not null default 1;
+alter table BacoDiscussionFixedTypes add VersionType char(1) not null default 'N';
+
+-- Seed: mail addresses, request types (an agenda main type with a meeting and a visit type, and
+-- a mail type), request fields, a document type for mail and one account with a contact.
+update humres set mail = 'admin@example.com' where res_id = 1;
+update humres set mail = 'ann@example.com' where res_id = 2;
+insert into HRFreeFields (CompanyNr, YesNoField1, YesNoField2, YesNoField3, YesNoField4, YesNoField5) values ('100', 'Calendar sync', 'E-mail sync', 'Yes/no 3', 'Yes/no 4', 'Yes/no 5');
+insert into AbsenceMainTypes (ID, Description) values (10, 'Agenda');
+insert into AbsenceMainTypes (ID, Description) values (20, 'Mail');
+insert into AbsenceTypes (ID, MainType, Description) values (101, 10, 'Meeting');
+insert into AbsenceTypes (ID, MainType, Description) values (102, 10, 'Visit');
+insert into AbsenceTypes (ID, MainType, Description) values (201, 20, 'Mail handling');
+insert into RequestFields (ID, Property, Description) values (6, 'StartDate', 'Start date');
+insert into RequestFields (ID, Property, Description) values (8, 'EndDate', 'End date');
+insert into RequestFields (ID, Property, Description) values (30, 'CustomerID', 'Account');
+insert into RequestFields (ID, Property, Description) values (31, 'CustomerContactID', 'Contact');
+insert into RequestFields (ID, Property, Description) values (42, 'FreeTextField_01', 'Free text 1');
+insert into RequestFields (ID, Property, Description) values (43, 'FreeTextField_02', 'Free text 2');
+insert into RequestFields (ID, Property, Description) values (44, 'FreeTextField_03', 'Free text 3');
+insert into RequestFields (ID, Property, Description) values (45, 'FreeTextField_04', 'Free text 4');
+insert into RequestFields (ID, Property, Description) values (46, 'FreeTextField_05', 'Free text 5');
+insert into RequestFieldOptions (RequestType, FieldID) values (101, 6);
+insert into RequestFieldOptions (RequestType, FieldID) values (101, 8);
+insert into RequestFieldOptions (RequestType, FieldID) values (102, 6);
+insert into RequestFieldOptions (RequestType, FieldID) values (102, 8);
+insert into BacoDiscussionFixedGroups (ID, Description) values (1, 'Correspondence');
+insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (11, 1, 'E-mail');
+insert into cicmpy (cmp_wwn, cmp_name) values ('6f1c2d3e-0000-4000-8000-000000000001', 'Customer Ltd');
+insert into cicntp (cnt_id, cmp_wwn, FullName, cnt_email) values ('6f1c2d3e-0000-4000-8000-000000000002', '6f1c2d3e-0000-4000-8000-000000000001', 'Carl Customer', 'carl@customer.example');
