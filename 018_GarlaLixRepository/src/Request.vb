@@ -68,7 +68,7 @@ Public Class Request
 
     '#############################################################################################################
     Private Sub SwitchType()
-        If Not (Me("Ignore") IsNot Nothing AndAlso Me("Ignore")) Then
+        If Not (Me("GarlaLixIgnore") IsNot Nothing AndAlso Me("GarlaLixIgnore")) Then
             ' -1 is the default when the setting is absent and means no default type is
             ' configured.
             Dim defType = env.Setting(SettingType.General, "GarlaLixCalendarDefType", -1)
@@ -150,7 +150,7 @@ Public Class Request
         ' exits early.
         UserEmail = ""
         ' Requests flagged Ignore are never queued.
-        If Me("Ignore") IsNot Nothing AndAlso Me("Ignore") Then Exit Sub
+        If Me("GarlaLixIgnore") IsNot Nothing AndAlso Me("GarlaLixIgnore") Then Exit Sub
         ' Without an employee, or with employee 0, there is no calendar to sync.
         If Me("EmployeeID") Is Nothing OrElse Me("EmployeeID") = 0 Then Exit Sub
         If Settings.CheckLicense_InDemoMode(env) Then Exit Sub
@@ -198,17 +198,17 @@ Public Class Request
                                                            5804, "-E-mail"))
                 StoreAttendees()
             End If
-            StoreRequestInQueue(General.Settings.QueActions.Add)
+            StoreRequestInQueue(General.Settings.QueActions.[New])
         ElseIf IsDirty("Status") AndAlso Me("Status") = 2 Then
             ' A status change to 2 queues something only when the request is already linked.
             If Me("GarlaLixExchangeID") IsNot Nothing Then
                 Dim RequestQuery = New RequestQuery(env, conn)
                 If RequestQuery.GetRejectMode(Me("ID")) = RequestQuery.RejectModes.Reject Then
                     ' Reject
-                    StoreRequestInQueue(General.Settings.QueActions.Reject)
+                    StoreRequestInQueue(General.Settings.QueActions.Decline)
                 Else
                     ' Decline
-                    StoreRequestInQueue(General.Settings.QueActions.Decline)
+                    StoreRequestInQueue(General.Settings.QueActions.Delete)
                 End If
             End If
         ElseIf IsDirty("EmployeeID") Then
@@ -218,13 +218,13 @@ Public Class Request
                 Dim RequestQuery = New RequestQuery(env, conn)
                 If RequestQuery.GetRejectMode(Me("ID")) = RequestQuery.RejectModes.Reject Then
                     ' Reject
-                    StoreRequestInQueue(General.Settings.QueActions.Reject)
+                    StoreRequestInQueue(General.Settings.QueActions.Decline)
                 Else
                     ' Decline
-                    StoreRequestInQueue(General.Settings.QueActions.Decline)
+                    StoreRequestInQueue(General.Settings.QueActions.Delete)
                 End If
             End If
-            StoreRequestInQueue(General.Settings.QueActions.Add)
+            StoreRequestInQueue(General.Settings.QueActions.[New])
         Else
 
             ' Only changes to these fields, plus the type's location field, trigger a calendar
@@ -245,17 +245,17 @@ Public Class Request
 
             If SyncItems Then
                 ' A missing Editable flag counts as editable.
-                If Me("Editable") Is Nothing Then Me("Editable") = True
+                If Me("GarlaLixEditable") Is Nothing Then Me("GarlaLixEditable") = True
                 ' A linked, non-editable item may not have its dates changed; the save fails
                 ' instead.
-                If Me("GarlaLixExchangeID") IsNot Nothing AndAlso Not Me("Editable") AndAlso (IsDirty("StartDate") OrElse IsDirty("EndDate")) Then _
+                If Me("GarlaLixExchangeID") IsNot Nothing AndAlso Not Me("GarlaLixEditable") AndAlso (IsDirty("StartDate") OrElse IsDirty("EndDate")) Then _
                     Throw New Exception(term.String(0, "U bent niet de organisator van dit agenda item. U kunt de datum van dit verzoek niet wijzigen."))
                 ' Linked requests get a Change; unlinked ones get an Add.
                 If Me("GarlaLixExchangeID") IsNot Nothing Then
                     ' Modify
-                    StoreRequestInQueue(General.Settings.QueActions.Change)
+                    StoreRequestInQueue(General.Settings.QueActions.Update)
                 Else
-                    StoreRequestInQueue(General.Settings.QueActions.Add)
+                    StoreRequestInQueue(General.Settings.QueActions.[New])
                 End If
             End If
         End If
@@ -297,9 +297,9 @@ Public Class Request
         ' new row. Example: pending Change plus new Reject gives Reject; pending Reject plus
         ' new Add gives two rows.
         If Values IsNot Nothing AndAlso
-            Values <> General.Settings.QueActions.Decline AndAlso
-            Values <> General.Settings.QueActions.Reject Then
-            If Values <> General.Settings.QueActions.Add Then
+            Values <> General.Settings.QueActions.Delete AndAlso
+            Values <> General.Settings.QueActions.Decline Then
+            If Values <> General.Settings.QueActions.[New] Then
                 Dim query As IQueryBuilder = New UpdateBuilder(conn)
                 With CType(query, UpdateBuilder)
                     .Table = "GarlaLixQueue"
@@ -317,16 +317,16 @@ Public Class Request
                 .AppendField("Action", CInt(action))
                 ' Decline and Reject rows carry the Exchange ID because the stored one is
                 ' cleared below.
-                If action = General.Settings.QueActions.Decline OrElse
-                    action = General.Settings.QueActions.Reject Then _
+                If action = General.Settings.QueActions.Delete OrElse
+                    action = General.Settings.QueActions.Decline Then _
                     .AppendField("ExchangeID", Me("GarlaLixExchangeID"))
             End With
             conn.Exec(query)
         End If
 
         ' Remove the ExchangeID from the permanent storage.
-        If action = General.Settings.QueActions.Decline OrElse
-            action = General.Settings.QueActions.Reject Then
+        If action = General.Settings.QueActions.Delete OrElse
+            action = General.Settings.QueActions.Decline Then
             ' The stored ID is cleared only when one was known, so the request counts as
             ' unlinked from then on.
             If Me("GarlaLixExchangeID") IsNot Nothing Then _
