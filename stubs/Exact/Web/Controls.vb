@@ -340,7 +340,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
-            writer.Write("<input type=""checkbox"" value=""1""" & InputAttributes().Replace(" readonly", " onclick=""return false""") & If(mChecked, " checked", "") & "/>")
+            writer.Write("<input type=""checkbox"" value=""on""" & InputAttributes().Replace(" readonly", " onclick=""return false""") & If(mChecked, " checked", "") & "/>")
         End Sub
     End Class
 

@@ -47,18 +47,38 @@ Namespace Exact.Web.UI.Page
             MyBase.OnPreInit(e)
         End Sub
 
+        Private extensions As List(Of ApplicationExtensionBase)
+
+        ''' <summary>The extensions registered for this page.</summary>
+        Private ReadOnly Property PageExtensions As List(Of ApplicationExtensionBase)
+            Get
+                If extensions Is Nothing Then
+                    extensions = New List(Of ApplicationExtensionBase)
+                    For Each t In Registrations.Find("extension", IO.Path.GetFileNameWithoutExtension(Request.Path))
+                        Dim ext = CType(Activator.CreateInstance(t), ApplicationExtensionBase)
+                        ext.Attach(Me)
+                        extensions.Add(ext)
+                    Next
+                End If
+                Return extensions
+            End Get
+        End Property
+
+        ''' <summary>The host runs the extensions of this page before and after its Init.</summary>
+        Protected Overrides Sub OnInit(e As EventArgs)
+            PageExtensions.ForEach(Sub(x) x.BeforeInit())
+            MyBase.OnInit(e)
+            PageExtensions.ForEach(Sub(x) x.AfterInit())
+        End Sub
+
         ''' <summary>After the page's own Load, the host runs the extensions registered for this page.</summary>
         Protected Overrides Sub OnLoad(e As EventArgs)
             MyBase.OnLoad(e)
-            Dim name = IO.Path.GetFileNameWithoutExtension(Request.Path)
-            For Each t In Registrations.Find("extension", name)
-                Dim ext = CType(Activator.CreateInstance(t), ApplicationExtensionBase)
-                ext.Attach(Me)
-                ext.AfterLoad()
-            Next
+            PageExtensions.ForEach(Sub(x) x.AfterLoad())
         End Sub
 
         Protected Overrides Sub OnPreRender(e As EventArgs)
+            PageExtensions.ForEach(Sub(x) x.BeforePreRender())
             MyBase.OnPreRender(e)
             ClientScript.RegisterClientScriptInclude(GetType(Base), "sys", ResolveUrl("~/sys.js"))
         End Sub

@@ -49,7 +49,7 @@ Public Class TopMenu
     Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
         For Each file In Directory.GetFiles(Server.MapPath("."), "*.aspx").Select(Function(f) Path.GetFileNameWithoutExtension(f)).Where(Function(f) Not HostPages.Contains(f)).OrderBy(Function(f) f)
             phMenu.Controls.Add(New HyperLink With {.NavigateUrl = file & ".aspx", .Text = file})
-            phMenu.Controls.Add(New Literal With {.Text = " "})
+            phMenu.Controls.Add(New System.Web.UI.WebControls.Literal With {.Text = " "})
         Next
         Dim admin As New Application With {.Name = "AlreTorAdmin"}
         Dim guards = Registrations.Find("menu", admin.Name)

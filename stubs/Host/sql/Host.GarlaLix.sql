@@ -31,6 +31,7 @@ alter table AbsenceTypes add PlanAbsence bit not null default 0;
 alter table AbsenceTypes add BalanceUse int not null default 1;
 create table RequestFields (ID int not null primary key, Property nvarchar(60) not null, Description nvarchar(100) null);
 create table RequestFieldOptions (RequestType int not null, FieldID int not null, Edit_Open bit not null default 1, Edit_Approved bit not null default 1, Edit_Realized bit not null default 0, Edit_Processed bit not null default 0, EditOption_1 int null, Mandatory_Open bit not null default 0, Mandatory_Approved bit not null default 0, Selection nvarchar(max) null, RefType int null, SelectionOption_1 int null, IsLeadingAccount bit not null default 0, Position int not null default 0, Front bit not null default 0);
+alter table DDTests add SeqNr int not null default 0;
 alter table RequestFieldLabels add RequestType int null;
 alter table RequestFieldLabels add FieldID int null;
 
