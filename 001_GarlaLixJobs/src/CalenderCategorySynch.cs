@@ -14,6 +14,7 @@ namespace GarlaLix.Jobs
     public class CalenderCategorySynch : ProcessBase
     {
         private General.Infra.Logger mLogging;
+        private General.Infra.O365Context mContext;
 
         public CalenderCategorySynch(ref Environment env) : base(env)
         {
@@ -35,7 +36,7 @@ namespace GarlaLix.Jobs
         private void Interal_OnStart(bool ManualStart, int ForSpecificUser = 0)
         {
             Environment env = base.env;
-            mLogging = new General.Infra.Logger(ref env, !ManualStart, General.Infra.Logger.Modes.Category);
+            mLogging = new General.Infra.Logger(ref env, !ManualStart, General.Infra.Logger.Modes.CalenderCategory);
             // Manual runs skip the disabled and licence checks, so a run started from a page still
             // works when scheduled runs are switched off.
             if (!ManualStart)
@@ -59,12 +60,8 @@ namespace GarlaLix.Jobs
                 return;
             }
 
-            // TokenStore is set as a whole before any service is created. Each job run overwrites
-            // the values left by the previous one.
-            General.Infra.TokenStore.ConnectionInfo = _ConnectionInfo;
-            General.Infra.TokenStore.CurrentToken = ConnectionQuery.GetAuthTokenCalendar();
-            General.Infra.TokenStore.ExactConnection = base.conn;
-            General.Infra.TokenStore.ExactEnvironment = base.env;
+            // The context holds the connection info and token for every service of this run.
+            mContext = General.Infra.O365Context.Create(ref env, ref conn, false);
 
             AgendaCategory(ForSpecificUser);
         }
@@ -73,7 +70,7 @@ namespace GarlaLix.Jobs
         {
             try
             {
-                var CalendarService = new General.Infra.CalendarService(ref mLogging);
+                var CalendarService = new General.Infra.CalendarService(ref mContext, ref mLogging);
                 CalendarService.HandleCategories(ForSpecificUser);
                 // The timestamp is written only after HandleCategories returns without throwing. A
                 // failed run is therefore retried on the next calendar synch, not an hour later.

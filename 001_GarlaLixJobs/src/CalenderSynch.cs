@@ -18,6 +18,7 @@ namespace GarlaLix.Jobs
     public class CalenderSynch : ProcessBase
     {
         private General.Infra.Logger mLogging;
+        private General.Infra.O365Context mContext;
         private bool IsSend;
         private bool IsReceive;
 
@@ -71,15 +72,15 @@ namespace GarlaLix.Jobs
             // returns before any logging, settings or token work.
             if (IsSend == true && IsReceive == true)
             {
-                modeForLogging = Modes.Both;
+                modeForLogging = Modes.CalenderAll;
             }
             else if (IsSend == true && IsReceive == false)
             {
-                modeForLogging = Modes.Send;
+                modeForLogging = Modes.CalenderSend;
             }
             else if (IsSend == false && IsReceive == true)
             {
-                modeForLogging = Modes.Receive;
+                modeForLogging = Modes.CalenderReceive;
             }
             else
             {
@@ -118,10 +119,7 @@ namespace GarlaLix.Jobs
             // A token failure is logged and ends the run before categories or items are touched.
             try
             {
-                ConnectionInfo = _ConnectionInfo;
-                CurrentToken = query.GetAuthTokenCalendar();
-                ExactConnection = base.conn;
-                ExactEnvironment = base.env;
+                mContext = General.Infra.O365Context.Create(ref env, ref conn, false);
             }
             catch (Exception ex)
             {
@@ -162,7 +160,7 @@ namespace GarlaLix.Jobs
         {
             try
             {
-                var CalenderService = new General.Infra.CalendarService(ref mLogging);
+                var CalenderService = new General.Infra.CalendarService(ref mContext, ref mLogging);
                 CalenderService.SendCalenderItems(ForSpecificUser);
             }
             catch (Exception ex)
@@ -178,7 +176,7 @@ namespace GarlaLix.Jobs
         {
             try
             {
-                var CalenderService = new General.Infra.CalendarService(ref mLogging);
+                var CalenderService = new General.Infra.CalendarService(ref mContext, ref mLogging);
                 CalenderService.ReceiveCalenderItems(ForSpecificUser);
             }
             catch (Exception ex)

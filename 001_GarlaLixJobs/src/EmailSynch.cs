@@ -15,6 +15,7 @@ namespace GarlaLix.Jobs
     public class EmailSynch : ProcessBase
     {
         private General.Infra.Logger mLogging;
+        private General.Infra.O365Context mContext;
 
         public EmailSynch()
         {
@@ -72,10 +73,7 @@ namespace GarlaLix.Jobs
             // A token failure is logged and ends the run before any mailbox is read.
             try
             {
-                General.Infra.TokenStore.ConnectionInfo = _ConnectionInfo;
-                General.Infra.TokenStore.CurrentToken = query.GetAuthTokenEmail();
-                General.Infra.TokenStore.ExactConnection = base.conn;
-                General.Infra.TokenStore.ExactEnvironment = base.env;
+                mContext = General.Infra.O365Context.Create(ref env, ref conn, true);
             }
             catch (Exception ex)
             {
@@ -95,15 +93,11 @@ namespace GarlaLix.Jobs
             {
                 // The setting defaults to 0 when absent. Any other stored value enables sending.
                 bool SendEnabled = Operators.ConditionalCompareObjectNotEqual(base.env.get_Setting(SettingType.General, "GarlaLixEmailOutEnabled", 0), 0, false);
-                var EmailService = new General.Infra.EmailService(ref mLogging, SendEnabled);
+                var EmailService = new General.Infra.EmailService(ref mContext, ref mLogging, SendEnabled);
 
-                Environment env = General.Infra.TokenStore.ExactEnvironment;
-                var conn = General.Infra.TokenStore.ExactConnection;
-                // The query takes env and conn by ref. Writing them back keeps TokenStore in step
-                // with whatever the query now holds.
+                Environment env = mContext.Env;
+                var conn = mContext.Conn;
                 var UserQuery = new General.Queries.UserQuery(ref env, ref conn);
-                General.Infra.TokenStore.ExactConnection = conn;
-                General.Infra.TokenStore.ExactEnvironment = env;
 
                 var users = UserQuery.GetUsersForEmail(0);
                 // A null list and an empty list both end the run with an info message, not an
@@ -114,11 +108,7 @@ namespace GarlaLix.Jobs
                     return;
                 }
 
-                env = General.Infra.TokenStore.ExactEnvironment;
-                conn = General.Infra.TokenStore.ExactConnection;
                 var MailSettingsQuery = new General.Queries.MailSettingsQuery(ref env, ref conn);
-                General.Infra.TokenStore.ExactConnection = conn;
-                General.Infra.TokenStore.ExactEnvironment = env;
 
                 var settings = MailSettingsQuery.GetMailSettings(true);
                 if (settings is null || settings.Count == 0)

@@ -87,8 +87,10 @@ Module Program
             End Try
             Dim t = asm.GetType(className, False, True)
             If t IsNot Nothing Then
-                Dim job = CType(Activator.CreateInstance(t), Exact.Core.ProcessBase)
-                job.Start(New Exact.Core.Environment())
+                ' A job without a parameterless constructor is made with the environment.
+                Dim env As New Exact.Core.Environment()
+                Dim job = CType(If(t.GetConstructor(Type.EmptyTypes) IsNot Nothing, Activator.CreateInstance(t), Activator.CreateInstance(t, env)), Exact.Core.ProcessBase)
+                job.Start(env)
                 Console.WriteLine("Job " & className & " done.")
                 Return 0
             End If
