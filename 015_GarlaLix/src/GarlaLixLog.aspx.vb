@@ -87,13 +87,13 @@ Partial Public Class GarlaLixLog
                 End Select
 
                 Select Case .Data(R, Fields.Action)
-                    Case GarlaLix.General.Settings.QueActions.Nieuw
+                    Case GarlaLix.General.Settings.QueActions.[New]
                         .RowCellTerm(1355, "New")
-                    Case GarlaLix.General.Settings.QueActions.Bijwerken
+                    Case GarlaLix.General.Settings.QueActions.Update
                         .RowCellTerm(29427, "Update")
-                    Case GarlaLix.General.Settings.QueActions.Verwijderen
+                    Case GarlaLix.General.Settings.QueActions.Delete
                         .RowCellTerm(16636, "Delete")
-                    Case GarlaLix.General.Settings.QueActions.Afwijzen
+                    Case GarlaLix.General.Settings.QueActions.Decline
                         .RowCellTerm(0, "Afwijzen")
                     Case Else
                         .RowCell(CStr(.Data(R, Fields.Action)), "", True)

@@ -244,7 +244,7 @@ order by rf.Property"
                 Next
             End If
         End If
-        Call LicenseHelper.HasValidLicense(Me.env, Me.ErrorMsg)
+        Call General.LicenseHelper.HasValidLicense(Me.env, Me.ErrorMsg)
         Call UIHelpers.PopulateRequestTypeComboBox(Me.env, New List(Of ComboBox) From {RequestTypeDefault}, "")
 
     End Sub
@@ -519,7 +519,7 @@ order by rf.Property"
                         .ClientSecret = ExchangeConnectionClientSecret.Value,
                         .TenantId = ExchangeConnectionTenantId.Value
                     }
-                Dim logger = New Infra.Logger(Me.env, False, Infra.Logger.Modes.Log)
+                Dim logger = New Infra.Logger(Me.env, False, Infra.Logger.Modes.CalenderAll)
                 ' The test uses the credentials typed into the form, not the stored ones.
                 ' SaveSettings runs only after this check leaves no errors.
                 Dim context = Infra.O365Context.CreateForTest(Me.env, Me.conn, connectioInfo, False)

@@ -69,11 +69,11 @@ Public Class GarlaLixSettingsEmail
         ' Labels come from the current division's free-field row. IsNull turns missing labels into
         ' empty strings.
         Dim FreeFields = conn.QueryUnsecure("select IsNull(YesNoField1, ''), IsNull(YesNoField2, ''), IsNull(YesNoField3, ''), IsNull(YesNoField4, ''), IsNull(YesNoField5, '') from HRFreeFields where CompanyNr = @P1",
-                                            env.Division)
+                                            env.Division, Exact.Data.EDLQueryOptions.SingleRow)
         If FreeFields Is Nothing Then
             ' Without a row for this division, the first row of any company is used. Without any
             ' row, five empty labels are used, because InitUI_FreeFields reads indices 0 to 4.
-            FreeFields = conn.QueryUnsecure("select top 1 IsNull(YesNoField1, ''), IsNull(YesNoField2, ''), IsNull(YesNoField3, ''), IsNull(YesNoField4, ''), IsNull(YesNoField5, '') from HRFreeFields")
+            FreeFields = conn.QueryUnsecure("select top 1 IsNull(YesNoField1, ''), IsNull(YesNoField2, ''), IsNull(YesNoField3, ''), IsNull(YesNoField4, ''), IsNull(YesNoField5, '') from HRFreeFields", Nothing, Exact.Data.EDLQueryOptions.SingleRow)
             If FreeFields Is Nothing Then FreeFields = New String() {"", "", "", "", ""}
         End If
         InitUI_FreeFields(UsersEmail, FreeFields)
@@ -199,7 +199,7 @@ Public Class GarlaLixSettingsEmail
         If MailSettings IsNot Nothing Then
             Dim i As Integer = 0
             With lstConfiguration
-                For Each ms In MailSettings
+                For Each ms As General.Models.Settings.MailSetting In MailSettings
                     Dim URL As String
                     .RowStart(i)
                     If Action.Value = PageModes.View AndAlso AllowEditSettings Then
@@ -290,7 +290,7 @@ Public Class GarlaLixSettingsEmail
                   .ClientSecret = ExchangeConnectionClientSecretEmail.Value,
                   .TenantId = ExchangeConnectionTenantIdEmail.Value
               }
-                Dim logger = New General.Infra.Logger(env, False, General.Infra.Logger.Modes.Test)
+                Dim logger = New General.Infra.Logger(env, False, General.Infra.Logger.Modes.Email)
                 Dim o365Context = General.Infra.O365Context.CreateForTest(env, conn, connectionInfo, True)
                 Dim graphClient = New General.Infra.GraphService(o365Context, logger)
                 Try

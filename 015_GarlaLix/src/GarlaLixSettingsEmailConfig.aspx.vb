@@ -55,7 +55,7 @@ Public Class GarlaLixSettingsEmailConfig
     btnClose.navigateURL = "GarlaLixSettingsEmail.aspx"
 
     ' License check
-    LicenseHelper.HasValidLicense(env, ErrorMsg)
+    General.LicenseHelper.HasValidLicense(env, ErrorMsg)
 
     ' Populate comboboxes
     UIHelpers.PopulateDocumentTypeComboBox(env, New List(Of ComboBox) From {DocumentType})

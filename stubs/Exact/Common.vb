@@ -11,6 +11,12 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
+        Searcher
+        Employee
+        Business
+        CrmBusiness
+        UserOrProcess
+        Tapas
     End Enum
 
     Public Enum DateTimeFormat
@@ -19,6 +25,7 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        ShortDateLongTime
     End Enum
 
     Partial Public Class Language

@@ -209,12 +209,13 @@ Namespace Exact.Data
         Private Shared ReadOnly UpdateFrom As New Regex("^\s*update\s+(\w+)\s+set\s+(.*?)\s+from\s+(\w+)\s+\1\s+(.*)$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
 
         ''' <summary>
-        ''' More T-SQL forms: the schemas' functions, case-sensitive collation, "if not exists(...)
+        ''' More T-SQL forms: the schemas' functions, case-sensitive collation, IsNull(a, b), "if not exists(...)
         ''' insert ... else update ..." and "update alias set ... from table alias join ...".
         ''' </summary>
         Private Shared Function MoreForms(sql As String) As String
             sql = InlineFunctions(sql)
             sql = Regex.Replace(sql, "\bcollate\s+Latin1_General_CS_AS\b", "collate binary", RegexOptions.IgnoreCase)
+            sql = Regex.Replace(sql, "\bIsNull\s*\(", "ifnull(", RegexOptions.IgnoreCase)
             Dim m = IfNotExists.Match(sql)
             If m.Success Then sql = m.Groups(5).Value & "; insert into " & m.Groups(2).Value & " (" & m.Groups(3).Value & ") select " & m.Groups(4).Value & " where not exists (" & m.Groups(1).Value & ")"
             m = UpdateFrom.Match(sql)

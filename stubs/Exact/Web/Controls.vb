@@ -22,6 +22,8 @@ Namespace Exact.Web.UI.Controls
         Save = 3
         SaveNew = 4
         Delete = 5
+        Add = 0
+        View = 1
     End Enum
 
     Public Enum ListViewMode
@@ -244,6 +246,9 @@ Namespace Exact.Web.UI.Controls
             MyBase.OnInit(e)
             If Page IsNot Nothing AndAlso Page.IsPostBack Then
                 LoadPosted()
+            ElseIf Page IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.Request.QueryString(ID)) Then
+                ' A field takes its first value from the query parameter of its name.
+                Value = Page.Request.QueryString(ID)
             ElseIf ValidationDefault IsNot Nothing Then
                 Value = ValidationDefault
             End If

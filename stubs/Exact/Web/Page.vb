@@ -20,6 +20,7 @@ Namespace Exact.Web.UI.Page
             Standard
             Green
             QuestionMark
+            Check
         End Enum
 
         Protected env As Environment
