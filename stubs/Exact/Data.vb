@@ -357,6 +357,7 @@ Namespace Exact.Data
                 reader.GetValues(values)
                 For i = 0 To values.Length - 1
                     If TypeOf values(i) Is DBNull Then values(i) = Nothing
+                    If TypeOf values(i) Is Guid Then values(i) = values(i).ToString()
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
