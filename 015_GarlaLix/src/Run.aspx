@@ -23,6 +23,9 @@
         <ex:CardField ID="cfRunSendEvents" runat="server" Caption="Synchronise calendar">
           <ex:CheckBox ID="RunSendEvents" runat="server" />
         </ex:CardField>
+        <ex:CardField ID="cfRunEmail" runat="server" Caption="Synchronise e-mail">
+          <ex:CheckBox ID="RunEmail" runat="server" />
+        </ex:CardField>
       </ex:CardSection>
     </ex:CardColumn>
   </ex:CardRow>

@@ -146,5 +146,7 @@ Partial Public Class GarlaLixRun
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
+    Protected WithEvents cfRunEmail As Global.Exact.Web.UI.Controls.CardField
+    Protected WithEvents RunEmail As Global.Exact.Web.UI.Controls.CheckBox
     Protected WithEvents RunSendEvents As Global.Exact.Web.UI.Controls.CheckBox
 End Class

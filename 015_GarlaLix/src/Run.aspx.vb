@@ -76,6 +76,17 @@ Public Class GarlaLixRun
                 Next
             End If
         End If
+
+        ' The e-mail job's manual entry, as for the calendar.
+        If CBool(RunEmail.Value) Then
+            RunErrors = (New EmailSynch(env)).OnStartProces(env)
+            If RunErrors IsNot Nothing Then
+                ErrorMsg.Errors.Add(String.Format("<b>{0}</b>", term.String(cfRunEmail.CaptionID, cfRunEmail.Caption)), True)
+                For Each RunError In RunErrors
+                    ErrorMsg.Errors.Add(RunError)
+                Next
+            End If
+        End If
     End Sub
 
 End Class

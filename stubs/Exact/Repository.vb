@@ -85,8 +85,10 @@ Namespace Exact.Repository
                 p.Value = Nothing : p.Original = Nothing
             Next
             Dim key = columns.First(Function(c) c.Key)
-            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
+            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString()
             RunDefaults()
+            ' AddNew(prop, value) starts the record with that prop set.
+            If TypeOf a Is String AndAlso HasProp(CStr(a)) Then props(CStr(a)).Value = b
         End Sub
 
         Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
