@@ -105,7 +105,7 @@ Partial Public Class GarlaLixLog
                 If .Data(R, Fields.Direction) = "Q" Then
                     .RowCell("")
                 Else
-                    .RowCellImageRef("preview.svg", "#", , , "onClick=""OpenEasyPopUp('GarlaLixLogJson.aspx?RecordID=" & Server.UrlEncode(CStr(.Data(R, Fields.ID))) & "', false);""")
+                    .RowCellImageRef("preview.svg", "#", , , "onClick=""OpenEasyPopUp('o365log_json.aspx?RecordID=" & Server.UrlEncode(CStr(.Data(R, Fields.ID))) & "', false);""")
                 End If
                 .RowCell(CStr(.Data(R, Fields.Error)), "", True)
                 .RowEnd()

@@ -155,7 +155,7 @@ Public Class GarlaLixLogEmailDebug
 
                     .RowCellDate(.Data(x, Fields.SysCreated))
 
-                    .RowCellImageRef("preview.svg", "#", , , "onClick=""OpenEasyPopUp('GarlaLixLogJson.aspx?IsEmail=1&RecordID=" & Server.UrlEncode(.Data(x, Fields.ID)) & "', false);""")
+                    .RowCellImageRef("preview.svg", "#", , , "onClick=""OpenEasyPopUp('o365log_json.aspx?IsEmail=1&RecordID=" & Server.UrlEncode(.Data(x, Fields.ID)) & "', false);""")
 
                     .RowEnd()
                     x += 1

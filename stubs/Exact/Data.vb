@@ -536,7 +536,7 @@ Namespace Exact.Data
         Public Function ToSql() As String Implements ISqlBuilder.ToSql
             Dim sql = "select " & If(Distinct, "distinct ", "") & If(selects.Count = 0, "*", [Select]) & " from " & String.Join(" ", froms).Replace(" , ", ", ")
             If wheres.Count > 0 Then sql &= " where " & Where
-            If orders.Count > 0 Then sql &= " order by " & OrderBy
+            If orders.Count > 0 Then sql &= " order by " & OrderedBy()
             If Top > 0 Then sql &= " limit " & Top
             Return sql
         End Function

@@ -254,3 +254,20 @@ Namespace Exact.Data
     End Class
 
 End Namespace
+
+Namespace Exact.Data
+
+    Partial Public Class QueryBuilder
+        ''' <summary>
+        ''' The order: a bare column name that the select takes from one of several joined tables
+        ''' (t.Name) is ordered as that column, as SQL Server reads it.
+        ''' </summary>
+        Private Function OrderedBy() As String
+            Return String.Join(", ", OrderBy.Split(","c).Select(Function(o)
+                                                                   Dim m = Regex.Match([Select], "\b(\w+\." & Regex.Escape(o.Trim().Split(" "c)(0)) & ")\b", RegexOptions.IgnoreCase)
+                                                                   Return If(Regex.IsMatch(o.Trim(), "^\w+(\s+(asc|desc))?$", RegexOptions.IgnoreCase) AndAlso m.Success, m.Groups(1).Value & o.Trim().Substring(o.Trim().Split(" "c)(0).Length), o)
+                                                               End Function))
+        End Function
+    End Class
+
+End Namespace
