@@ -142,7 +142,7 @@ Public Class DocumentGenerator
         fetchDataInfo.Connection = Me.useConn
         fetchDataInfo.Sql = Me.Definition.SQLQuery(Me.env, Me.Definition.Connection)
         fetchDataInfo.CommitTransaction = False
-        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_transaction_to_create_objects_in_SqlServer
+        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction
         RetData = easyMenu.GetDataSet(env, fetchDataInfo)
         If Not RetData Is Nothing AndAlso RetData.Tables.Count > 0 AndAlso IsNothing(RetData.Tables("Main")) Then
             RetData.Tables(0).TableName = "Main"
@@ -581,11 +581,11 @@ Public Class DocumentGenerator
                 fetchDataInfo.Connection = Me.useConn
                 fetchDataInfo.Sql = list.SQLQuery(env, list.Connection)
                 fetchDataInfo.CommitTransaction = False
-                If useConn.ConnectionType = ConnectionString.ConnectionTypes.OleDb OrElse useConn.ConnectionType = ConnectionString.ConnectionTypes.Microsoft_SQLServer Then
+                If useConn.ConnectionType = ConnectionString.ConnectionTypes.OleDb OrElse useConn.ConnectionType = ConnectionString.ConnectionTypes.Custom Then
                     ' Do not use use transaction for OleDb, Dataserver
-                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_no_transaction
+                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.None
                 Else
-                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_transaction_to_create_objects_in_SqlServer
+                    fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction
                 End If
 
                 Dim dsList As DataSet = easyMenu.GetDataSet(env, fetchDataInfo)
@@ -690,7 +690,7 @@ Public Class DocumentGenerator
             Return RetValue
         End If
 
-        If pDefinition.Status = Merge.Definition.DefinitionStatus.Draft OrElse pDefinition.Status = Merge.Definition.DefinitionStatus.Archived Then
+        If pDefinition.Status = Merge.Definition.DefinitionStatus.Development OrElse pDefinition.Status = Merge.Definition.DefinitionStatus.Archived Then
             RetValue.Result = MergeResults.Results.Errors
             RetValue.Errors.Add(Me.env.Term.ConstructTerm(20006, "Invalid", 4332, ":Status"))
             Return RetValue
@@ -774,7 +774,7 @@ Public Class DocumentGenerator
                         End If
 
                         ' Handle Action with 'Document created' trigger
-                        HandleActions(Action.ActionMoment.EachNewDocument, doc, RetValue.Notifications)
+                        HandleActions(Action.ActionMoment.SingleDocument, doc, RetValue.Notifications)
                         teller += 1
                     Next
 
@@ -907,7 +907,7 @@ Public Class DocumentGenerator
                 Dim actParams As List(Of RalnoNo.Actions.ActionParam) = InitActionParameters(act, DocSaveData)
 
                 ' Check what type of action must be called based on ActionMoment
-                If ActionMoment = Action.ActionMoment.EachNewDocument Then
+                If ActionMoment = Action.ActionMoment.SingleDocument Then
                     currentAction.SingleDocumentAction(DocSaveData.Document, actParams)
                 ElseIf ActionMoment = Action.ActionMoment.MultipleDocuments Then
                     currentAction.MultipleDocumentsAction(New List(Of RalnoNo.Actions.BinaryDocument) From {DocSaveData.Document}, actParams)
@@ -947,7 +947,7 @@ Public Class DocumentGenerator
             newPar.Name = par.Name
             newPar.ParamType = par.ParamType
             newPar.Value = Nothing
-            If par.ParamType = Actions.ActionParam.ParamTypes.Action_Parameter Then
+            If par.ParamType = Actions.ActionParam.ParamTypes.ConstantValue Then
                 newPar.Value = par.Value
                 If newPar.Value.GetType Is TypeMustBeString Then
                     ' Find fields in DocSaveData
@@ -964,7 +964,7 @@ Public Class DocumentGenerator
                         End If
                     Next
                 End If
-            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Environment_Var Then
+            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Environment Then
                 ' Find environment
                 If par.Value = "0" Then
                     newPar.Value = env.FormatDateTime(DateTime.Now, DateTimeFormat.Oracle_ShortDate)
@@ -1024,10 +1024,10 @@ Public Class DocumentGenerator
                 Else
                     Throw New Exception("Not supported environment var: " & par.Value)
                 End If
-            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Column_from_Query Then
+            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.FieldCode Then
                 ' Value is Column name for value in DocSaveData
                 If DocSaveData.DataTable.Columns.Contains(par.Value) Then newPar.Value = DocSaveData.DataTable.Rows(0).Item(par.Value)
-            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.Value_in_XML Then
+            ElseIf par.ParamType = Actions.ActionParam.ParamTypes.NotSet Then
                 Continue For
             End If
             If Not newPar.Value Is Nothing Then ReturnAction.Add(newPar)
@@ -1348,7 +1348,7 @@ Public Class DocumentGenerator
         Dim RetValue As Integer = 0
 
         Dim qb As New QueryBuilder(conn)
-        If useConn.ConnectionType = ConnectionString.ConnectionTypes.Microsoft_SQLServer Then
+        If useConn.ConnectionType = ConnectionString.ConnectionTypes.Custom Then
             With qb
                 .AppendSelect("ID, Document as Attachment, HID, Subject, Filename as AttachmentFileName")
                 .AppendFrom("BacoDiscussions")
@@ -1377,7 +1377,7 @@ Public Class DocumentGenerator
         fetchDataInfo.CommitTransaction = False
         fetchDataInfo.ParamNames = New List(Of String) From {"@P" & "1"}
         fetchDataInfo.ParamValues = New List(Of Object) From {DocumentID}
-        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.Should_have_no_transaction
+        fetchDataInfo.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.None
         Dim ds As DataSet = easyMenu.GetDataSet(env, fetchDataInfo)
 
         If Not ds Is Nothing AndAlso ds.Tables.Count > 0 Then
@@ -1561,7 +1561,7 @@ Public Class DocumentGenerator
         Return ConvertDocumentsTo(Format, docs)
     End Function
 
-    Public Function ConvertDocumentTo(ByRef Document As RalnoNo.Actions.BinaryDocument) As RalnoNo.Actions.BinaryDocument
+    Public Function ConvertDocumentTo(ByRef Document As RalnoNo.Actions.BinaryDocument) As RalnoNo.Actions.BinaryDocument Implements Actions.IMerge.ConvertDocumentTo
         If Definition.SelectedOutputFormat Is Nothing Then Return Nothing
         Return ConvertDocumentTo(Definition.SelectedOutputFormat.Format, Document)
     End Function

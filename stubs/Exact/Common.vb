@@ -26,6 +26,9 @@ Namespace Exact.Common
         ISODateOnly
         Unformatted
         ShortDateLongTime
+        Oracle_ShortDate
+        SQLServer_HHNN
+        Date_LDML_dd_MMMM_yyyy
     End Enum
 
     Partial Public Class Language

@@ -17,6 +17,7 @@ Namespace Exact.Data
         ScalarQuery = 32
         Row = 32
         Rows = 64
+        Record = 128
         FirstColumn = 2048
         DataSet = 8192
         SingleRow = 32
@@ -26,6 +27,14 @@ Namespace Exact.Data
         ForceMasterOnly = 32 Or 512
         Generic = 32 Or 1024
         EmptyIsNull = 4096
+        ReturnScalar = 16
+        uniValue = 16
+        FirstValue = 16
+        ReturnFirstRecord = 32
+        SingleRecord = 32
+        ' Read without locks, or inside the open transaction: their callers read one column as a list.
+        noLock = 2048 Or 256
+        UseTransaction = 2048 Or 512
     End Enum
 
     Public Enum JoinType
@@ -48,8 +57,21 @@ Namespace Exact.Data
         Equals = 0
         NotLike = 7
         InList = 8
-        GreaterThanOrEqual = 9
-        SmallerThanOrEqual = 10
+        GreaterThanOrEqual = 14
+        SmallerThanOrEqual = 15
+        GreaterThan = 5
+        NotEqual_ = 3
+        NotEquals = 3
+        [In] = 8
+        In_ = 8
+        inRange = 8
+        IsNull = 9
+        IsNotNull = 10
+        NotIn_ = 11
+        notInRange = 11
+        IsEmpty = 12
+        Empty = 12
+        IsNotEmpty = 13
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -118,9 +140,14 @@ Namespace Exact.Data
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
+            (New Regex("\bvarbinary\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "blob"),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
-            (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)")
+            (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
+            (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
+            (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
+            (New Regex("\bsys\.foreign_keys\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as object_id, m.name as parent_object_id, p.""table"" as referenced_object_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table' group by m.name, p.id)"),
+            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')")
         }
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
@@ -248,7 +275,7 @@ Namespace Exact.Data
         End Function
 
         Public Function Query(builder As QueryBuilder, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
-            Return Run(builder.ToSql(), Merge(parameters, builder.Values), options, True)
+            Return Run(builder.ToSql(), Merge(parameters, builder.Values), builder.ShapeOf(options), True)
         End Function
 
         Public Function QueryUnsecure(sql As String, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
@@ -319,6 +346,7 @@ Namespace Exact.Data
         Private Function Run(sql As String, parameters As Dictionary(Of String, Object), options As EDLQueryOptions, isQuery As Boolean) As Object
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
+            If DescribeStatement(sql, special) Then Return special
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(sql)
                 If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner
@@ -326,6 +354,8 @@ Namespace Exact.Data
                     Dim v = kv.Value
                     If v Is Nothing Then v = DBNull.Value
                     If TypeOf v Is Guid Then v = v.ToString()
+                    Dim g As Guid
+                    If TypeOf v Is String AndAlso CStr(v).Length >= 36 AndAlso Guid.TryParse(CStr(v), g) Then v = g.ToString()
                     If TypeOf v Is Boolean Then v = If(CBool(v), 1, 0)
                     cmd.Parameters.Add(New SqliteParameter(kv.Key, v))
                 Next
@@ -333,7 +363,7 @@ Namespace Exact.Data
                     Return cmd.ExecuteNonQuery()
                 End If
                 Using reader = cmd.ExecuteReader()
-                    Return Shape(reader, options)
+                    Return Shape(reader, options, cmd.CommandText)
                 End Using
             End Using
         End Function
@@ -341,14 +371,12 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing.
+        ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing and a GUID its text.
         ''' </summary>
-        Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions) As Object
+        Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions, Optional sql As String = Nothing) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
                 Dim ds As New DataSet
-                Dim table As New DataTable("Table")
-                table.Load(reader)
-                ds.Tables.Add(table)
+                ds.Tables.Add(LoadTable(reader, sql))
                 Return ds
             End If
             Dim rows As New List(Of Object())
@@ -366,6 +394,7 @@ Namespace Exact.Data
             If (options And EDLQueryOptions.ExistsCheck) <> 0 Then Return True
             If (options And EDLQueryOptions.SingleValue) <> 0 Then Return rows(0)(0)
             If (options And EDLQueryOptions.Row) <> 0 Then Return rows(0)
+            If (options And EDLQueryOptions.Record) <> 0 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
             If (options And EDLQueryOptions.FirstColumn) <> 0 Then Return rows.Select(Function(r) r(0)).ToArray()
             Dim columns = rows(0).Length
             If (options And EDLQueryOptions.Rows) = 0 AndAlso rows.Count = 1 AndAlso columns = 1 Then Return rows(0)(0)
@@ -462,7 +491,7 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendFrom(table As String)
-            froms.Add(", " & table)
+            froms.Add(If(froms.Count = 0, table, ", " & table))
         End Sub
 
         Public Sub AppendFrom(join As JoinType, table As String, onClause As String)
@@ -494,14 +523,17 @@ Namespace Exact.Data
             wheres.Add(column & " = " & AddValue(value))
         End Sub
 
-        ''' <summary>A value Nothing compares with NULL (is null, is not null); InList takes an array.</summary>
+        ''' <summary>
+        ''' A value Nothing compares with NULL (is null, is not null); the list and empty operators,
+        ''' and an array of values, go through ListCondition.
+        ''' </summary>
         Public Sub AppendWhere(column As String, op As Operators, value As Object)
-            If value Is Nothing Then
+            If value Is Nothing AndAlso op < Operators.In Then
                 wheres.Add(column & If(op = Operators.NotLike OrElse op = Operators.NotEqual, " is not null", " is null"))
                 Return
             End If
-            If op = Operators.InList Then
-                wheres.Add(column & " in (" & String.Join(", ", CType(value, IEnumerable).Cast(Of Object).Select(Function(v) AddValue(v))) & ")")
+            If (op >= Operators.In AndAlso op <= Operators.IsNotEmpty) OrElse (TypeOf value Is Array AndAlso Not TypeOf value Is Byte()) Then
+                wheres.Add(ListCondition(column, op, value))
                 Return
             End If
             If op = Operators.Like OrElse op = Operators.IsInList_Like Then

@@ -11,6 +11,7 @@ Namespace Exact.Core
         Information
         Warning
         [Error]
+        Error_Message
     End Enum
 
     Partial Public Class Environment
@@ -93,6 +94,7 @@ Namespace Exact.Data
 
         Private ReadOnly sets As New List(Of String)
         Private ReadOnly where As QueryBuilder
+        Private parameters As Integer
 
         Public Sub New(conn As EDLConnection)
             where = New QueryBuilder(conn)
@@ -117,8 +119,24 @@ Namespace Exact.Data
             sets.Add(column & " = null")
         End Sub
 
+        ''' <summary>Sets a column to an expression (another column, a calculation).</summary>
+        Public Sub AppendSetField(column As String, expression As Object)
+            sets.Add(column & " = " & CStr(expression))
+        End Sub
+
         Public Sub AppendWhere(column As String, value As Object)
             where.AppendWhere(column, value)
+        End Sub
+
+        ''' <summary>A condition on a positional parameter; without its number, on the next one.</summary>
+        Public Sub AppendWhereParameter(column As String, Optional parameterNumber As Integer = 0)
+            parameters += 1
+            where.AppendWhereParameter(column, If(parameterNumber = 0, parameters, parameterNumber))
+        End Sub
+
+        Public Sub AppendWhereParameter(column As String, op As Operators, parameterNumber As Integer)
+            parameters += 1
+            where.AppendWhereParameter(column, op, parameterNumber)
         End Sub
 
         Public Sub AppendWhere(column As String, op As Operators, value As Object)
@@ -146,10 +164,6 @@ Namespace Exact.Documents.Common
             Return MimeMapping.GetMimeMapping(fileName)
         End Function
 
-        ''' <summary>Stores a file on a record: entity type 4 is a request, 2 a document.</summary>
-        Public Sub InsertDocumentAttachment(id As Object, entityType As Integer, fileName As String, content As Byte())
-            env.Connection.ExecUnsecure("insert into Attachments (ID, Entity, EntityType, AttachmentFileName, Attachment) values (@P1, @P2, @P3, @P4, @P5)", New Object() {Guid.NewGuid(), CStr(id), entityType, fileName, content})
-        End Sub
 
         Public Sub SavePictures(pictureID As String, fileName As String, content As Byte())
             env.Connection.ExecUnsecure("insert into DocumentPictures (ID, FileName, Picture) values (@P1, @P2, @P3)", New Object() {pictureID, fileName, content})

@@ -12,11 +12,14 @@ Namespace Exact.Repository
         Optimistic
         Edit
         RowForUpdate
+        EditLock
+        Update
     End Enum
 
     Public Enum EREditOptions
         None
         Normal
+        EditOnly
     End Enum
 
     Partial Public Class Prop
@@ -42,7 +45,7 @@ Namespace Exact.Repository
             columns = env.Connection.TableColumns(Table)
             If columns.Count = 0 Then Throw New ArgumentException("Unknown entity: " & entity)
             For Each c In columns
-                props(c.Name) = New Prop With {.Name = c.Name}
+                props(c.Name) = New Prop With {.Name = c.Name, .BasicType = BasicTypeOf(c.Type)}
             Next
             AddRegisteredProps()
         End Sub
@@ -86,6 +89,8 @@ Namespace Exact.Repository
             Next
             Dim key = columns.First(Function(c) c.Key)
             If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString()
+            NewRecordValues()
+            If TypeOf a Is String AndAlso HasProp(CStr(a)) Then props(CStr(a)).Value = b
             RunDefaults()
             ' AddNew(prop, value) starts the record with that prop set.
             If TypeOf a Is String AndAlso HasProp(CStr(a)) Then props(CStr(a)).Value = b
@@ -108,19 +113,38 @@ Namespace Exact.Repository
             Return v Is Nothing OrElse TypeOf v Is DBNull OrElse (TypeOf v Is String AndAlso String.IsNullOrWhiteSpace(CStr(v)))
         End Function
 
-        ''' <summary>Writes the record; False, with Errors filled, when a mandatory prop is empty.</summary>
+        ''' <summary>
+        ''' Writes the record; False, with Errors filled, when a rule refuses or a mandatory prop is
+        ''' empty. The rules process the written record; what they change is written too.
+        ''' </summary>
         Public Function Update(Optional reserved As Boolean = False) As Boolean
             Errors.Clear()
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
-            If Not RunRules(If(isNew, EREditMode.emAddNew, EREditMode.Modified)) Then Return False
+            Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
+            If Not RunRules(mode) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
                     Errors.Add(env.Term.ConstructTerm(1795, "Mandatory", 0, ":" & c.Name))
                 End If
             Next
             If Errors.Count > 0 Then Return False
+            Dim written = WriteColumns()
+            If Not RunProcess(mode) Then Return False
+            If Rules.Count > 0 Then
+                PullProps()
+                If written.Any(Function(w) Not Exact.Repository.Prop.SameValue(w.Value, props(w.Key).Value)) Then WriteColumns()
+            End If
+            SaveRegisteredProps()
+            For Each p In props.Values
+                p.Original = p.Value
+            Next
+            Return True
+        End Function
+
+        ''' <summary>Inserts or updates the entity's row; gives the values written by column.</summary>
+        Private Function WriteColumns() As Dictionary(Of String, Object)
             Dim written = columns.Where(Function(c) Not (isNew AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
@@ -131,11 +155,7 @@ Namespace Exact.Repository
                 values.Add(props(KeyName).Value)
                 env.Connection.ExecUnsecure("update " & Table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
-            SaveRegisteredProps()
-            For Each p In props.Values
-                p.Original = p.Value
-            Next
-            Return True
+            Return written.ToDictionary(Function(c) c.Name, Function(c) props(c.Name).Value)
         End Function
 
         Public Function Delete() As Boolean
