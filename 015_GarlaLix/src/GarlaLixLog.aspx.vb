@@ -87,13 +87,13 @@ Partial Public Class GarlaLixLog
                 End Select
 
                 Select Case .Data(R, Fields.Action)
-                    Case GarlaLix.General.Settings.QueActions.Nieuw
+                    Case GarlaLix.General.Settings.QueActions.[New]
                         .RowCellTerm(1355, "New")
-                    Case GarlaLix.General.Settings.QueActions.Bijwerken
+                    Case GarlaLix.General.Settings.QueActions.Update
                         .RowCellTerm(29427, "Update")
-                    Case GarlaLix.General.Settings.QueActions.Verwijderen
+                    Case GarlaLix.General.Settings.QueActions.Delete
                         .RowCellTerm(16636, "Delete")
-                    Case GarlaLix.General.Settings.QueActions.Afwijzen
+                    Case GarlaLix.General.Settings.QueActions.Decline
                         .RowCellTerm(0, "Afwijzen")
                     Case Else
                         .RowCell(CStr(.Data(R, Fields.Action)), "", True)
@@ -105,7 +105,7 @@ Partial Public Class GarlaLixLog
                 If .Data(R, Fields.Direction) = "Q" Then
                     .RowCell("")
                 Else
-                    .RowCellImageRef("preview.svg", "#", , , "onClick=""OpenEasyPopUp('GarlaLixLogJson.aspx?RecordID=" & Server.UrlEncode(CStr(.Data(R, Fields.ID))) & "', false);""")
+                    .RowCellImageRef("preview.svg", "#", , , "onClick=""OpenEasyPopUp('o365log_json.aspx?RecordID=" & Server.UrlEncode(CStr(.Data(R, Fields.ID))) & "', false);""")
                 End If
                 .RowCell(CStr(.Data(R, Fields.Error)), "", True)
                 .RowEnd()

@@ -47,7 +47,7 @@ create table QuavaVanPreviousValues (BusinessComponent nvarchar(128) not null, P
 insert into QuavaVanPages (ID, TableName, KeyColumn, KeyInputField, BusinessComponent, BCDataSource, BCErrorMessages, CardID, Caption, CaptionID, ASPXPage, IsMaintScreen, IsHidden)
   values ('6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a01', 'humres', 'res_id', 'ID', 'humres', null, null, null, 'Employee', 0, 'HRMResourceCard.aspx', 0, 0);
 insert into QuavaVanPages (ID, TableName, KeyColumn, KeyInputField, BusinessComponent, BCDataSource, BCErrorMessages, CardID, Caption, CaptionID, ASPXPage, IsMaintScreen, IsHidden)
-  values ('6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a02', 'Absences', 'ID', 'ID', 'Request', 'bc', 'errMsg', 'Card', 'Request', 0, 'WflRequest.aspx', 1, 0);
+  values ('6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a02', 'Absences', 'ID', 'ID', 'Request', 'bc', 'ErrorMsg', null, 'Request', 0, 'WflRequest.aspx', 1, 0);
 insert into QuavaVanPropertiesChanged (BusinessComponent, PropName) values ('Request', 'Description');
 insert into QuavaVanPropertiesChanged (BusinessComponent, PropName) values ('Request', 'RequestComments');
 insert into QuavaVanPreviousValues (BusinessComponent, PropName) values ('Request', 'Description');

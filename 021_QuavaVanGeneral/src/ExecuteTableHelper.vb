@@ -69,7 +69,7 @@ Public Class ExecuteTableHelper
                 End If
         End Select
 
-        Dim names = values.Keys.Where(Function(n) Not n.Equals("ID", StringComparison.OrdinalIgnoreCase) OrElse isNew).ToList()
+        Dim names = values.Keys.Where(Function(n) Not n.Equals("ID", StringComparison.OrdinalIgnoreCase) OrElse (isNew AndAlso id IsNot Nothing)).ToList()
         If isNew Then
             bc.AddNew()
             Dim first = NameList(row("_AddNewProps"))

@@ -20,6 +20,12 @@ Namespace Exact.Common
         Admin
         Light
         Enduser
+        Searcher
+        Employee
+        Business
+        CrmBusiness
+        UserOrProcess
+        Tapas
     End Enum
 
     Public Enum DateTimeFormat
@@ -29,6 +35,7 @@ Namespace Exact.Common
         ISODateOnly
         Unformatted
         DateTime
+        ShortDateLongTime
         Oracle_ShortDate
         SQLServer_HHNN
         Date_LDML_dd_MMMM_yyyy

@@ -20,11 +20,17 @@ Namespace Exact.Data
         Record = 128
         FirstColumn = 2048
         DataSet = 8192
+        SingleRow = 32
+        SingleColumn = 2048
+        PreferNoLocking = 128
+        LoadFromExecutables = 32 Or 256
+        ForceMasterOnly = 32 Or 512
+        Generic = 32 Or 1024
+        EmptyIsNull = 4096
         ReturnScalar = 16
         uniValue = 16
         FirstValue = 16
         ReturnFirstRecord = 32
-        SingleRow = 32
         SingleRecord = 32
         ' Read without locks, or inside the open transaction: their callers read one column as a list.
         noLock = 2048 Or 256
@@ -51,6 +57,11 @@ Namespace Exact.Data
         StartsWith = 4
         Greater = 5
         Less = 6
+        Equals = 0
+        NotLike = 7
+        InList = 8
+        GreaterThanOrEqual = 14
+        SmallerThanOrEqual = 15
         GreaterThan = 5
         NotEqual_ = 3
         NotEquals = 3
@@ -151,6 +162,7 @@ Namespace Exact.Data
         Public Shared Function ToSqlite(sql As String) As String
             Dim definition = ProcedureDefinition(sql)
             If definition IsNot Nothing Then Return definition
+            sql = MoreForms(sql)
             For Each r In Rules
                 sql = r.Pattern.Replace(sql, r.Replacement)
             Next
@@ -354,7 +366,7 @@ Namespace Exact.Data
                     If v Is Nothing Then v = DBNull.Value
                     If TypeOf v Is Guid Then v = v.ToString()
                     Dim g As Guid
-                    If TypeOf v Is String AndAlso CStr(v).Length >= 32 AndAlso Guid.TryParse(CStr(v), g) Then v = g.ToString()
+                    If TypeOf v Is String AndAlso CStr(v).Length >= 36 AndAlso Guid.TryParse(CStr(v), g) Then v = g.ToString()
                     If TypeOf v Is Boolean Then v = If(CBool(v), 1, 0)
                     cmd.Parameters.Add(New SqliteParameter(kv.Key, v))
                 Next
@@ -382,9 +394,9 @@ Namespace Exact.Data
             Do While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 reader.GetValues(values)
-                For k = 0 To values.Length - 1
-                    If TypeOf values(k) Is DBNull Then values(k) = Nothing
-                    If TypeOf values(k) Is Guid Then values(k) = values(k).ToString()
+                For i = 0 To values.Length - 1
+                    If TypeOf values(i) Is DBNull Then values(i) = Nothing
+                    If TypeOf values(i) Is Guid Then values(i) = values(i).ToString()
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
@@ -494,7 +506,7 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendFrom(join As JoinType, table As String, onClause As String)
-            Dim word = If(join = JoinType.Left OrElse join = JoinType.LeftOuterJoin, "left join", "inner join")
+            Dim word = If(join = JoinType.Left OrElse join = JoinType.LeftOuterJoin OrElse join = JoinType.LeftJoin, "left join", "inner join")
             froms.Add(word & " " & table & " on " & onClause)
         End Sub
 
@@ -512,6 +524,9 @@ Namespace Exact.Data
                 Case Operators.Greater : Return column & " > " & p
                 Case Operators.GreaterOrEqual : Return column & " >= " & p
                 Case Operators.Less : Return column & " < " & p
+                Case Operators.NotLike : Return column & " not like " & p
+                Case Operators.GreaterThanOrEqual : Return column & " >= " & p
+                Case Operators.SmallerThanOrEqual : Return column & " <= " & p
                 Case Else : Return column & " = " & p
             End Select
         End Function
@@ -520,8 +535,16 @@ Namespace Exact.Data
             wheres.Add(column & " = " & AddValue(value))
         End Sub
 
+        ''' <summary>
+        ''' A value Nothing compares with NULL (is null, is not null); the list and empty operators,
+        ''' and an array of values, go through ListCondition.
+        ''' </summary>
         Public Sub AppendWhere(column As String, op As Operators, value As Object)
-            If op >= Operators.In OrElse (TypeOf value Is Array AndAlso Not TypeOf value Is Byte()) Then
+            If value Is Nothing AndAlso op < Operators.In Then
+                wheres.Add(column & If(op = Operators.NotLike OrElse op = Operators.NotEqual, " is not null", " is null"))
+                Return
+            End If
+            If (op >= Operators.In AndAlso op <= Operators.IsNotEmpty) OrElse (TypeOf value Is Array AndAlso Not TypeOf value Is Byte()) Then
                 wheres.Add(ListCondition(column, op, value))
                 Return
             End If
@@ -557,7 +580,7 @@ Namespace Exact.Data
         Public Function ToSql() As String Implements ISqlBuilder.ToSql
             Dim sql = "select " & If(Distinct, "distinct ", "") & If(selects.Count = 0, "*", [Select]) & " from " & String.Join(" ", froms).Replace(" , ", ", ")
             If wheres.Count > 0 Then sql &= " where " & Where
-            If orders.Count > 0 Then sql &= " order by " & OrderBy
+            If orders.Count > 0 Then sql &= " order by " & OrderedBy()
             If Top > 0 Then sql &= " limit " & Top
             Return sql
         End Function

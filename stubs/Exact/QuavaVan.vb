@@ -63,10 +63,10 @@ Namespace Exact.Repository
         Private writeTransaction As EDLTransaction
 
         Private Sub DefaultRegisteredProps()
-            Dim names = Registrations.Names("prop", Entity)
+            Dim kept = registered.Where(Function(r) r.Table Is Nothing).Select(Function(r) r.Name).ToList()
             If Rules.OfType(Of IErcDefault)().Any() Then PushProps()
             For Each erc In Rules.OfType(Of IErcDefault)()
-                For Each n In names
+                For Each n In kept
                     Dim d = erc.Default(n)
                     If d IsNot Nothing Then Props(n).Value = d
                 Next
@@ -75,8 +75,8 @@ Namespace Exact.Repository
                 Dim parts = lookup.Split({" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
                 Props(parts(0)).Value = env.Connection.QueryUnsecure(parts(2), Props(parts(1)).Value, EDLQueryOptions.SingleValue)
             Next
-            For Each n In names
-                Props(n).Original = Props(n).Value
+            For Each p In Props.Values
+                p.Reset()
             Next
         End Sub
 
@@ -94,17 +94,20 @@ Namespace Exact.Repository
             Props(KeyName).Value = writeKey
         End Sub
 
-        Private Function EndWrite(mode As EREditMode) As Boolean
+        ''' <summary>The rules process the written record, handed its props (and a new record's key); a rule that fails undoes the write.</summary>
+        Private Function ProcessWrite(mode As EREditMode) As Boolean
             If writeTransaction Is Nothing Then Return RunProcess(mode)
             PushProps()
-            If Not RunProcess(mode) Then
-                CancelWrite()
-                Return False
-            End If
+            If RunProcess(mode) Then Return True
+            CancelWrite()
+            Return False
+        End Function
+
+        Private Sub CommitWrite()
+            If writeTransaction Is Nothing Then Return
             writeTransaction.Commit()
             writeTransaction = Nothing
-            Return True
-        End Function
+        End Sub
 
         Public ReadOnly Property Name As String
             Get
@@ -123,13 +126,6 @@ End Namespace
 Namespace Exact.Core
 
     Partial Public NotInheritable Class Tools
-        ''' <summary>The number in a text; 0 when it holds none.</summary>
-        Public Shared Function ValidateInt32(value As String) As Integer
-            Dim i As Integer
-            Integer.TryParse(value, i)
-            Return i
-        End Function
-
         ''' <summary>The GUID in a text, written with braces; Nothing when it holds none.</summary>
         Public Shared Function ValidateGuid(value As Object) As String
             Dim g As Guid
@@ -148,12 +144,6 @@ End Namespace
 Namespace Exact.Web.UI.Controls
 
     Partial Public Class ListItem
-        Public Sub New(value As Object, caption As String, captionID As Integer, captionSuffix As String, captionSuffixID As Integer)
-            Me.New(value, caption, captionID)
-            Me.CaptionSuffix = captionSuffix
-            Me.CaptionSuffixID = captionSuffixID
-        End Sub
-
         Public Property CaptionSuffix As String
         Public Property CaptionSuffixID As Integer
 
@@ -280,12 +270,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ComboBox
-        ''' <summary>SQL whose rows (value, caption[, caption term]) become the items.</summary>
-        Public Property ListValues As String
-
-        ''' <summary>Without an empty choice, a combo box that holds no value has its first item.</summary>
-        Public Property AllowEmpty As Boolean = True
-
+        ''' <summary>Without an empty choice (AllowEmpty off), a combo box that holds no value has its first item.</summary>
         Public Overrides Property Value As Object
             Get
                 If MyBase.Value Is Nothing AndAlso Not AllowEmpty Then Return ListItems.Where(Function(i) i.ListItemStyle <> ListItemStyles.Group).Select(Function(i) i.Value).FirstOrDefault()
@@ -296,16 +281,6 @@ Namespace Exact.Web.UI.Controls
             End Set
         End Property
 
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            If String.IsNullOrEmpty(ListValues) Then Return
-            ListItems.Clear()
-            Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(ListValues, Nothing, Exact.Data.EDLQueryOptions.Rows)
-            If rows Is Nothing Then Return
-            For i = 0 To UBound(rows)
-                ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1)), If(UBound(rows, 2) > 1 AndAlso rows(i, 2) IsNot Nothing, CInt(rows(i, 2)), 0)))
-            Next
-        End Sub
     End Class
 
     Partial Public MustInherit Class ListControlBase
@@ -325,12 +300,6 @@ Namespace Exact.Web.UI.Controls
         ''' <summary>A row that carries a key (data-key), as a picker's rows do.</summary>
         Public Sub RowStart(index As Integer, Optional attributes As String = "", Optional key As String = Nothing)
             html.Append("<tr data-key=""" & Enc(key) & """ " & attributes & ">")
-        End Sub
-
-        Public Sub RowCellSpace(Optional count As Integer = 1, Optional attributes As String = "")
-            For i = 1 To count
-                html.Append("<td " & attributes & "></td>")
-            Next
         End Sub
 
         Public Sub RowCellTerm(termID As Integer, text As String, suffixID As Integer, suffix As String, Optional suffixID2 As Integer = 0, Optional suffix2 As String = Nothing)

@@ -29,8 +29,6 @@ Namespace Exact.Repository
 
     Partial Public Class Prop
         Public Property BasicType As ERBasicType
-        ''' <summary>Marks the prop as changed for the rules of the next Validate or Update.</summary>
-        Public Property Dirty As Boolean
     End Class
 
     Partial Public Class BusinessComponent
@@ -48,29 +46,16 @@ Namespace Exact.Repository
             Return ERBasicType.String
         End Function
 
-        ''' <summary>The table under an entity: its own name, or the one a "table Entity Table" registration names.</summary>
-        Private Shared Function TableOf(entity As String) As String
-            Dim names = Registrations.Names("table", entity)
-            Return If(names.Count > 0, names(0), entity)
-        End Function
-
-        ''' <summary>Props beyond the table, named by "prop Entity Name" registrations; they are never written.</summary>
-        Private Sub AddRegisteredProps()
-            For Each name As String In Registrations.Names("prop", Entity)
-                props(name) = New Prop With {.Name = name}
-            Next
-        End Sub
-
         ''' <summary>A new record starts with its columns' defaults and, with a human ID (HID), the next free number.</summary>
         Private Sub NewRecordValues()
-            Dim defaults = env.Connection.QueryUnsecure("select name, dflt_value from pragma_table_info(@P1) where dflt_value is not null and pk = 0", table, EDLQueryOptions.Rows)
+            Dim defaults = env.Connection.QueryUnsecure("select name, dflt_value from pragma_table_info(@P1) where dflt_value is not null and pk = 0", Table, EDLQueryOptions.Rows)
             If defaults IsNot Nothing Then
                 For i = 0 To UBound(defaults)
                     props(CStr(defaults(i, 0))).Value = env.Connection.QueryUnsecure("select " & CStr(defaults(i, 1)), Nothing, EDLQueryOptions.SingleValue)
                 Next
             End If
             If Not columns.Any(Function(c) c.Name.Equals("HID", StringComparison.OrdinalIgnoreCase)) Then Return
-            Dim max = env.Connection.QueryUnsecure("select max(HID) from " & table, Nothing, EDLQueryOptions.SingleValue)
+            Dim max = env.Connection.QueryUnsecure("select max(HID) from " & Table, Nothing, EDLQueryOptions.SingleValue)
             props("HID").Value = If(max Is Nothing, 1, CInt(max) + 1)
         End Sub
 
@@ -96,27 +81,10 @@ End Namespace
 
 Namespace Exact.Core
 
-    Public Enum ProcessLogTypes
-        Information
-        [Error]
-        Error_Message
-        Exception
-    End Enum
-
     Partial Public NotInheritable Class Registrations
         ''' <summary>The third field of the "kind name value" lines, for registrations that name no class.</summary>
         Public Shared Function Names(kind As String, name As String) As List(Of String)
-            Dim result As New List(Of String)
-            Dim folder = Path.Combine(HostDatabase.WebRoot, "App_Data", "registrations")
-            If Not Directory.Exists(folder) Then Return result
-            For Each f In Directory.GetFiles(folder, "*.reg").OrderBy(Function(x) x)
-                For Each line In File.ReadAllLines(f)
-                    Dim parts = line.Split({" "c, ControlChars.Tab}, 3, StringSplitOptions.RemoveEmptyEntries)
-                    If parts.Length < 3 OrElse parts(0).StartsWith("#") Then Continue For
-                    If parts(0).Equals(kind, StringComparison.OrdinalIgnoreCase) AndAlso parts(1).Equals(name, StringComparison.OrdinalIgnoreCase) Then result.Add(parts(2).Trim())
-                Next
-            Next
-            Return result
+            Return Lines(kind, name).Where(Function(x) x <> "").ToList()
         End Function
     End Class
 
@@ -128,10 +96,6 @@ Namespace Exact.Core
             End Get
         End Property
 
-        ''' <summary>The host's process log: one line on the standard error of the job.</summary>
-        Public Sub LogProcess(processName As String, logType As ProcessLogTypes, message As String)
-            Console.Error.WriteLine(logType.ToString() & " " & processName & ": " & message)
-        End Sub
     End Class
 
     Partial Public NotInheritable Class Tools
@@ -149,11 +113,6 @@ Namespace Exact.Documents.Common
 
     ''' <summary>Host documents: attachments stored on a record (EntityType 1 a request, 2 a document).</summary>
     Partial Public Class DocFunctionsInc
-        Private ReadOnly env As Environment
-
-        Public Sub New(env As Environment)
-            Me.env = env
-        End Sub
 
         ''' <summary>The documents have the standard structure (no owner fields).</summary>
         Public ReadOnly Property StandardDocStructure As Boolean
@@ -375,58 +334,6 @@ Namespace Exact.Data
     End Class
 
     ''' <summary>Builds an update: set values travel as parameters @U1..., conditions as in QueryBuilder.</summary>
-    Partial Public Class UpdateBuilder
-        Implements ISqlBuilder
-
-        Private ReadOnly sets As New List(Of String)
-        Private ReadOnly wheres As New List(Of String)
-        Private ReadOnly named As New Dictionary(Of String, Object)
-
-        Public Sub New(conn As EDLConnection)
-        End Sub
-
-        Public Property Table As String
-
-        Public ReadOnly Property Values As Dictionary(Of String, Object) Implements ISqlBuilder.Values
-            Get
-                Return named
-            End Get
-        End Property
-
-        Private Function AddValue(value As Object) As String
-            Dim name = "@U" & (named.Count + 1)
-            named(name) = value
-            Return name
-        End Function
-
-        Public Sub AppendSetValue(column As String, value As Object)
-            sets.Add(column & " = " & AddValue(value))
-        End Sub
-
-        ''' <summary>Sets a column to an expression (another column, a calculation).</summary>
-        Public Sub AppendSetField(column As String, expression As Object)
-            sets.Add(column & " = " & CStr(expression))
-        End Sub
-
-        Public Sub AppendWhere(column As String, value As Object)
-            wheres.Add(column & " = " & AddValue(value))
-        End Sub
-
-        ''' <summary>A condition on a positional parameter; without its number, on the next one.</summary>
-        Public Sub AppendWhereParameter(column As String, Optional parameterNumber As Integer = 0)
-            If parameterNumber = 0 Then parameterNumber = wheres.Count + 1
-            wheres.Add(column & " = @P" & parameterNumber)
-        End Sub
-
-        Public Sub AppendWhereParameter(column As String, op As Operators, parameterNumber As Integer)
-            wheres.Add(column & If(op = Operators.Greater, " > ", If(op = Operators.Less, " < ", If(op = Operators.NotEqual, " <> ", " = "))) & "@P" & parameterNumber)
-        End Sub
-
-        Public Function ToSql() As String Implements ISqlBuilder.ToSql
-            Return "update " & Table & " set " & String.Join(", ", sets) & If(wheres.Count = 0, "", " where " & String.Join(" and ", wheres))
-        End Function
-    End Class
-
     Partial Public Class DeleteBuilder
         Public Property From As String
             Get
@@ -595,14 +502,6 @@ Namespace Exact.Core
 
         Public Function FormatNumber(value As Object, decimals As Integer, leadingDigit As Boolean, parentheses As Boolean, groupDigits As Boolean) As String
             Return CDbl(value).ToString(If(groupDigits, "N", "F") & decimals, System.Globalization.CultureInfo.InvariantCulture)
-        End Function
-    End Class
-
-    Partial Public NotInheritable Class Tools
-        ''' <summary>A human ID as shown to people: the number without leading zeros or spaces.</summary>
-        Public Shared Function FormatHumanID(value As Object) As String
-            If value Is Nothing Then Return ""
-            Return CStr(value).Trim().TrimStart("0"c)
         End Function
     End Class
 

@@ -8,21 +8,18 @@ Namespace Exact.Core
 
     Partial Public NotInheritable Class Registrations
         Public Shared Function Find(kind As String, name As String) As List(Of Type)
-            Dim result As New List(Of Type)
-            Dim folder = Path.Combine(HostDatabase.WebRoot, "App_Data", "registrations")
-            If Not Directory.Exists(folder) Then Return result
-            For Each f In Directory.GetFiles(folder, "*.reg").OrderBy(Function(x) x)
-                For Each line In File.ReadAllLines(f)
-                    Dim parts = line.Split({" "c, ControlChars.Tab}, 3, StringSplitOptions.RemoveEmptyEntries)
-                    If parts.Length < 3 OrElse parts(0).StartsWith("#") Then Continue For
-                    If parts(0).Equals(kind, StringComparison.OrdinalIgnoreCase) AndAlso parts(1).Equals(name, StringComparison.OrdinalIgnoreCase) Then
-                        Dim t = Type.GetType(parts(2).Trim(), True, True)
-                        result.Add(t)
-                    End If
-                Next
-            Next
-            Return result
+            Return Lines(kind, name).Select(AddressOf Load).ToList()
         End Function
+
+        ''' <summary>A registered class, "Namespace.Class, Assembly": from the loaded assemblies, else from the web root's bin.</summary>
+        Private Shared Function Load(className As String) As Type
+            Dim t = Type.GetType(className, False, True)
+            If t IsNot Nothing Then Return t
+            Dim parts = className.Split(","c)
+            Dim asm = Reflection.Assembly.LoadFrom(Path.Combine(HostDatabase.WebRoot, "bin", parts(1).Trim() & ".dll"))
+            Return asm.GetType(parts(0).Trim(), True, True)
+        End Function
+
     End Class
 
 End Namespace

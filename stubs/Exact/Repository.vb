@@ -10,6 +10,8 @@ Namespace Exact.Repository
         Updating
         ForUpdate
         Optimistic
+        Edit
+        RowForUpdate
         EditLock
         Update
         WriteNoWait
@@ -18,6 +20,7 @@ Namespace Exact.Repository
 
     Public Enum EREditOptions
         None
+        Normal
         EditOnly
     End Enum
 
@@ -37,13 +40,11 @@ Namespace Exact.Repository
         Private ReadOnly columns As List(Of (Name As String, Type As String, NotNull As Boolean, HasDefault As Boolean, Key As Boolean))
         Public ReadOnly Props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
         Private isNew As Boolean
-        Private ReadOnly table As String
 
         Public Sub New(env As Environment, entity As String)
             Me.env = env
             Me.Entity = entity
-            table = TableOf(entity)
-            columns = env.Connection.TableColumns(table)
+            columns = env.Connection.TableColumns(Table)
             If columns.Count = 0 Then Throw New ArgumentException("Unknown entity: " & entity)
             For Each c In columns
                 props(c.Name) = New Prop With {.Name = c.Name, .BasicType = BasicTypeOf(c.Type)}
@@ -91,12 +92,14 @@ Namespace Exact.Repository
             Dim key = columns.First(Function(c) c.Key)
             If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString()
             NewRecordValues()
-            If TypeOf a Is String Then Prop(CStr(a)).Value = b
+            If TypeOf a Is String AndAlso HasProp(CStr(a)) Then props(CStr(a)).Value = b
             RunDefaults()
+            ' AddNew(prop, value) starts the record with that prop set.
+            If TypeOf a Is String AndAlso HasProp(CStr(a)) Then props(CStr(a)).Value = b
         End Sub
 
         Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
-            Dim row = env.Connection.QueryUnsecure("select * from " & table & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
+            Dim row = env.Connection.QueryUnsecure("select * from " & Table & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
             If row Is Nothing Then Return False
             isNew = False
             For i = 0 To columns.Count - 1
@@ -104,6 +107,7 @@ Namespace Exact.Repository
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
+            LoadRegisteredProps()
             DefaultRegisteredProps()
             Return True
         End Function
@@ -112,46 +116,62 @@ Namespace Exact.Repository
             Return v Is Nothing OrElse TypeOf v Is DBNull OrElse (TypeOf v Is String AndAlso String.IsNullOrWhiteSpace(CStr(v)))
         End Function
 
-        ''' <summary>Writes the record; False, with Errors filled, when a mandatory prop is empty.</summary>
+        ''' <summary>
+        ''' Writes the record; False, with Errors filled, when a rule refuses or a mandatory prop is
+        ''' empty. The rules process the written record; what they change is written too.
+        ''' </summary>
         Public Function Update(Optional SaveMessagesAsError As Boolean = False) As Boolean
             Errors.Clear()
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
-            If Not RunRules(If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))) Then Return False
+            Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
+            If Not RunRules(mode) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
                     Errors.Add(env.Term.ConstructTerm(1795, "Mandatory", 0, ":" & c.Name))
                 End If
             Next
             If Errors.Count > 0 Then Return False
-            Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
             BeginWrite()
+            Dim written As Dictionary(Of String, Object)
             Try
-            Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
-            Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
-            If isNew Then
-                env.Connection.ExecUnsecure("insert into " & table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
-                If props(KeyName).Value Is Nothing Then props(KeyName).Value = env.Connection.QueryUnsecure("select last_insert_rowid()", Nothing, EDLQueryOptions.SingleValue)
-                isNew = False
-            Else
-                values.Add(props(KeyName).Value)
-                env.Connection.ExecUnsecure("update " & table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
-            End If
+                written = WriteColumns()
             Catch
                 CancelWrite()
                 Throw
             End Try
-            If Not EndWrite(mode) Then Return False
+            If Not ProcessWrite(mode) Then Return False
+            If Rules.Count > 0 Then
+                PullProps()
+                If written.Any(Function(w) Not Exact.Repository.Prop.SameValue(w.Value, props(w.Key).Value)) Then WriteColumns()
+            End If
+            SaveRegisteredProps()
+            CommitWrite()
             For Each p In props.Values
                 p.Original = p.Value
             Next
             Return True
         End Function
 
+        ''' <summary>Inserts or updates the entity's row; gives the values written by column.</summary>
+        Private Function WriteColumns() As Dictionary(Of String, Object)
+            Dim written = columns.Where(Function(c) Not (isNew AndAlso props(c.Name).Value Is Nothing)).ToList()
+            Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
+            If isNew Then
+                env.Connection.ExecUnsecure("insert into " & Table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
+                If props(KeyName).Value Is Nothing Then props(KeyName).Value = env.Connection.QueryUnsecure("select last_insert_rowid()", Nothing, EDLQueryOptions.SingleValue)
+                isNew = False
+            Else
+                values.Add(props(KeyName).Value)
+                env.Connection.ExecUnsecure("update " & Table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
+            End If
+            Return written.ToDictionary(Function(c) c.Name, Function(c) props(c.Name).Value)
+        End Function
+
         Public Function Delete() As Boolean
             RunDelete()
-            env.Connection.ExecUnsecure("delete from " & table & " where " & KeyName & " = @P1", props(KeyName).Value)
+            env.Connection.ExecUnsecure("delete from " & Table & " where " & KeyName & " = @P1", props(KeyName).Value)
             Return True
         End Function
     End Class

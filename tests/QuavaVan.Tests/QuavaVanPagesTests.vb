@@ -63,7 +63,8 @@ Public Class QuavaVanPagesTests
             NewRule(web, "Description", "To n8n", "Action", "N", "N8nConnection", "Local", "N8nPath", "webhook/request", "N8nBody", "{""id"": @ID, ""description"": ""@Description"", ""changed"": @_Description_Changed}")
             SaveRequest(web, "Trip to Delft")
             Assert.Empty(web.Messages())
-            Assert.Equal({"/webhook/request {""id"": 1, ""description"": ""Trip to Delft"", ""changed"": 1}"}, hook.Received.Select(Function(r) r.Path & " " & r.Body))
+            Dim id = CStr(Query("select ID from Absences").Single())
+            Assert.Equal({"/webhook/request {""id"": """ & id & """, ""description"": ""Trip to Delft"", ""changed"": 1}"}, hook.Received.Select(Function(r) r.Path & " " & r.Body))
             Assert.Equal("secret", hook.Received.Single().Headers("X-Key"))
         Finally
             hook.Stop()
@@ -76,7 +77,7 @@ Public Class QuavaVanPagesTests
         web.Post(Fields("Action", "1", "ComponentName", "Request"))
         Assert.Contains("Created _AlreTor_Request", web.Messages())
         Assert.Contains(">_AlreTor_Request<", web.Get("QuavaVanTables.aspx"))
-        Call New Exact.Core.Environment().Connection.ExecUnsecure("create procedure dbo.spCheckRequest @ID int, @SessionID uniqueidentifier as insert into _AlreTor_Request (ID, RequestComments, _BCAction, _Session) values (@ID, concat('Checked: ', (select Description from Absences where ID = @ID)), 1, @SessionID);")
+        Call New Exact.Core.Environment().Connection.ExecUnsecure("create procedure dbo.spCheckRequest @ID uniqueidentifier, @SessionID uniqueidentifier as insert into _AlreTor_Request (ID, RequestComments, _BCAction, _Session) values (@ID, concat('Checked: ', (select Description from Absences where ID = @ID)), 1, @SessionID);")
         Dim rule = Fields("Description", "Check requests", "PageID", RequestPage, "Action", "T", "MessageTiming", "S", "Connection", "Synergy", "SortOrder", "0", "Active", "1", "Criteria", "@RequestComments is null")
         web.Get("QuavaVanVerification.aspx?BCAction=0")
         web.Post(rule)

@@ -14,9 +14,10 @@ Public Class QuavaVanRulesTests
         NewRule(web, "Description", "Renamed", "Criteria", "@_Description_Changed = 1 and @Prev_Description = 'Draft'", "Message", "Was @Prev_Description, now @Description")
         SaveRequest(web, "Draft")
         Assert.Empty(web.Messages())
-        SaveRequest(web, "Final", 1)
+        Dim id = Query("select ID from Absences").Single()
+        SaveRequest(web, "Final", id)
         Assert.Equal({"Easy Verify Demo Mode - Was Draft, now Final"}, web.Messages())
-        SaveRequest(web, "Draft", 1)
+        SaveRequest(web, "Draft", id)
         Assert.Empty(web.Messages())
         Assert.Equal({"Draft"}, Query("select Description from Absences").Cast(Of String))
     End Sub
@@ -45,17 +46,19 @@ Public Class QuavaVanRulesTests
         Dim env As New Exact.Core.Environment()
         Dim conn = env.Connection
         conn.QueryUnsecure("exec dbo.spQuavaVan_CreateTable @P1", "Request")
-        conn.ExecUnsecure("insert into Absences (ID, Type, EmpID, Description, RequestComments) values (5, 1, 2, 'Old', 'Keep')")
+        Dim known = Guid.NewGuid().ToString()
+        conn.ExecUnsecure("insert into Absences (ID, Type, EmpID, Description, RequestComments) values (@P1, 1, 2, 'Old', 'Keep')", known)
         Dim session = Guid.NewGuid()
         Dim insert = "insert into _AlreTor_Request (ID, Description, RequestComments, _BCAction, _UpdateColumns, _SkipNulls, _SortOrder, _Session) values (@P1, @P2, @P3, @P4, @P5, @P6, @P7, @P8)"
-        conn.ExecUnsecure(insert, New Object() {5, "New text", Nothing, 1, "Description, RequestComments", True, 1, session})
+        conn.ExecUnsecure(insert, New Object() {known, "New text", Nothing, 1, "Description, RequestComments", True, 1, session})
         conn.ExecUnsecure(insert, New Object() {Nothing, "Added", "By table", 0, Nothing, False, 2, session})
-        conn.ExecUnsecure(insert, New Object() {99, "Nowhere", Nothing, 1, Nothing, False, 3, session})
-        conn.ExecUnsecure(insert, New Object() {5, "Other run", Nothing, 1, Nothing, False, 4, Guid.NewGuid()})
+        Dim missing = Guid.NewGuid().ToString()
+        conn.ExecUnsecure(insert, New Object() {missing, "Nowhere", Nothing, 1, Nothing, False, 3, session})
+        conn.ExecUnsecure(insert, New Object() {known, "Other run", Nothing, 1, Nothing, False, 4, Guid.NewGuid()})
         Dim failure = Assert.ThrowsAny(Of Exception)(Sub() Call New QuavaVan.General.ExecuteTableHelper(env).ExecuteTable("_AlreTor_Request", session))
         Assert.Contains("Not found", failure.Message)
         Assert.Equal({"Added/By table", "New text/Keep"}, Query("select concat(Description, '/', RequestComments) from Absences order by Description").Cast(Of String))
-        Assert.Equal({"1", "1", "2 Not found: Request 99", "0"}, Query("select trim(concat(_Status, ' ', _ErrorMessage)) from _AlreTor_Request order by _SortOrder").Cast(Of String))
+        Assert.Equal({"1", "1", "2 Not found: Request " & missing, "0"}, Query("select trim(concat(_Status, ' ', _ErrorMessage)) from _AlreTor_Request order by _SortOrder").Cast(Of String))
         Assert.Throws(Of ArgumentException)(Sub() Call New QuavaVan.General.ExecuteTableHelper(env).ExecuteTable("Absences", session))
     End Sub
 End Class

@@ -24,9 +24,14 @@ Friend Module Web
         web.Post(form)
     End Sub
 
-    Friend Sub SaveRequest(web As HostSession, description As String, Optional id As Integer = 0)
-        web.Get(If(id = 0, "WflRequest.aspx?BCAction=0", "WflRequest.aspx?BCAction=1&ID=" & id))
-        web.Post(Fields("BCAction", "Save", "Description", description, "EmpID", "2", "Type", "1"))
+    Friend Sub SaveRequest(web As HostSession, description As String, Optional id As Object = Nothing)
+        web.Get(If(id Is Nothing, "WflRequest.aspx?BCAction=0", "WflRequest.aspx?BCAction=1&ID=" & CStr(id)))
+        ' The page's fields as the browser posts them, with the request's own values.
+        Dim form = Regex.Matches(web.Html, "<input type=""text"" id=""(\w+)"" name=""\w+"" value=""([^""]*)""").Cast(Of Match).ToDictionary(Function(m) m.Groups(1).Value, Function(m) HttpUtility.HtmlDecode(m.Groups(2).Value))
+        For Each kv In Fields("BCAction", "Save", "Description", description, "EmployeeID", "2", "Type", "1")
+            form(kv.Key) = kv.Value
+        Next
+        web.Post(form)
     End Sub
 
     Friend Function Query(sql As String) As Object()

@@ -33,6 +33,8 @@ Namespace Exact.Web.UI.Controls
         Insert = Save
         Update = Save
         Copy = 7
+        Add = 0
+        View = 1
     End Enum
 
     Public Enum ListViewMode
@@ -263,6 +265,9 @@ Namespace Exact.Web.UI.Controls
                 ' A field that the page makes and fills while it loads keeps its value when the form did not hold it yet.
                 If Value IsNot Nothing AndAlso Page.Request.Form(UniqueID) Is Nothing Then Return
                 LoadPosted()
+            ElseIf Page IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.Request.QueryString(ID)) Then
+                ' A field takes its first value from the query parameter of its name.
+                Value = Page.Request.QueryString(ID)
             ElseIf ValidationDefault IsNot Nothing Then
                 Value = ValidationDefault
             End If
@@ -359,7 +364,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
-            writer.Write("<input type=""checkbox"" value=""1""" & InputAttributes().Replace(" readonly", " onclick=""return false""") & If(mChecked, " checked", "") & "/>")
+            writer.Write("<input type=""checkbox"" value=""on""" & InputAttributes().Replace(" readonly", " onclick=""return false""") & If(mChecked, " checked", "") & "/>")
         End Sub
     End Class
 

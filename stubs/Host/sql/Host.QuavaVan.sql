@@ -27,7 +27,7 @@ insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (1, 'res_id'
 insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (1, 'fullname', 'Name', 0);
 insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (1, 'blocked', 'Blocked', 3);
 insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (1, 'emp_stat', 'Status', 0);
-insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (2, 'ID', 'Request', 1);
+insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (2, 'ID', 'Request', 5);
 insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (2, 'Type', 'Type', 1);
 insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (2, 'EmpID', 'Employee', 1);
 insert into EbcProps (CompId, PropName, Caption, PropTypeId) values (2, 'Description', 'Description', 0);

@@ -1,27 +1,10 @@
 -- Host tables and columns that RalnoNo's merge reads and writes: documents and their attachments,
 -- the people's details that a merge offers as person and manager fields, and the codes behind them.
-create table BacoDiscussions (ID uniqueidentifier not null primary key, HID int not null, Subject nvarchar(255) null, Type int not null, Version int null,
-  Document varbinary(max) null, Filename nvarchar(255) null, ProjectNr nvarchar(30) null, Class_01 nvarchar(30) null, Item nvarchar(30) null,
-  Associate uniqueidentifier null, AccContactID uniqueidentifier null, SecurityLevel int not null default 10, Person int null, OpportunityID int null,
-  Tags nvarchar(max) null, SysCreated datetime null, SysModified datetime null);
-create table Attachments (ID uniqueidentifier not null primary key, Entity nvarchar(40) not null, EntityType int not null, VersionID int null,
-  Attachment varbinary(max) null, AttachmentFileName nvarchar(255) null, AttachmentFileExtension nvarchar(10) null);
-create table RequestTasks (RequestID int not null, EmpID int not null);
 
 alter table BacoDiscussionFixedTypes add It_UseNumber int not null default 0;
-alter table BacoDiscussionFixedTypes add Fi_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add Opportunity_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add Sms_Contract_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add Sms_Config_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add VersionType char(1) not null default 'N';
-alter table BacoDiscussionFixedTypes add Pr_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add As_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add It_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add Ac_Use int not null default 0;
-alter table BacoDiscussionFixedTypes add Re_Use int not null default 0;
-insert into BacoDiscussionFixedGroups (ID, Description) values (1, 'General');
-insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (1, 1, 'Template');
-insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (2, 1, 'Letter');
+insert into BacoDiscussionFixedGroups (ID, Description) values (2, 'General');
+insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (1, 2, 'Template');
+insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (2, 2, 'Letter');
 
 alter table humres add usr_id nvarchar(20) null;
 alter table humres add repto_id int null;
@@ -29,7 +12,6 @@ alter table humres add initialen nvarchar(10) null;
 alter table humres add first_name nvarchar(50) null;
 alter table humres add middle_name nvarchar(20) null;
 alter table humres add sur_name nvarchar(50) null;
-alter table humres add mail nvarchar(100) null;
 alter table humres add telnr_werk nvarchar(30) null;
 alter table humres add signature varbinary(max) null;
 alter table humres add freefield1 nvarchar(60) null;
@@ -47,11 +29,6 @@ alter table humres add freefield12 nvarchar(60) null;
 alter table humres add freefield13 nvarchar(60) null;
 alter table humres add freefield14 nvarchar(60) null;
 alter table humres add freefield15 nvarchar(60) null;
-alter table humres add freefield16 bit not null default 0;
-alter table humres add freefield17 bit not null default 0;
-alter table humres add freefield18 bit not null default 0;
-alter table humres add freefield19 bit not null default 0;
-alter table humres add freefield20 bit not null default 0;
 alter table humres add costcenter nvarchar(8) null;
 alter table humres add kstdr_code nvarchar(8) null;
 alter table humres add job_title nvarchar(8) null;

@@ -4,23 +4,22 @@
 <head><title>Host - request</title></head>
 <body>
 <form id="Baco" runat="server">
-<ex:CardControl ID="Card" runat="server">
-  <ex:Header ID="hdr" runat="server" Caption="Request" />
-  <ex:ButtonBar ID="Buttons" runat="server">
-    <ex:Button ID="btnSave" runat="server" Caption="Save" Action="Save" />
-    <ex:Button ID="btnClose" runat="server" Caption="Close" navigateURL="TopMenu.aspx" />
-  </ex:ButtonBar>
-  <ex:BCErrorMessages ID="errMsg" runat="server" />
-  <ex:BCDataSource ID="bc" runat="server" Entity="Request" ErrorMessages="errMsg" />
-  <div class="ScrollableContent">
-    <ex:CardField ID="cfEmpID" runat="server" Caption="Employee"><ex:InputField ID="EmpID" runat="server" /></ex:CardField>
-    <ex:CardField ID="cfType" runat="server" Caption="Type"><ex:InputField ID="Type" runat="server" /></ex:CardField>
-    <ex:CardField ID="cfDescription" runat="server" Caption="Description"><ex:InputField ID="Description" runat="server" /></ex:CardField>
-    <ex:CardField ID="cfFreeTextField_03" runat="server" Caption="Project code"><ex:InputField ID="FreeTextField_03" runat="server" /></ex:CardField>
-    <ex:CardField ID="cfRequestComments" runat="server" Caption="Comments"><ex:MemoField ID="RequestComments" runat="server" /></ex:CardField>
-  </div>
+  <ex:BCDataSource ID="bc" runat="server" Entity="Request" ErrorMessages="ErrorMsg" />
+  <h1>Request</h1>
+  <ex:BCErrorMessages ID="ErrorMsg" runat="server" />
+  <table>
+    <tr><td>Type</td><td><ex:InputField ID="Type" runat="server" /></td></tr>
+    <tr><td>Employee</td><td><ex:InputField ID="EmployeeID" runat="server" /></td></tr>
+    <tr><td>Description</td><td><ex:InputField ID="Description" runat="server" /></td></tr>
+    <tr><td>Start</td><td><ex:InputField ID="StartDate" runat="server" /></td></tr>
+    <tr><td>End</td><td><ex:InputField ID="EndDate" runat="server" /></td></tr>
+    <tr><td>Status</td><td><ex:InputField ID="Status" runat="server" /></td></tr>
+    <tr><td>Location</td><td><ex:InputField ID="FreeTextField_01" runat="server" /></td></tr>
+    <tr><td>Contact</td><td><ex:InputField ID="CustomerContactID" runat="server" /></td></tr>
+    <tr><td>Comments</td><td><ex:MemoField ID="RequestComments" runat="server" /></td></tr>
+  </table>
+  <ex:Button ID="btnSave" runat="server" Caption="Save" Action="Save" />
   <table class="WorkflowBlock"><tr><td>Workflow</td></tr></table>
-</ex:CardControl>
 </form>
 </body>
 </html>
