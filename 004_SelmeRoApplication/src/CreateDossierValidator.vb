@@ -50,7 +50,7 @@ Public Module CreateDossierValidator
 
         If Dossier.Signers IsNot Nothing AndAlso Dossier.Signers.Count > 0 Then
             For Each Signer As Signer In Dossier.Signers
-                If Signer.Role = SignerRoles.Manager Then
+                If Signer.Role = SignerRoles.Approver Then
                     If Not Dossier.SigningSequence = Nothing Then
                         ' A manager has a role that proceeds a free for all signing flow
                         returnValue.Errors.Add(New PropertyValidationResult() With {
@@ -106,7 +106,7 @@ Public Module CreateDossierValidator
                                                            })
                                     End If
 
-                                ElseIf CSigner.Type = FieldTypes.SignaturePlaceholder Then
+                                ElseIf CSigner.Type = FieldTypes.Signature Then
                                     'Validate signature placeholder
                                     HasDefaultFields = True
                                 End If
@@ -114,7 +114,7 @@ Public Module CreateDossierValidator
 
                         End If
 
-                        ' When a place-for-signature is given (CSigner.Type = FieldTypes.SignaturePlaceholder), it is not mandatory to add fields
+                        ' When a place-for-signature is given (CSigner.Type = FieldTypes.Signature), it is not mandatory to add fields
                         If HasDefaultFields = False Then
 
                             returnValue.Errors.Add(New PropertyValidationResult() With {

@@ -252,7 +252,7 @@ Friend Module Stiply2Model
             Case "cc"
                 Return SignerRoles.CC
             Case "dc"
-                Return SignerRoles.DataCollector
+                Return SignerRoles.DC
             Case "signer"
                 Return SignerRoles.Signer
             Case "approver"
@@ -272,7 +272,7 @@ Friend Module Stiply2Model
             Case "idin"
                 Return AuthenticationMethods.iDin
             Case "idincomplete"
-                Return AuthenticationMethods.iDinIncomplete
+                Return AuthenticationMethods.iDinComplete
             Case Else
                 Return AuthenticationMethods.None
         End Select
@@ -331,11 +331,11 @@ Friend Module Stiply2Model
         ' later throws until it is listed here.
         Select Case Status
             Case "all_merged"
-                Return DossierStatus.all_merged
+                Return DossierStatus.AllMerged
             Case "all_sealed"
-                Return DossierStatus.all_sealed
+                Return DossierStatus.AllSealed
             Case "all_signed"
-                Return DossierStatus.all_signed
+                Return DossierStatus.AllSigned
             Case "canceled"
                 Return DossierStatus.canceled
             Case "completed"
@@ -345,7 +345,7 @@ Friend Module Stiply2Model
             Case "failed"
                 Return DossierStatus.failed
             Case "proof_document_created"
-                Return DossierStatus.proof_document_created
+                Return DossierStatus.ProofDocumentCreated
             Case "published"
                 Return DossierStatus.published
             Case "purged"

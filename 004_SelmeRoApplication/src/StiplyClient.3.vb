@@ -110,7 +110,7 @@ Partial Public Class StiplyClient
 			' A pending dossier whose ExpiresAt has passed is reported as Canceled, with
 			' CanceledAt set to ExpiresAt. GetDossier applies the same rule. The comparison is
 			' against local DateTime.Now.
-			If DossierToReturn.Status = DossierStatus.Pending Then
+			If DossierToReturn.Status = DossierStatus.Published Then
 				If DossierToReturn.ExpiresAt < DateTime.Now Then
 					DossierToReturn.Status = DossierStatus.Canceled
 					DossierToReturn.CanceledAt = DossierToReturn.ExpiresAt
@@ -171,7 +171,7 @@ Partial Public Class StiplyClient
 			Dim result = Await ExecuteTask(URLs.GetDossier, Net.Http.HttpMethod.Get, New ExecuteParams With {.DossierID = DossierID})
 			Dim response as Models.GetSignRequestResponse = JSON.Deserialize(Of Models.GetSignRequestResponse)(result)
 			Dim tmp As Read.Dossier = Stiply2Model.Map(response)
-			If tmp.Status = DossierStatus.Pending Then
+			If tmp.Status = DossierStatus.Published Then
 				If tmp.ExpiresAt < DateTime.Now Then
 					tmp.Status = DossierStatus.Canceled
 					tmp.CanceledAt = tmp.ExpiresAt

@@ -1,12 +1,9 @@
 Public Class Settings
     ''' <summary>
-    ''' The base address is fixed; setting Environment does not change it here.
+    ''' The base address, ending with a slash; setting Environment does not change it here. A
+    ''' caller may point it elsewhere.
     ''' </summary>
-    Public ReadOnly Property URL As String
-        Get
-            Return "https://api.stiply.nl/"
-        End Get
-    End Property
+    Public Property URL As String = "https://api.stiply.nl/"
 
     Public Property ClientID As Integer
     Public Property ClientSecret As String

@@ -1,4 +1,17 @@
 Namespace Read
+    ''' <summary>
+    ''' A document of a dossier as listed by the service, with its content once downloaded.
+    ''' </summary>
+    Public Class Document
+        Public Property Id As Integer
+        Public Property Name As String
+        Public Property Filename As String
+        Public Property FileSize As Integer
+        Public Property CreatedAt As DateTime
+        Public Property UpdatedAt As DateTime
+        Public Property Document As Byte()
+    End Class
+
     Public Class DocumentBytes
         Public Property MimeType As String
         Public Property FileName As String
