@@ -8,3 +8,14 @@ Public Class DeleteDossierInfo
 	''' </summary>
 	Public Property Signees As List(Of DeleteDossierInfoSignee)
 End Class
+
+''' <summary>
+''' A signee of a dossier to delete: ID is the service's signer id, ExternalKey the ID of the
+''' signer request.
+''' </summary>
+Public Class DeleteDossierInfoSignee
+	Public Property ID As Integer
+	Public Property ExternalKey As String
+	Public Property Name As String
+	Public Property Email As String
+End Class

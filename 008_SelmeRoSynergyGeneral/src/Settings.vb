@@ -29,6 +29,7 @@ Public Module Settings
     Public Const SETTING_PROXY_ADDRESS As String = "AlreTorSelmeRoProxyAddress"
     Public Const SETTING_PROXY_USER As String = "AlreTorSelmeRoProxyUser"
     Public Const SETTING_PROXY_PASS As String = "AlreTorSelmeRoProxyPass"
+    Public Const SETTING_URL As String = "AlreTorSelmeRoURL"
 
     Public Const FREEFIELD_DOSSIERID As String = "FreeTextField_15"
     Public Const FREEFIELD_SIGNERID As String = "FreeTextField_15"

@@ -61,6 +61,10 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                 ' values stored in the OAuth JSON.
                 .ClientID = CInt(vElement(ConnectionFields.ClientId))
                 .ClientSecret = CStr(vElement(ConnectionFields.Secret))
+                ' The service's address comes from the host setting when one is stored, else
+                ' the model's own.
+                Dim vURL As String = env.Setting(SettingType.Global, Settings.SETTING_URL, "")
+                .URL = If(String.IsNullOrWhiteSpace(vURL), New Models.Settings().URL, vURL)
             End With
 
             If _Clients.ContainsKey(ConnectionId) Then
@@ -251,17 +255,17 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
 
         ' Any number of terms-and-conditions attachments is logged as a 0/1 flag. Those
         ' attachments are left out of DocumentAttachmentCount.
-        Dim vNumberOfTermsAndConditions = Dossier.Dossier.Attachments.Where(Function(x) x.Type = Enums.AttachmentTypes.GeneralTermsAndConditions).Count
+        Dim vNumberOfTermsAndConditions = Dossier.Dossier.Attachments.Where(Function(x) x.Type = Enums.AttachmentTypes.Terms).Count
         If vNumberOfTermsAndConditions > 1 Then vNumberOfTermsAndConditions = 1
 
         qb.AppendField("DocumentSignCount", Dossier.Dossier.Documents.Count)
-        qb.AppendField("DocumentAttachmentCount", Dossier.Dossier.Attachments.Where(Function(x) x.Type <> Enums.AttachmentTypes.GeneralTermsAndConditions).Count)
+        qb.AppendField("DocumentAttachmentCount", Dossier.Dossier.Attachments.Where(Function(x) x.Type <> Enums.AttachmentTypes.Terms).Count)
         qb.AppendField("HasGeneralConditions", vNumberOfTermsAndConditions)
 
         ' Only signers in the Signer or PV role are counted per authentication method.
-        Dim vSMSSignerCount = Dossier.Dossier.Signers.Where(Function(x) (x.Role = Enums.SignerRoles.Signer OrElse x.Role = Enums.SignerRoles.PV) AndAlso x.AuthenticationMethod = Enums.AuthenticationMethods.SMS).Count
-        Dim viDinSignerCount = Dossier.Dossier.Signers.Where(Function(x) (x.Role = Enums.SignerRoles.Signer OrElse x.Role = Enums.SignerRoles.PV) AndAlso x.AuthenticationMethod = Enums.AuthenticationMethods.IDIN).Count
-        Dim viDinSignerCompletedCount = Dossier.Dossier.Signers.Where(Function(x) (x.Role = Enums.SignerRoles.Signer OrElse x.Role = Enums.SignerRoles.PV) AndAlso x.AuthenticationMethod = CType(3, Enums.AuthenticationMethods)).Count
+        Dim vSMSSignerCount = Dossier.Dossier.Signers.Where(Function(x) (x.Role = Enums.SignerRoles.Signer OrElse x.Role = Enums.SignerRoles.Approver) AndAlso x.AuthenticationMethod = Enums.AuthenticationMethods.SMS).Count
+        Dim viDinSignerCount = Dossier.Dossier.Signers.Where(Function(x) (x.Role = Enums.SignerRoles.Signer OrElse x.Role = Enums.SignerRoles.Approver) AndAlso x.AuthenticationMethod = Enums.AuthenticationMethods.IDIN).Count
+        Dim viDinSignerCompletedCount = Dossier.Dossier.Signers.Where(Function(x) (x.Role = Enums.SignerRoles.Signer OrElse x.Role = Enums.SignerRoles.Approver) AndAlso x.AuthenticationMethod = CType(3, Enums.AuthenticationMethods)).Count
 
         qb.AppendField("SMSCount", vSMSSignerCount)
         qb.AppendField("iDinCount", viDinSignerCount)
@@ -355,7 +359,7 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
 
             Dim vDossierCompleted As Boolean = False
 
-            If vDossierRead.Status = Models.Enums.DossierStatus.Completed_All_signed Then
+            If vDossierRead.Status = Models.Enums.DossierStatus.Completed Then
 
                 RequestThrottling(True)
                 vResultDocs = client.DownloadAllDocuments(vDossierRead.Id).GetAwaiter.GetResult
@@ -364,7 +368,7 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                     ' A fully signed dossier only counts as completed once the proof document
                     ' is among the downloads. Without it nothing is stored and the request
                     ' stays open, so a later run picks it up again.
-                    If vResultDocs.Exists(Function(x) x.DocumentType = ResultDocument.DocumentTypes.Proof) Then
+                    If vResultDocs.Exists(Function(x) x.DocumentType = ResultDocument.DocumentTypes.ProofDocument) Then
                         vDossierCompleted = True
                     Else
                         vDossierCompleted = False
@@ -375,12 +379,12 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                             Select Case vFile.DocumentType
                                 ' Signer attachments are skipped here. They are stored on each
                                 ' signer's own record in the loop below.
-                                Case ResultDocument.DocumentTypes.SignerAttachment
+                                Case ResultDocument.DocumentTypes.Attachment
 
-                                Case ResultDocument.DocumentTypes.Proof
+                                Case ResultDocument.DocumentTypes.ProofDocument
                                     vDocFunctions.InsertDocumentAttachment(vRequestID, 4, "Proof.pdf", vFile.Document)
 
-                                Case ResultDocument.DocumentTypes.SignedDossier
+                                Case ResultDocument.DocumentTypes.ZIP
                                     vDocFunctions.InsertDocumentAttachment(vRequestID, 4, "Dossier.zip", vFile.Document)
 
                                 Case Else
@@ -392,9 +396,9 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                 End If
 
             ElseIf vDossierRead.Status = Models.Enums.DossierStatus.Expired OrElse
-                    vDossierRead.Status = Models.Enums.DossierStatus.Manual_cancelled OrElse
+                    vDossierRead.Status = Models.Enums.DossierStatus.Canceled OrElse
                     vDossierRead.Status = Models.Enums.DossierStatus.Rejected OrElse
-                    vDossierRead.Status = Models.Enums.DossierStatus.Withdrawn Then
+                    vDossierRead.Status = Models.Enums.DossierStatus.Purged Then
                 vDossierCompleted = True
             End If
 
@@ -409,10 +413,10 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                     RequestThrottling()
                     Dim vDossierSigner = client.GetSigner(vDossierRead.Id, vSigner.ID).GetAwaiter.GetResult
 
-                    If vDossierRead.Status = Models.Enums.DossierStatus.Completed_All_signed AndAlso
+                    If vDossierRead.Status = Models.Enums.DossierStatus.Completed AndAlso
                         vResultDocs IsNot Nothing AndAlso vResultDocs.Count > 0 Then
                         For Each vDoc In vResultDocs
-                            If vDoc.DocumentType = ResultDocument.DocumentTypes.SignerAttachment AndAlso vDoc.SignerID = vSigner.ID Then
+                            If vDoc.DocumentType = ResultDocument.DocumentTypes.Attachment AndAlso vDoc.SignerID = vSigner.ID Then
                                 ' If the attachment name matches one of the signer record's
                                 ' three upload descriptions, its position prefixes the
                                 ' filename. Example: a match on FreeTextField_08 stores "2.
@@ -454,7 +458,7 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                                 ' Status 4 marks the signer as finished when the dossier is
                                 ' fully signed, or when the signer's last action shows their
                                 ' own part is done.
-                                If vDossierRead.Status = Models.Enums.DossierStatus.Completed_All_signed OrElse
+                                If vDossierRead.Status = Models.Enums.DossierStatus.Completed OrElse
                                     vSignerProgress.Action = "completed" OrElse
                                     vSignerProgress.Action = "mail_signed_doc_to_signer_sent" OrElse
                                     vSignerProgress.Action = "document_fields_filled" Then
@@ -462,8 +466,8 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                                     .Prop("Status").Value = 4
 
                                 ElseIf vDossierRead.Status = Models.Enums.DossierStatus.Expired OrElse
-                                        vDossierRead.Status = Models.Enums.DossierStatus.Manual_cancelled OrElse
-                                        vDossierRead.Status = Models.Enums.DossierStatus.Withdrawn Then
+                                        vDossierRead.Status = Models.Enums.DossierStatus.Canceled OrElse
+                                        vDossierRead.Status = Models.Enums.DossierStatus.Purged Then
                                     ' Fills CanceledAt when the service left it empty, because
                                     ' the request update below reads it for the dossier's
                                     ' StartDateActual.
@@ -498,13 +502,13 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                 ' Request status follows the dossier outcome: 4 for fully signed, and 2 for
                 ' expired, cancelled, withdrawn or rejected. The log row is marked to match.
                 If vDossierCompleted Then
-                    If vDossierRead.Status = Models.Enums.DossierStatus.Completed_All_signed Then
+                    If vDossierRead.Status = Models.Enums.DossierStatus.Completed Then
                         LogTable_Update(vDossierRead.Id, LogResults.Completed)
                         .Prop("Status").Value = 4
 
                     ElseIf vDossierRead.Status = Models.Enums.DossierStatus.Expired OrElse
-                            vDossierRead.Status = Models.Enums.DossierStatus.Manual_cancelled OrElse
-                        vDossierRead.Status = Models.Enums.DossierStatus.Withdrawn OrElse
+                            vDossierRead.Status = Models.Enums.DossierStatus.Canceled OrElse
+                        vDossierRead.Status = Models.Enums.DossierStatus.Purged OrElse
                             vDossierRead.Status = Models.Enums.DossierStatus.Rejected Then
                         LogTable_Update(vDossierRead.Id, LogResults.Rejected)
                         .Prop("Status").Value = 2
@@ -513,8 +517,8 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                 End If
 
                 If vDossierRead.Status = Models.Enums.DossierStatus.Expired OrElse
-                    vDossierRead.Status = Models.Enums.DossierStatus.Manual_cancelled OrElse
-                        vDossierRead.Status = Models.Enums.DossierStatus.Withdrawn Then
+                    vDossierRead.Status = Models.Enums.DossierStatus.Canceled OrElse
+                        vDossierRead.Status = Models.Enums.DossierStatus.Purged Then
                     .Prop("FreeTextField_14").Value = "dossier_expired"
                     .Prop("FreeTextField_13").Value = ""
                     .Prop("StartDateActual").Value = vDossierRead.CanceledAt.Value
@@ -658,7 +662,7 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
         client.SendReminder(DossierID).GetAwaiter.GetResult()
 
         Dim qDossiersToUpdate As New Queries.GetDossiersToUpdate(env, False)
-        Dim vDossiersToUpdate As List(Of StatusUpdateDossierInfo) = qDossiersToUpdate.GetDossier(RequestID, RequestHID)
+        Dim vDossiersToUpdate As List(Of StatusUpdateDossierInfo) = qDossiersToUpdate.GetDossiersToUpdate(RequestID, RequestHID)
         If vDossiersToUpdate IsNot Nothing AndAlso vDossiersToUpdate.Count > 0 Then
             UpdateDossier(client, vDossiersToUpdate(0))
         End If

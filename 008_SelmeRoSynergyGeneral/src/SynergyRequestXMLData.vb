@@ -15,7 +15,7 @@ End Class
 ''' Member values follow declaration order; adding members only at the end keeps existing values
 ''' unchanged.
 ''' </summary>
-Public Enum SynergyRequestXMLDataColumns
+Public Enum SynergyRequestXMLDataColumnNames
 	HID
 	ID
 	ExternalKey
@@ -33,3 +33,12 @@ Public Enum SynergyRequestXMLDataColumns
 	''' </summary>
 	Name
 End Enum
+
+''' <summary>
+''' One column of a record read from a request's XML data.
+''' </summary>
+Public Class SynergyRequestXMLDataColumns
+	Public Property Name As String
+	Public Property Type As String
+	Public Property Value As String
+End Class

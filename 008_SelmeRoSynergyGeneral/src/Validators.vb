@@ -12,7 +12,7 @@ Public Module Validators
     ''' </summary>
     Public Function SelmeRoIsLicensed(ByRef env As Environment, ByRef errMsg As BCErrorMessages) As Boolean
         Dim licenseHelper As LicenseHelper = New LicenseHelper(env:=env)
-        Dim license As GarlaTor.General.Models.License.LicenseModule = licenseHelper.GetLicenseModule(GarlaTor.General.Models.License.Modules.SYNERGYSELMERO)
+        Dim license As GarlaTor.General.Models.License.LicenseModule = licenseHelper.GetLicenseModule(GarlaTor.General.Models.License.Modules.EasySign)
         If license IsNot Nothing AndAlso license.IsValid AndAlso license.InLicense Then
             Return True
         Else
@@ -84,30 +84,30 @@ Public Module Validators
         If dossier.Signers Is Nothing OrElse dossier.Signers.Count = 0 Then
             Message &= vbCrLf & env.Term.ConstructTerm(1795, "Mandatory", 0, ":Ondertekenaars")
         Else
-            If Not dossier.Signers.Exists(Function(x) x.Role = SignerRoles.Ondertekenaar) Then
+            If Not dossier.Signers.Exists(Function(x) x.Role = SignerRoles.Signer) Then
                 Message &= vbCrLf & env.Term.ConstructTerm(1795, "Mandatory", 0, ":Role ondertekenaar")
             End If
             ' An Initiator, or any signer allowed to add fields, requires SigningSequence
             ' Gelijktijdig.
-            If (dossier.Signers.Exists(Function(x) x.Role = SignerRoles.Initiator) OrElse dossier.Signers.Exists(Function(x) x.AllowAddFields)) And dossier.SigningSequence <> SigningSequences.Gelijktijdig Then
+            If (dossier.Signers.Exists(Function(x) x.Role = SignerRoles.Approver) OrElse dossier.Signers.Exists(Function(x) x.AllowAddFields)) And dossier.SigningSequence <> SigningSequences.Sequential Then
                 Message &= vbCrLf & env.Term.ConstructTerm(1795, "Mandatory", 0, ":Volgorde van ondertekenaars moet gelijk zijn aan Sequential")
             End If
 
             If dossier.Signers IsNot Nothing Then
                 ' Only Ondertekenaar signers count towards the limit of 10.
-                If dossier.Signers.Where(Function(x) x.Role = SignerRoles.Ondertekenaar).Count > 10 Then
+                If dossier.Signers.Where(Function(x) x.Role = SignerRoles.Signer).Count > 10 Then
                     Message &= vbCrLf & env.Term.String(0, "Aantal ondertekenaars mag maximaal 10 zijn")
                 End If
                 ' Each Ondertekenaar needs an Ondertekening field or AllowAddFields. The loop
                 ' stops at the first one missing, so the message appears once.
-                For Each signer In dossier.Signers.Where(Function(x) x.Role = SignerRoles.Ondertekenaar)
+                For Each signer In dossier.Signers.Where(Function(x) x.Role = SignerRoles.Signer)
                     Dim HasSignaureField As Boolean = False
                     If signer.AllowAddFields Then
                         HasSignaureField = True
                     End If
                     If Not HasSignaureField AndAlso signer.Fields IsNot Nothing Then
                         For Each Field In signer.Fields
-                            If Field.Type = FieldTypes.Ondertekening Then
+                            If Field.Type = FieldTypes.Signature Then
                                 HasSignaureField = True
                                 Exit For
                             End If
@@ -131,7 +131,7 @@ Public Module Validators
 
                 ' The phone is only checked for Ondertekenaar signers using SMS. Length over 20
                 ' gets its own message before the format check.
-                If Signer.Role = SignerRoles.Ondertekenaar AndAlso Signer.AuthenticationMethod = AuthenticationMethods.SMS Then
+                If Signer.Role = SignerRoles.Signer AndAlso Signer.AuthenticationMethod = AuthenticationMethods.SMS Then
                     If String.IsNullOrWhiteSpace(Signer.Phone) Then
                         Message &= vbCrLf & env.Term.String(0, "Telefoon ontbreekt bij: " & Signer.Name)
                     Else

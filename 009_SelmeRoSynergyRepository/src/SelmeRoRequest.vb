@@ -439,7 +439,7 @@ Public Class SelmeRoRequest : Inherits GKErcBase
 			Dim extendTerm As SelmeRo.Models.Update.ExtendTerm = New SelmeRo.Models.Update.ExtendTerm
 
 			If extendDays <= 9 Then
-				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Days
+				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Day
 				extendTerm.TermCount = CInt(extendDays)
 
 				' The new term end is the day before the earliest allowed date plus the count.
@@ -447,12 +447,12 @@ Public Class SelmeRoRequest : Inherits GKErcBase
 				' gets written back to the term date field.
 				minimumDate = minimumDate.AddDays(-1).AddDays(CDbl(extendTerm.TermCount))
 			ElseIf Math.Ceiling(extendDays / 7) <= 9 Then
-				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Weeks
+				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Week
 				extendTerm.TermCount = CInt(Math.Ceiling(extendDays / 7))
 
 				minimumDate = minimumDate.AddDays(-1).AddDays(extendTerm.TermCount * 7)
 			Else
-				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Months
+				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Month
 				' CInt rounds to the nearest whole month, using banker's rounding on .5.
 				' Example: 100 days gives 3.33, which becomes 3 months.
 				extendTerm.TermCount = CInt(extendDays / 30)

@@ -11,6 +11,17 @@ Namespace Exact.Core
         Custom
         Company
         User
+        Administration
+        AdministrationVal
+        Absences
+        General
+        Person
+        [Public]
+        R_Module
+        Sage
+        Standard
+        UserChosen
+        stSystem
     End Enum
 
     Partial Public Class LicenseInfo

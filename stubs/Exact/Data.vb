@@ -19,6 +19,18 @@ Namespace Exact.Data
         Rows = 64
         FirstColumn = 2048
         DataSet = 8192
+        Normal = 0
+        Optimistic = 4
+        ThrowDuplicate = 128
+        TryAddQuotes = 256
+        ScalarValue = 16
+        executeScalar = 16
+        QSO_Scalar = 16
+        SingleRow = 32
+        IDs = 2048
+        ' The one caller of these two reads the result as one row.
+        QSO_DataSet = 32
+        QSO_ImportSchema = 32
     End Enum
 
     Public Enum JoinType
@@ -27,6 +39,9 @@ Namespace Exact.Data
         InnerJoin
         Left
         LeftOuterJoin
+        LeftJoin = Left
+        Left_Join = Left
+        jtLeftOuter = Left
     End Enum
 
     Public Enum Operators
@@ -37,6 +52,9 @@ Namespace Exact.Data
         StartsWith = 4
         Greater = 5
         Less = 6
+        [In] = 7
+        IsNull = 8
+        IsNotNull = 9
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -75,7 +93,7 @@ Namespace Exact.Data
                 If File.Exists(temp) Then File.Delete(temp)
                 Using cn As New SqliteConnection(ConnectionString(temp))
                     cn.Open()
-                    Dim files = Directory.GetFiles(Path.Combine(WebRoot, "App_Data", "sql"), "*.sql").OrderBy(Function(f) If(Path.GetFileName(f).StartsWith("Host"), "0", "1") & Path.GetFileName(f))
+                    Dim files = Directory.GetFiles(Path.Combine(WebRoot, "App_Data", "sql"), "*.sql").OrderBy(Function(f) If(Path.GetFileName(f) = "Host.sql", "0", If(Path.GetFileName(f).StartsWith("Host"), "1", "2")) & Path.GetFileName(f))
                     For Each f In files
                         For Each statement In Regex.Split(File.ReadAllText(f), "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase)
                             If statement.Trim().Length = 0 Then Continue For
@@ -474,6 +492,13 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendWhere(column As String, op As Operators, value As Object)
+            If op = Operators.IsNull OrElse op = Operators.IsNotNull Then
+                wheres.Add(column & If(op = Operators.IsNull, " is null", " is not null"))
+                Return
+            ElseIf op = Operators.In Then
+                wheres.Add(column & " in (" & String.Join(", ", CType(value, IEnumerable).Cast(Of Object).Select(Function(v) AddValue(v))) & ")")
+                Return
+            End If
             If op = Operators.Like OrElse op = Operators.IsInList_Like Then
                 Dim s = CStr(value)
                 If Not s.Contains("%") Then s = "%" & s & "%"

@@ -87,9 +87,9 @@ Namespace Exact.Repository
         ''' <summary>Hands every prop (and whether it changed) to the rules.</summary>
         Private Sub PushProps()
             For Each erc In Rules
-                For Each p In props.Values
-                    If TypeOf erc Is IErcProp Then CType(erc, IErcProp).Value(p.Name) = p.Value
-                    If TypeOf erc Is IErcPropDirty Then CType(erc, IErcPropDirty).Dirty(p.Name) = Not Equals(p.Value, p.Original)
+                For Each p In props
+                    If TypeOf erc Is IErcProp Then CType(erc, IErcProp).Value(p.Key) = p.Value.Value
+                    If TypeOf erc Is IErcPropDirty Then CType(erc, IErcPropDirty).Dirty(p.Key) = Not Equals(p.Value.Value, p.Value.Original)
                 Next
                 If TypeOf erc Is IErcProp Then CType(erc, IErcProp).Value("KeyValue") = props(KeyName).Value
             Next

@@ -1,6 +1,8 @@
 ' Stand-in for the host ERP's Exact.Repository: an entity (business component) over the table of the
-' same name, its columns being its props. New records get a new GUID key and SysCreated/SysModified;
-' a save refuses an empty mandatory (NOT NULL, no default) column.
+' same name (a host entity over its host table), its columns being its props, with the props that
+' the parts' registration files add ("prop <Entity> <Name> <column or (SQL expression)>").
+' New records get a new GUID key and SysCreated/SysModified; a save refuses an empty mandatory
+' (NOT NULL, no default) column.
 Imports Exact.Core
 Imports Exact.Data
 
@@ -10,6 +12,7 @@ Namespace Exact.Repository
         Updating
         ForUpdate
         Optimistic
+        WithUpdLock
     End Enum
 
     Public Enum EREditOptions
@@ -33,17 +36,23 @@ Namespace Exact.Repository
         Private ReadOnly props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
         Private isNew As Boolean
 
+        ''' <summary>Host entities over their host table; any other entity is over the table of its name.</summary>
+        Private Shared ReadOnly HostTables As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {{"Request", "Absences"}}
+
         Public Sub New(env As Environment, entity As String)
             Me.env = env
             Me.Entity = entity
-            columns = env.Connection.TableColumns(entity)
+            Table = If(HostTables.ContainsKey(entity), HostTables(entity), entity)
+            columns = env.Connection.TableColumns(Table)
             If columns.Count = 0 Then Throw New ArgumentException("Unknown entity: " & entity)
             For Each c In columns
                 props(c.Name) = New Prop With {.Name = c.Name}
             Next
+            AddRegisteredProps()
         End Sub
 
         Public ReadOnly Property Entity As String
+        Public ReadOnly Property Table As String
         Public ReadOnly Property Errors As New List(Of String)
 
         Public ReadOnly Property KeyName As String
@@ -86,7 +95,7 @@ Namespace Exact.Repository
         End Sub
 
         Public Function Edit(id As Object, Optional lockMode As ERLockMode = ERLockMode.Updating, Optional options As EREditOptions = EREditOptions.None) As Boolean
-            Dim row = env.Connection.QueryUnsecure("select * from " & Entity & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
+            Dim row = env.Connection.QueryUnsecure("select * from " & Table & " where " & KeyName & " = @P1", id, EDLQueryOptions.Row)
             If row Is Nothing Then Return False
             isNew = False
             For i = 0 To columns.Count - 1
@@ -94,6 +103,7 @@ Namespace Exact.Repository
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
+            LoadRegisteredProps(id)
             Return True
         End Function
 
@@ -114,15 +124,15 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
-            Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
+            Dim written = columns.Where(Function(c) Not (isNew AndAlso (c.Key OrElse c.HasDefault) AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
-                env.Connection.ExecUnsecure("insert into " & Entity & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
+                env.Connection.ExecUnsecure("insert into " & Table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
                 If props(KeyName).Value Is Nothing Then props(KeyName).Value = env.Connection.QueryUnsecure("select last_insert_rowid()", Nothing, EDLQueryOptions.SingleValue)
                 isNew = False
             Else
                 values.Add(props(KeyName).Value)
-                env.Connection.ExecUnsecure("update " & Entity & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
+                env.Connection.ExecUnsecure("update " & Table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
             For Each p In props.Values
                 p.Original = p.Value
@@ -130,9 +140,37 @@ Namespace Exact.Repository
             Return True
         End Function
 
+        ''' <summary>
+        ''' The registered props: another name of a column, or a value read with the record by an
+        ''' SQL expression over its table (a prop that lives for one save is "(null)"); expressions
+        ''' are not written back.
+        ''' </summary>
+        Private ReadOnly expressions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+        Private Sub AddRegisteredProps()
+            For Each line In Registrations.Lines("prop", Entity)
+                Dim parts = line.Split({" "c}, 2)
+                Dim source = If(parts.Length > 1, parts(1).Trim(), "(null)")
+                If props.ContainsKey(source) Then
+                    props(parts(0)) = props(source)
+                Else
+                    props(parts(0)) = New Prop With {.Name = parts(0)}
+                    expressions(parts(0)) = source
+                End If
+            Next
+        End Sub
+
+        Private Sub LoadRegisteredProps(id As Object)
+            For Each e In expressions
+                Dim v = env.Connection.QueryUnsecure("select " & e.Value & " from " & Table & " where " & KeyName & " = @P1", id, EDLQueryOptions.SingleValue)
+                props(e.Key).Value = If(TypeOf v Is DBNull, Nothing, v)
+                props(e.Key).Original = props(e.Key).Value
+            Next
+        End Sub
+
         Public Function Delete() As Boolean
             RunDelete()
-            env.Connection.ExecUnsecure("delete from " & Entity & " where " & KeyName & " = @P1", props(KeyName).Value)
+            env.Connection.ExecUnsecure("delete from " & Table & " where " & KeyName & " = @P1", props(KeyName).Value)
             Return True
         End Function
     End Class

@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports SelmeRo.Models.Create
 Imports SelmeRo.Models.Enums
-Imports SelmeRo.Synergy.General.XMLFields
+Imports SelmeRo.Synergy.General.XmlData
 Imports Exact.Core
 Imports Exact.Data
 Imports Exact.Documents.Common
@@ -39,7 +39,7 @@ Namespace Queries
 		''' <summary>
 		''' ID takes precedence over HID. With neither, every pending dossier is read.
 		''' </summary>
-		Public Function Execute(Optional ID As String = "", Optional HID As Integer = 0, Optional PerformValidation As Boolean = True) As List(Of CreateDossier)
+		Public Function GetDossiersToCreate(Optional ID As String = "", Optional HID As Integer = 0, Optional PerformValidation As Boolean = True) As List(Of CreateDossier)
 			Dim data = GetDataDossier(ID, HID) 'Retrieve all required synergy data from the database
 			' No rows gives Nothing, not an empty list.
 			If data Is Nothing Then Return Nothing
@@ -101,7 +101,7 @@ Namespace Queries
 		Private Function MapData2Dossier(ByRef data As Object, row As Integer) As CreateDossier
 			Dim d = New Dossier()
 			'Set all the dossier fields from the synergy data
-			d.BackgroundColorFields = BackgroundColorsFields.NoFields
+			d.BackgroundColorFields = BackgroundColorsFields.Transparent
 			d.Attachments = New List(Of Attachment)
 			d.Comment = ""
 			d.Documents = New List(Of Document)
@@ -138,7 +138,7 @@ Namespace Queries
 					d.Attachments.Add(New Attachment() With {
 						.FileName = doc(j, DocumentFields.FileName),
 						.Body = doc(j, DocumentFields.Body),
-						.Type = AttachmentTypes.Workflow
+						.Type = AttachmentTypes.Terms
 					})
 				Next
 			End If
@@ -152,7 +152,7 @@ Namespace Queries
 						d.Attachments.Add(New Attachment() With {
 							.FileName = doc(j, DocumentFields.FileName),
 							.Body = doc(j, DocumentFields.Body),
-							.Type = AttachmentTypes.Dossier
+							.Type = AttachmentTypes.Attachment
 						})
 					Next
 				End If
@@ -197,7 +197,7 @@ Namespace Queries
 
 				' A phone number is sent only for SMS authentication by a Signer or ConsentSigner;
 				' otherwise it stays empty.
-				If d.Role = SignerRoles.Signer OrElse d.Role = SignerRoles.ConsentSigner Then
+				If d.Role = SignerRoles.Signer OrElse d.Role = SignerRoles.Approver Then
 					If d.AuthenticationMethod = AuthenticationMethods.SMS Then
 						d.Phone = data(i, SigneeFields.Mobile)
 					End If
@@ -242,13 +242,13 @@ Namespace Queries
                     End If
 
                     If data(i, SigneeFields.UseInitials) <> 0 Then
-						d.Fields.Add(New SignerField() With {.Name = String.Format("initials{0}", j), .Type = FieldTypes.Initials, .Mandatory = True})
+						d.Fields.Add(New SignerField() With {.Name = String.Format("initials{0}", j), .Type = FieldTypes.Initial, .Mandatory = True})
 					End If
 					If data(i, SigneeFields.UseSignatureDate) <> 0 Then
-						d.Fields.Add(New SignerField() With {.Name = String.Format("signaturedate{0}", j), .Type = FieldTypes.SignatureDate, .Mandatory = True})
+						d.Fields.Add(New SignerField() With {.Name = String.Format("signaturedate{0}", j), .Type = FieldTypes.Date, .Mandatory = True})
 					End If
 					If data(i, SigneeFields.UseSignatureName) <> 0 Then
-						d.Fields.Add(New SignerField() With {.Name = String.Format("signaturename{0}", j), .Type = FieldTypes.SignatureName, .Mandatory = True})
+						d.Fields.Add(New SignerField() With {.Name = String.Format("signaturename{0}", j), .Type = FieldTypes.Text, .Mandatory = True})
 					End If
                      ' Fields from the XML data are appended after the fixed fields.
                      If Not String.IsNullOrEmpty(data(i, SigneeFields.XmlData)) Then
@@ -338,11 +338,11 @@ Namespace Queries
                 ' Unknown type codes fall back to SignatureName.
                 Select Case row("type").Value
                     Case "0"
-                        f.Type = FieldTypes.SignatureName
+                        f.Type = FieldTypes.Text
                     Case "1"
-                        f.Type = FieldTypes.SignatureDate
+                        f.Type = FieldTypes.Date
                     Case "2"
-                        f.Type = FieldTypes.Email
+                        f.Type = FieldTypes.Text
                     Case "3"
                         f.Type = FieldTypes.Checkbox
                         If row.ContainsKey("fieldgroup") AndAlso Not String.IsNullOrWhiteSpace(row("fieldgroup").Value) Then
@@ -353,7 +353,7 @@ Namespace Queries
                         End If
 
                     Case Else
-                        f.Type = FieldTypes.SignatureName
+                        f.Type = FieldTypes.Text
                 End Select
 
                 ' Rows reaching here hold "0" or "1", so "1" means mandatory.
@@ -373,11 +373,11 @@ Namespace Queries
 		''' </summary>
 		Private Function MapLanguage(language As Integer) As Languages
 			Select Case language
-				Case 0 : Return Languages.NL
-				Case 1 : Return Languages.FR
-				Case 2 : Return Languages.PL
-				Case 3 : Return Languages.ES
-				Case 4 : Return Languages.EN
+				Case 0 : Return Languages.Dutch
+				Case 1 : Return Languages.French
+				Case 2 : Return Languages.Polish
+				Case 3 : Return Languages.Spanish
+				Case 4 : Return Languages.English
 				Case Else : Throw New NotImplementedException(String.Format("language {0} not implemented", language))
 			End Select
 
@@ -385,13 +385,21 @@ Namespace Queries
 		End Function
 
 		''' <summary>
+		''' The role code of FreeIntField_01: 0 signer, 1 CC, 2 DC, 3 approver; any other code throws.
+		''' </summary>
+		Private Function MapSignerRoles(role As Integer) As SignerRoles
+			If role < SignerRoles.Signer OrElse role > SignerRoles.Approver Then Throw New NotImplementedException(String.Format("role {0} not implemented", role))
+			Return CType(role, SignerRoles)
+		End Function
+
+		''' <summary>
 		''' The unit is stored as text "0", "1" or "2"; anything else throws.
 		''' </summary>
 		Private Function MapTermPeriod(term As String) As TermPeriods
 			Select Case term
-				Case "0" : Return TermPeriods.Days
-				Case "1" : Return TermPeriods.Weeks
-				Case "2" : Return TermPeriods.Months
+				Case "0" : Return TermPeriods.Day
+				Case "1" : Return TermPeriods.Week
+				Case "2" : Return TermPeriods.Month
 				Case Else : Throw New NotImplementedException(String.Format("term {0} not implemented", term))
 			End Select
 		End Function

@@ -50,7 +50,7 @@ Namespace Queries
             If RequestType_Dossier < 1 OrElse RequestType_Signee < 1 Then Throw New Exception("Missing Settings")
         End Sub
 
-        Public Function Getdata(Optional ID As String = "", Optional HID As Integer = 0) As List(Of StatusUpdateDossierInfo)
+        Public Function GetDossiersToUpdate(Optional ID As String = "", Optional HID As Integer = 0) As List(Of StatusUpdateDossierInfo)
             Dim DossiersInfo As Object = GetDataDossier(ID, HID)
 
             ' With no result, callers get Nothing rather than an empty list.

@@ -1,0 +1,81 @@
+-- The host's tables and columns that SelmeRo reads and writes: requests (Absences) with their free
+-- fields, request tasks, documents with their files, the XML data of requests, contacts, the
+-- host's licence row, and seed rows: a main type with the three request types that the settings
+-- page offers (dossier, signer, error), a contact, and e-mail addresses of employee 2.
+alter table Absences add HID int null;
+alter table Absences add Status int not null default 0;
+alter table Absences add StartDate datetime not null default CURRENT_TIMESTAMP;
+alter table Absences add EndDate datetime null;
+alter table Absences add StartDateActual datetime null;
+alter table Absences add EndDateActual datetime null;
+alter table Absences add Approved datetime null;
+alter table Absences add DocumentID uniqueidentifier null;
+alter table Absences add RelatedRequestID int null;
+alter table Absences add CustomerContactID int null;
+alter table Absences add LineID uniqueidentifier null;
+alter table Absences add WorkflowComments nvarchar(max) null;
+alter table Absences add SysCreator int null;
+alter table Absences add SysModifier int null;
+alter table Absences add EntryGuid uniqueidentifier null;
+alter table Absences add OpportunityID uniqueidentifier null;
+alter table Absences add ProcessFlowTemplate uniqueidentifier null;
+alter table Absences add Stage int null;
+alter table Absences add TimesheetAction int null;
+alter table Absences add FreeTextField_01 nvarchar(255) null;
+alter table Absences add FreeTextField_02 nvarchar(255) null;
+alter table Absences add FreeTextField_04 nvarchar(255) null;
+alter table Absences add FreeTextField_05 nvarchar(255) null;
+alter table Absences add FreeTextField_06 nvarchar(255) null;
+alter table Absences add FreeTextField_07 nvarchar(255) null;
+alter table Absences add FreeTextField_08 nvarchar(255) null;
+alter table Absences add FreeTextField_09 nvarchar(255) null;
+alter table Absences add FreeTextField_10 nvarchar(255) null;
+alter table Absences add FreeTextField_11 nvarchar(255) null;
+alter table Absences add FreeTextField_12 nvarchar(255) null;
+alter table Absences add FreeTextField_13 nvarchar(255) null;
+alter table Absences add FreeTextField_14 nvarchar(255) null;
+alter table Absences add FreeTextField_15 nvarchar(255) null;
+alter table Absences add FreeIntField_01 int null;
+alter table Absences add FreeIntField_02 int null;
+alter table Absences add FreeIntField_03 int null;
+alter table Absences add FreeIntField_04 int null;
+alter table Absences add FreeIntField_05 int null;
+alter table Absences add FreeBoolField_01 bit null;
+alter table Absences add FreeBoolField_02 bit null;
+alter table Absences add FreeBoolField_03 bit null;
+alter table Absences add FreeBoolField_04 bit null;
+alter table Absences add FreeBoolField_05 bit null;
+alter table Absences add FreeGuidField_01 uniqueidentifier null;
+alter table Absences add FreeGuidField_02 uniqueidentifier null;
+alter table Absences add FreeGuidField_03 uniqueidentifier null;
+alter table Absences add FreeGuidField_04 uniqueidentifier null;
+alter table Absences add FreeGuidField_05 uniqueidentifier null;
+alter table Absences add FreeDateField_01 datetime null;
+alter table Absences add FreeDateField_02 datetime null;
+alter table Absences add FreeDateField_03 datetime null;
+alter table Absences add FreeDateField_04 datetime null;
+alter table Absences add FreeDateField_05 datetime null;
+-- A new request's human ID (HID) is its number.
+create trigger AbsencesHID after insert on Absences when new.HID is null begin update Absences set HID = new.ID where ID = new.ID; end;
+
+alter table AbsenceTypes add ApproveRole int null;
+alter table AbsenceTypes add RealizeRole int null;
+create table RequestTypeStatus (AbsenceTypesID int not null, StatusID int not null, Description nvarchar(100) null, DescriptionTermID int not null default 0);
+create table RequestTasks (ID int identity(1,1) primary key, RequestID int null, EmpID int null);
+create table XMLData (ID uniqueidentifier not null primary key, Data nvarchar(max) null);
+create table BacoDiscussions (ID uniqueidentifier not null primary key, Type int null, Status int null, Subject nvarchar(255) null, RequestID int null, SysCreated datetime null);
+create table Attachments (ID int identity(1,1) primary key, Entity uniqueidentifier null, AttachmentFileName nvarchar(255) null, AttachmentFileExtension nvarchar(10) null, Attachment image null);
+create table cicntp (cnt_id int not null primary key, FullName nvarchar(100) null, cnt_email nvarchar(255) null, cnt_f_mobile nvarchar(50) null);
+create table ExactLicense (CustomerID nvarchar(20) null, Name nvarchar(100) null, Number nvarchar(20) null);
+alter table humres add email nvarchar(255) null;
+alter table humres add mail nvarchar(255) null;
+alter table humres add telnr_prv2 nvarchar(50) null;
+alter table humres add telnr_werk2 nvarchar(50) null;
+
+insert into ExactLicense (CustomerID, Name, Number) values ('000001', 'Host Demo', '0000-0000');
+insert into AbsenceMainTypes (ID, Description) values (10, 'E-signing');
+insert into AbsenceTypes (ID, MainType, Description) values (101, 10, 'Sign dossier');
+insert into AbsenceTypes (ID, MainType, Description) values (102, 10, 'Signer');
+insert into AbsenceTypes (ID, MainType, Description) values (103, 10, 'Sign error');
+insert into cicntp (cnt_id, FullName, cnt_email, cnt_f_mobile) values (1, 'Carla Contact', 'carla@example.com', '+31 6 12345678');
+update humres set email = 'ann.home@example.com', mail = 'ann@example.com', telnr_werk2 = '+31 6 87654321' where res_id = 2;
