@@ -391,11 +391,11 @@ Public Class SignServer
                         r.AllSignedAt = Date.Now
                         r.Log(Nothing, "all_signed")
                         r.Log(Nothing, "proof_document_created")
-                        r.Status = "completed"
-                        r.Log(Nothing, "completed")
                         For Each c In r.Signers
                             r.Log(c, "mail_signed_doc_to_signer_sent", c.Email)
                         Next
+                        r.Status = "completed"
+                        r.Log(Nothing, "completed")
                     Else
                         r.InviteNext()
                     End If

@@ -88,11 +88,20 @@ Namespace Exact.Core
             End Get
         End Property
 
-        ''' <summary>One store keyed by name, whatever the scope; Booleans are kept as 1 and 0.</summary>
+        ''' <summary>
+        ''' One store keyed by name, whatever the scope; Booleans are kept as 1 and 0. A value comes
+        ''' back in the type of the default asked for, when it converts.
+        ''' </summary>
         Public Property Setting(type As SettingType, name As String, Optional defaultValue As Object = Nothing) As Object
             Get
                 Dim v = Connection.QueryUnsecure("select Value from HostSettings where Name = @P1", name, EDLQueryOptions.SingleValue)
                 If v Is Nothing OrElse TypeOf v Is DBNull Then Return defaultValue
+                If defaultValue IsNot Nothing AndAlso Not TypeOf defaultValue Is String Then
+                    Try
+                        Return Convert.ChangeType(v, defaultValue.GetType(), System.Globalization.CultureInfo.InvariantCulture)
+                    Catch ex As FormatException
+                    End Try
+                End If
                 Return v
             End Get
             Set(value As Object)

@@ -123,6 +123,9 @@ Namespace Exact.Data
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
+            (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
+            (New Regex("\s+collate\s+database_default\b", RegexOptions.IgnoreCase), ""),
+            (New Regex("\[dbo\]\.|\bdbo\.", RegexOptions.IgnoreCase), ""),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)")
@@ -345,7 +348,8 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing.
+        ''' or rows as a 2-D array. An empty result is Nothing, and so is a NULL outside a DataSet; a GUID
+        ''' comes as its text.
         ''' </summary>
         Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
@@ -359,6 +363,10 @@ Namespace Exact.Data
             Do While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 reader.GetValues(values)
+                For i = 0 To values.Length - 1
+                    If TypeOf values(i) Is DBNull Then values(i) = Nothing
+                    If TypeOf values(i) Is Guid Then values(i) = values(i).ToString()
+                Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
             Loop
