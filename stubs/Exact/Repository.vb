@@ -1,6 +1,7 @@
 ' Stand-in for the host ERP's Exact.Repository: an entity (business component) over the table of the
 ' same name (a host entity over its host table), its columns being its props, with the props that
-' the parts' registration files add ("prop <Entity> <Name> <column or (SQL expression)>").
+' the parts' registration files add ("prop <Entity> <Name> <column or (SQL expression)>", where
+' @Name stands for the value of a prop).
 ' New records get a new GUID key and SysCreated/SysModified; a save refuses an empty mandatory
 ' (NOT NULL, no default) column.
 Imports Exact.Core
@@ -103,7 +104,7 @@ Namespace Exact.Repository
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
-            LoadRegisteredProps(id)
+            EvaluateRegisteredProps(True)
             Return True
         End Function
 
@@ -117,6 +118,7 @@ Namespace Exact.Repository
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
+            EvaluateRegisteredProps(False)
             If Not RunRules(If(isNew, EREditMode.emAddNew, EREditMode.Modified)) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
@@ -141,9 +143,9 @@ Namespace Exact.Repository
         End Function
 
         ''' <summary>
-        ''' The registered props: another name of a column, or a value read with the record by an
-        ''' SQL expression over its table (a prop that lives for one save is "(null)"); expressions
-        ''' are not written back.
+        ''' The registered props: another name of a column, or the value of an SQL expression, read
+        ''' with the record and, when it names props (@Name), again before a save; a prop that lives
+        ''' for one save is "(null)". Expressions are not written back.
         ''' </summary>
         Private ReadOnly expressions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
@@ -160,11 +162,12 @@ Namespace Exact.Repository
             Next
         End Sub
 
-        Private Sub LoadRegisteredProps(id As Object)
-            For Each e In expressions
-                Dim v = env.Connection.QueryUnsecure("select " & e.Value & " from " & Table & " where " & KeyName & " = @P1", id, EDLQueryOptions.SingleValue)
-                props(e.Key).Value = If(TypeOf v Is DBNull, Nothing, v)
-                props(e.Key).Original = props(e.Key).Value
+        Private Sub EvaluateRegisteredProps(atEdit As Boolean)
+            For Each e In expressions.Where(Function(x) atEdit OrElse x.Value.Contains("@"))
+                Dim names = Text.RegularExpressions.Regex.Matches(e.Value, "@(\w+)").Cast(Of Text.RegularExpressions.Match).Select(Function(m) m.Groups(1).Value).Distinct().ToList()
+                Dim sql = Text.RegularExpressions.Regex.Replace(e.Value, "@(\w+)", Function(m) "@P" & (names.IndexOf(m.Groups(1).Value) + 1))
+                props(e.Key).Value = env.Connection.QueryUnsecure("select " & sql, names.Select(Function(n) props(n).Value).ToArray(), EDLQueryOptions.SingleValue)
+                If atEdit Then props(e.Key).Original = props(e.Key).Value
             Next
         End Sub
 
