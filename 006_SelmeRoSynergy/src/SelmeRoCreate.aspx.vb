@@ -20,14 +20,14 @@ Public Class SelmeRoDossierSend
       AccessDenied()
     End If
 
-    If Not Validators.SettingsOK(env) Then
+    If Not General.Validators.SettingsOK(env) Then
       ErrorMsg.Errors.Add(term.ConstructTerm(20005, "Missing", 8799, ":Settings"))
       [ReadOnly] = True
     Else
       lvRequestDossiers.Visible = True
     End If
 
-    If Not Validators.SelmeRoIsLicensed(env, ErrorMsg) Then
+    If Not General.Validators.SelmeRoIsLicensed(env, ErrorMsg) Then
       [ReadOnly] = True
     End If
 
@@ -87,7 +87,7 @@ Public Class SelmeRoDossierSend
       ' without an extra message.
       If Dossiers IsNot Nothing AndAlso Dossiers.Count = 1 Then
         Try
-          Validators.DossierIsValid(env, Dossiers(0).Dossier)
+          General.Validators.DossierIsValid(env, Dossiers(0).Dossier)
           IsDossierValid = True
         Catch ex As Exception
           ' The inner exception message is added after ". " so the validator's underlying cause
@@ -197,7 +197,7 @@ Public Class SelmeRoDossierSend
         Dim DossierInvalidMessage As String
 
         Try
-          Validators.DossierIsValid(env, Dossier.Dossier)
+          General.Validators.DossierIsValid(env, Dossier.Dossier)
           DossierInvalidMessage = ""
           IsDossierValid = True
         Catch ex As Exception
@@ -258,10 +258,10 @@ Public Class SelmeRoDossierSend
               .RowCellCheck(False, Base.Checkmark.Checkmark, "")
             End If
 
-            If Dossier.Dossier.Attachments.Exists(Function(x) x.Type = SelmeRo.Models.Enums.AttachmentTypes.Regular) Then
+            If Dossier.Dossier.Attachments.Exists(Function(x) x.Type = SelmeRo.Models.Enums.AttachmentTypes.Attachment) Then
               ' Only regular attachments are counted. A terms attachment is shown as the checkmark
               ' before.
-              .RowCellNumber(Dossier.Dossier.Attachments.Where(Function(x) x.Type = SelmeRo.Models.Enums.AttachmentTypes.Regular).Count, 0, "")
+              .RowCellNumber(Dossier.Dossier.Attachments.Where(Function(x) x.Type = SelmeRo.Models.Enums.AttachmentTypes.Attachment).Count, 0, "")
             Else
               .RowCellNumber(0, 0, "")
             End If

@@ -81,7 +81,7 @@ Public Class SelmeRoDossierError
         QB.From = "Absences a"
         ' The left join keeps absences without a matching employee, which leaves fullname empty.
         QB.AppendFrom(JoinType.LeftJoin, "humres h", "h.res_id = a.EmpID")
-        QB.AppendWhereParameter("a.Type", Req)
+        QB.AppendWhereParameter("a.Type", 1)
         QB.AppendWhere("a.Status", 1) 'need read
         QB.OrderBy = "a.HID"
         ErrorData = conn.Query(QB, Req)

@@ -39,7 +39,7 @@ Partial Public Class SelmeRoDossierReSend
             lvRequestDossiers.Visible = True
         End If
 
-        If Not Validators.SelmeRoIsLicensed(env, ErrorMsg) Then
+        If Not General.Validators.SelmeRoIsLicensed(env, ErrorMsg) Then
             [ReadOnly] = True
         End If
 

@@ -27,14 +27,14 @@ Public Class SelmeRoDossierUpdate
             AccessDenied()
         End If
 
-        If Not Validators.SettingsOK(env) Then
+        If Not General.Validators.SettingsOK(env) Then
             ErrorMsg.Errors.Add(term.ConstructTerm(20005, "Missing", 8799, ":Settings"))
             [ReadOnly] = True
         Else
             lvRequestDossiers.Visible = True
         End If
 
-        If Not Validators.SelmeRoIsLicensed(env, ErrorMsg) Then
+        If Not General.Validators.SelmeRoIsLicensed(env, ErrorMsg) Then
             [ReadOnly] = True
         End If
 

@@ -11,6 +11,9 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
+        Admin
+        Administrator
+        SelmeRo
     End Enum
 
     Public Enum DateTimeFormat
@@ -19,6 +22,13 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        [Default]
+        DateTime
+        WeekDayShort
+        CCYYMMDDHH
+        ddMMMyyyy
+        ddMMMyyyy_HHmm
+        HHmm
     End Enum
 
     Partial Public Class Language

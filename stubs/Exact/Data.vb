@@ -28,6 +28,7 @@ Namespace Exact.Data
         QSO_Scalar = 16
         SingleRow = 32
         IDs = 2048
+        DisableStaticFields = 2048
         ' The one caller of these two reads the result as one row.
         QSO_DataSet = 32
         QSO_ImportSchema = 32
@@ -326,6 +327,10 @@ Namespace Exact.Data
         Private Function Run(sql As String, parameters As Dictionary(Of String, Object), options As EDLQueryOptions, isQuery As Boolean) As Object
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
+            ' A positional parameter that the caller leaves out is NULL.
+            For Each m As Match In Regex.Matches(sql, "@P\d+")
+                If Not parameters.ContainsKey(m.Value) Then parameters(m.Value) = Nothing
+            Next
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(sql)
                 If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner

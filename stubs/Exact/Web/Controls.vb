@@ -207,6 +207,14 @@ Namespace Exact.Web.UI.Controls
             Warning
             Alert
             Information
+            Success
+            NoMessages
+            Errors = [Error]
+            ErrorsOnly = [Error]
+            wrnWarning = Warning
+            InfoOnly = Information
+            Informational = Information
+            infInfo = Information
         End Enum
 
         Partial Public Class ErrorList
@@ -347,10 +355,7 @@ Namespace Exact.Web.UI.Controls
     ''' <summary>A list of choices; the items may stand in the markup as ex:ListItem elements.</summary>
     <ParseChildren(True, "ListItems")>
     Partial Public MustInherit Class ListControlBase
-        Inherits BaseValidatedControl
-
-        <PersistenceMode(PersistenceMode.InnerDefaultProperty)>
-        Public ReadOnly Property ListItems As New List(Of ListItem)
+        Inherits BaseValidatedListControl
 
         Protected Function Selected(item As ListItem) As Boolean
             Dim v = Value
@@ -422,8 +427,33 @@ Namespace Exact.Web.UI.Controls
     Partial Public Class ListViewColumn
         Inherits ExactControl
 
+        Public Property Width As String
+
         Protected Overrides Sub Render(writer As HtmlTextWriter)
         End Sub
+    End Class
+
+    ''' <summary>The columns of a list: its ListViewColumn children.</summary>
+    Partial Public Class ListViewColumns
+        Implements IEnumerable(Of ListViewColumn)
+
+        Private ReadOnly owner As ListView
+
+        Public Sub New(owner As ListView)
+            Me.owner = owner
+        End Sub
+
+        Public Sub Add(column As ListViewColumn)
+            owner.Controls.Add(column)
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of ListViewColumn) Implements IEnumerable(Of ListViewColumn).GetEnumerator
+            Return owner.Controls.OfType(Of ListViewColumn)().GetEnumerator()
+        End Function
+
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
     End Class
 
     ''' <summary>
@@ -444,9 +474,16 @@ Namespace Exact.Web.UI.Controls
         Public Property SortColumn As String
         Public Property SortDescending As Boolean
 
-        Public ReadOnly Property Columns As IEnumerable(Of ListViewColumn)
+        Public ReadOnly Property Columns As ListViewColumns
             Get
-                Return Controls.OfType(Of ListViewColumn)()
+                Return New ListViewColumns(Me)
+            End Get
+        End Property
+
+        ''' <summary>The buttons shown above the list.</summary>
+        Public ReadOnly Property Buttons As ControlCollection
+            Get
+                Return Controls
             End Get
         End Property
 
@@ -507,6 +544,9 @@ Namespace Exact.Web.UI.Controls
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$sort"" value=""" & Enc(SortColumn) & """/>")
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$desc"" value=""" & If(SortDescending, "1", "") & """/>")
+            For Each b In Controls.OfType(Of Button)()
+                b.RenderControl(writer)
+            Next
             writer.Write("<table id=""" & ClientID & """ class=""ListView""><thead><tr>")
             For Each c In Columns
                 Dim desc = If(c.ID = SortColumn AndAlso Not SortDescending, "1", "")

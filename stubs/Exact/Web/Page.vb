@@ -20,6 +20,7 @@ Namespace Exact.Web.UI.Page
             Standard
             Green
             QuestionMark
+            Checkmark
         End Enum
 
         Protected env As Environment
