@@ -13,7 +13,7 @@ namespace SelmeRo.Synergy.Jobs
         protected Exact.Core.Environment mEnv;
         protected EDLConnection mConn;
         protected Logging mLogger;
-        protected Settings mSettings;
+        protected SelmeRo.Models.Settings mSettings;
         protected object mRequestID;
         protected StiplyClient mClient;
 

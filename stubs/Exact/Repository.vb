@@ -69,11 +69,13 @@ Namespace Exact.Repository
             End Get
         End Property
 
-        Public Function Prop(name As String) As Prop
-            Dim p As Prop = Nothing
-            If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
-            Return p
-        End Function
+        Public ReadOnly Property Prop(name As String) As Prop
+            Get
+                Dim p As Prop = Nothing
+                If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
+                Return p
+            End Get
+        End Property
 
         Public Function HasProp(name As String) As Boolean
             Return props.ContainsKey(name)
