@@ -87,6 +87,7 @@ Namespace Exact.Repository
             End Get
         End Property
 
+        ''' <summary>Starts a new record; a prop name and value given set that prop first.</summary>
         Public Sub AddNew(Optional a As Object = Nothing, Optional b As Object = Nothing)
             isNew = True
             For Each p In props.Values
@@ -94,6 +95,7 @@ Namespace Exact.Repository
             Next
             Dim key = columns.First(Function(c) c.Key)
             If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
+            If TypeOf a Is String AndAlso HasProp(CStr(a)) Then props(CStr(a)).Value = b
             RunDefaults()
         End Sub
 

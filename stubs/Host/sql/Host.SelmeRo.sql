@@ -60,6 +60,9 @@ create trigger AbsencesHID after insert on Absences when new.HID is null begin u
 
 alter table AbsenceTypes add ApproveRole int null;
 alter table AbsenceTypes add RealizeRole int null;
+-- The status that a new request of the type starts in (a type without approval starts open, 1).
+alter table AbsenceTypes add InitialStatus int not null default 0;
+create trigger AbsencesInitialStatus after insert on Absences when new.Status = 0 begin update Absences set Status = (select t.InitialStatus from AbsenceTypes t where t.ID = new.Type) where ID = new.ID and exists(select * from AbsenceTypes t where t.ID = new.Type and t.InitialStatus <> 0); end;
 create table RequestTypeStatus (AbsenceTypesID int not null, StatusID int not null, Description nvarchar(100) null, DescriptionTermID int not null default 0);
 create table RequestTasks (ID int identity(1,1) primary key, RequestID int null, EmpID int null);
 create table XMLData (ID uniqueidentifier not null primary key, Data nvarchar(max) null);
@@ -76,7 +79,7 @@ insert into ExactLicense (CustomerID, Name, Number) values ('000001', 'Host Demo
 insert into AbsenceMainTypes (ID, Description) values (10, 'E-signing');
 insert into AbsenceTypes (ID, MainType, Description) values (101, 10, 'Sign dossier');
 insert into AbsenceTypes (ID, MainType, Description) values (102, 10, 'Signer');
-insert into AbsenceTypes (ID, MainType, Description) values (103, 10, 'Sign error');
+insert into AbsenceTypes (ID, MainType, Description, InitialStatus) values (103, 10, 'Sign error', 1);
 insert into cicntp (cnt_id, FullName, cnt_email, cnt_f_mobile) values (1, 'Carla Contact', 'carla@example.com', '+31 6 12345678');
 update humres set email = 'ann.home@example.com', mail = 'ann@example.com', telnr_werk2 = '+31 6 87654321' where res_id = 2;
 
