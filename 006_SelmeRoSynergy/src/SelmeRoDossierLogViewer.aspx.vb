@@ -189,7 +189,7 @@ Partial Public Class SelmeRoDossierLogViewer
         End If
 
         If Description.Value IsNot Nothing Then
-            qb.AppendWhere("l.RequestDescription", CType(DescriptionOptions.Value, Exact.Data.Operators), Description)
+            qb.AppendWhere("l.RequestDescription", CType(DescriptionOptions.Value, Exact.Data.Operators), Description.Value)
         End If
 
         If DossierID.Value IsNot Nothing AndAlso DossierID.Value > 0 Then

@@ -255,8 +255,14 @@ Namespace Exact.Data
             Return "'" & value.ToString().Replace("'", "''") & "'"
         End Function
 
+        ''' <summary>A query of the top row (Top = 1) reads as that row.</summary>
         Public Function Query(builder As QueryBuilder, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
-            Return Run(builder.ToSql(), Merge(parameters, builder.Values), options, True)
+            Dim result = Run(builder.ToSql(), Merge(parameters, builder.Values), options, True)
+            If builder.Top = 1 AndAlso options = EDLQueryOptions.None AndAlso TypeOf result Is Object(,) Then
+                Dim rows = CType(result, Object(,))
+                Return Enumerable.Range(0, rows.GetLength(1)).Select(Function(j) rows(0, j)).ToArray()
+            End If
+            Return result
         End Function
 
         Public Function QueryUnsecure(sql As String, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object

@@ -128,8 +128,10 @@ Namespace Exact.Web.UI.Controls
         ''' <summary>An SQL query whose rows (value, caption) are the items.</summary>
         Public Property ListValues As String
 
+        ''' <summary>An empty combo shows its ValidationDefault.</summary>
         Protected Overrides Sub OnPreRender(e As EventArgs)
             MyBase.OnPreRender(e)
+            If Value Is Nothing Then Value = ValidationDefault
             If String.IsNullOrEmpty(ListValues) OrElse ListItems.Count > 0 Then Return
             Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(ListValues, Nothing, Exact.Data.EDLQueryOptions.Rows)
             If rows Is Nothing Then Return

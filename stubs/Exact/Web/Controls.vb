@@ -433,7 +433,7 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    ''' <summary>The columns of a list: its ListViewColumn children.</summary>
+    ''' <summary>The columns of a list: its ListViewColumn children, then those added in code (which may share an ID).</summary>
     Partial Public Class ListViewColumns
         Implements IEnumerable(Of ListViewColumn)
 
@@ -444,11 +444,11 @@ Namespace Exact.Web.UI.Controls
         End Sub
 
         Public Sub Add(column As ListViewColumn)
-            owner.Controls.Add(column)
+            owner.AddedColumns.Add(column)
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of ListViewColumn) Implements IEnumerable(Of ListViewColumn).GetEnumerator
-            Return owner.Controls.OfType(Of ListViewColumn)().GetEnumerator()
+            Return owner.Controls.OfType(Of ListViewColumn)().Concat(owner.AddedColumns).GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -469,6 +469,7 @@ Namespace Exact.Web.UI.Controls
 
         Private ReadOnly html As New Text.StringBuilder
         Private rowCount As Integer
+        Friend ReadOnly AddedColumns As New List(Of ListViewColumn)
 
         Public Property Data As Object
         Public Property SortColumn As String
