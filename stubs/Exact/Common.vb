@@ -17,6 +17,9 @@ Namespace Exact.Common
         CrmBusiness
         UserOrProcess
         Tapas
+        Admin
+        Administrator
+        SelmeRo
     End Enum
 
     Public Enum DateTimeFormat
@@ -29,6 +32,13 @@ Namespace Exact.Common
         Oracle_ShortDate
         SQLServer_HHNN
         Date_LDML_dd_MMMM_yyyy
+        [Default]
+        DateTime
+        WeekDayShort
+        CCYYMMDDHH
+        ddMMMyyyy
+        ddMMMyyyy_HHmm
+        HHmm
     End Enum
 
     Partial Public Class Language

@@ -19,6 +19,16 @@ Namespace Exact.Core
         _Local
         Company_Setting
         Sub_Level
+        Administration
+        AdministrationVal
+        Absences
+        Person
+        [Public]
+        R_Module
+        Sage
+        Standard
+        UserChosen
+        stSystem
     End Enum
 
     Partial Public Class LicenseInfo
@@ -85,11 +95,20 @@ Namespace Exact.Core
             End Get
         End Property
 
-        ''' <summary>One store keyed by name, whatever the scope; Booleans are kept as 1 and 0.</summary>
+        ''' <summary>
+        ''' One store keyed by name, whatever the scope; Booleans are kept as 1 and 0. A value comes
+        ''' back in the type of the default asked for, when it converts.
+        ''' </summary>
         Public Property Setting(type As SettingType, name As String, Optional defaultValue As Object = Nothing) As Object
             Get
                 Dim v = Connection.QueryUnsecure("select Value from HostSettings where Name = @P1", name, EDLQueryOptions.SingleValue)
                 If v Is Nothing OrElse TypeOf v Is DBNull Then Return defaultValue
+                If defaultValue IsNot Nothing AndAlso Not TypeOf defaultValue Is String Then
+                    Try
+                        Return Convert.ChangeType(v, defaultValue.GetType(), System.Globalization.CultureInfo.InvariantCulture)
+                    Catch ex As FormatException
+                    End Try
+                End If
                 Return v
             End Get
             Set(value As Object)
@@ -205,6 +224,33 @@ Namespace Exact.Core
 
         Public MustOverride Sub OnStartProcess()
     End Class
+
+    ''' <summary>The host's helpers: human IDs (the numbers by which users know records) and the job's command line.</summary>
+    Public Module Tools
+        Public Function FormatHumanID(value As Object) As String
+            If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
+            Return value.ToString().Trim()
+        End Function
+
+        Public Function ParseHumanID(value As String) As Integer
+            Dim result As Integer
+            Integer.TryParse(If(value, "").Trim(), result)
+            Return result
+        End Function
+
+        Public Function ValidateInt32(value As String) As Integer
+            Dim i As Integer
+            Integer.TryParse(value, i)
+            Return i
+        End Function
+
+        ''' <summary>The value of NAME=value (or /NAME=value) in a command line; Nothing when it is absent.</summary>
+        Public Function GetCommandLineOption(command As String, name As String) As String
+            Dim m = System.Text.RegularExpressions.Regex.Match(If(command, ""), "(?:^|\s)[/-]?" & System.Text.RegularExpressions.Regex.Escape(name) & "[=:](""[^""]*""|\S*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If Not m.Success Then Return Nothing
+            Return m.Groups(1).Value.Trim(""""c)
+        End Function
+    End Module
 
     ''' <summary>A menu entry of the host's top menu.</summary>
     Partial Public Class Application

@@ -35,6 +35,18 @@ Namespace Exact.Data
         ' Read without locks, or inside the open transaction: their callers read one column as a list.
         noLock = 2048 Or 256
         UseTransaction = 2048 Or 512
+        Normal = 0
+        Optimistic = 4
+        ThrowDuplicate = 128
+        TryAddQuotes = 256
+        ScalarValue = 16
+        executeScalar = 16
+        QSO_Scalar = 16
+        IDs = 2048
+        DisableStaticFields = 2048
+        ' The one caller of these two reads the result as one row.
+        QSO_DataSet = 32
+        QSO_ImportSchema = 32
     End Enum
 
     Public Enum JoinType
@@ -43,7 +55,9 @@ Namespace Exact.Data
         InnerJoin
         Left
         LeftOuterJoin
-        LeftJoin
+        LeftJoin = Left
+        Left_Join = Left
+        jtLeftOuter = Left
     End Enum
 
     Public Enum Operators
@@ -141,6 +155,8 @@ Namespace Exact.Data
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
             (New Regex("\bvarbinary\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "blob"),
+            (New Regex("\s+collate\s+database_default\b", RegexOptions.IgnoreCase), ""),
+            (New Regex("\[dbo\]\.|\bdbo\.", RegexOptions.IgnoreCase), ""),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
@@ -274,8 +290,14 @@ Namespace Exact.Data
             Return "'" & value.ToString().Replace("'", "''") & "'"
         End Function
 
+        ''' <summary>A query of the top row (Top = 1) reads as that row.</summary>
         Public Function Query(builder As QueryBuilder, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
-            Return Run(builder.ToSql(), Merge(parameters, builder.Values), builder.ShapeOf(options), True)
+            Dim result = Run(builder.ToSql(), Merge(parameters, builder.Values), builder.ShapeOf(options), True)
+            If builder.Top = 1 AndAlso options = EDLQueryOptions.None AndAlso TypeOf result Is Object(,) Then
+                Dim rows = CType(result, Object(,))
+                Return Enumerable.Range(0, rows.GetLength(1)).Select(Function(j) rows(0, j)).ToArray()
+            End If
+            Return result
         End Function
 
         Public Function QueryUnsecure(sql As String, Optional parameters As Object = Nothing, Optional options As EDLQueryOptions = EDLQueryOptions.None, Optional reserved As Object = Nothing, Optional maxRows As Integer = -1) As Object
@@ -347,6 +369,10 @@ Namespace Exact.Data
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
             If DescribeStatement(sql, special) Then Return special
+            ' A positional parameter that the caller leaves out is NULL.
+            For Each m As Match In Regex.Matches(sql, "@P\d+")
+                If Not parameters.ContainsKey(m.Value) Then parameters(m.Value) = Nothing
+            Next
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(sql)
                 If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner
@@ -371,7 +397,8 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing and a GUID its text.
+        ''' or rows as a 2-D array. An empty result is Nothing, and so is a NULL outside a DataSet; a GUID
+        ''' comes as its text.
         ''' </summary>
         Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions, Optional sql As String = Nothing) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then

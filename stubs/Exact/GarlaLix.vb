@@ -12,6 +12,10 @@ Namespace Exact.Core
         Warning
         [Error]
         Error_Message
+        pltStart
+        pltEnd
+        pltInfo
+        pltError = [Error]
     End Enum
 
     Partial Public Class Environment
@@ -24,19 +28,6 @@ Namespace Exact.Core
         End Sub
     End Class
 
-    Partial Public NotInheritable Class Tools
-        ''' <summary>A request's or document's human ID as shown to users.</summary>
-        Public Shared Function FormatHumanID(hid As Object) As String
-            If hid Is Nothing OrElse TypeOf hid Is DBNull Then Return ""
-            Return CStr(hid)
-        End Function
-
-        Public Shared Function ValidateInt32(value As String) As Integer
-            Dim i As Integer
-            Integer.TryParse(value, i)
-            Return i
-        End Function
-    End Class
 
     Partial Public MustInherit Class ProcessBase
         Protected Sub New()

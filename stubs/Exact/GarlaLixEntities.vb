@@ -3,8 +3,10 @@
 '   entity <Entity> <table>                                  the entity's table
 '   prop <Entity> <Prop> <column>                            a column of that table under another name
 '   prop <Entity> <Prop> <table>.<column> <link column>      kept in an extension table, one row per record
-'   prop <Entity> <Prop>                                     kept for the save only (a flag for the rules)
+'   prop <Entity> <Prop>, or prop <Entity> <Prop> (null)     kept for the save only (a flag for the rules)
+'   prop <Entity> <Prop> (<SQL with @Prop for a prop's value>)  read from an SQL expression
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports Exact.Core
 Imports Exact.Data
 
@@ -76,6 +78,19 @@ Namespace Exact.Repository
         End Class
 
         Private ReadOnly registered As New List(Of RegisteredProp)
+        Private ReadOnly expressions As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+
+        ''' <summary>
+        ''' The props that are an SQL expression: read with the record and, when the expression names
+        ''' props (@Name), again before a save. They are not written back.
+        ''' </summary>
+        Private Sub EvaluateRegisteredProps(atEdit As Boolean)
+            For Each e In expressions.Where(Function(x) atEdit OrElse x.Value.Contains("@"))
+                Dim names = Regex.Matches(e.Value, "@(\w+)").Cast(Of Match).Select(Function(m) m.Groups(1).Value).Distinct().ToList()
+                Dim sql = Regex.Replace(e.Value, "@(\w+)", Function(m) "@P" & (names.IndexOf(m.Groups(1).Value) + 1))
+                props(e.Key).Value = env.Connection.QueryUnsecure("select " & sql, names.Select(Function(n) props(n).Value).ToArray(), EDLQueryOptions.SingleValue)
+            Next
+        End Sub
 
         ''' <summary>The entity's table: its "entity" registration, or the table of the same name.</summary>
         Public ReadOnly Property Table As String
@@ -88,7 +103,14 @@ Namespace Exact.Repository
         Private Sub AddRegisteredProps()
             For Each line In Registrations.Lines("prop", Entity)
                 Dim parts = line.Split({" "c, ControlChars.Tab}, StringSplitOptions.RemoveEmptyEntries)
-                If parts.Length = 2 AndAlso Not parts(1).Contains(".") Then
+                Dim source = line.Substring(parts(0).Length).Trim()
+                If source = "(null)" Then
+                    registered.Add(New RegisteredProp With {.Name = parts(0)})
+                    props(parts(0)) = New Prop With {.Name = parts(0)}
+                ElseIf source.StartsWith("(") Then
+                    expressions(parts(0)) = source
+                    props(parts(0)) = New Prop With {.Name = parts(0)}
+                ElseIf parts.Length = 2 AndAlso Not parts(1).Contains(".") Then
                     props(parts(0)) = props(parts(1))
                 ElseIf parts.Length >= 3 Then
                     Dim dot = parts(1).IndexOf("."c)
@@ -108,6 +130,7 @@ Namespace Exact.Repository
                 If r.Table IsNot Nothing Then v = env.Connection.QueryUnsecure("select " & r.Column & " from " & r.Table & " where " & r.Link & " = @P1", key, EDLQueryOptions.SingleValue)
                 props(r.Name).Value = v
             Next
+            EvaluateRegisteredProps(True)
             For Each p In props.Values
                 p.Reset()
             Next

@@ -50,20 +50,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ComboBox
-        ''' <summary>SQL whose rows (value, caption[, term]) become the items when the list is empty.</summary>
-        Public Property ListValues As String
         Public Property AllowEmpty As Boolean = True
-
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            If String.IsNullOrEmpty(ListValues) OrElse ListItems.Count > 0 Then Return
-            Dim env = CType(Page, Exact.Web.UI.Page.Base).Environment
-            Dim rows = env.Connection.QueryUnsecure(ListValues, Nothing, Exact.Data.EDLQueryOptions.Rows)
-            If rows Is Nothing Then Return
-            For i = 0 To UBound(rows)
-                ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1))))
-            Next
-        End Sub
     End Class
 
     Partial Public Class BCDataSource
@@ -81,8 +68,12 @@ Namespace Exact.Web.Standard
 
     ''' <summary>The host's standard records that a list links to.</summary>
     Public Enum StandardRef
-        Absence
-        MoneyOrder
+        Absence = 3
+        ActAbsence = 4
+        ActiveFocusFields = 5
+        Employee = 6
+        sfrDossier = 7
+        MoneyOrder = 8
     End Enum
 
 End Namespace
@@ -117,19 +108,6 @@ Namespace Exact.Web.UI.Controls
             RowCellTerm(termID, text, attributes)
         End Sub
 
-        Public Sub RowCellSpace(columns As Integer, Optional attributes As String = "")
-            html.Append("<td colspan=""" & columns & """ " & attributes & "></td>")
-        End Sub
-
-        Public Sub RowCellImageRef(image As String, url As String, Optional target As String = "", Optional toolTip As String = "", Optional attributes As String = "")
-            html.Append("<td><a href=""" & Enc(url) & """ title=""" & Enc(toolTip) & """ " & attributes & "><img src=""images/" & Enc(image) & """ alt=""" & Enc(image) & """/></a></td>")
-        End Sub
-
-        ''' <summary>A link to the host's page of a standard record.</summary>
-        Public Sub RowCellStandardRef(text As Object, reference As Exact.Web.Standard.StandardRef, id As Object, Optional attributes As String = "")
-            Dim page = If(reference = Exact.Web.Standard.StandardRef.Absence, "WflRequest.aspx", "BCDocument.aspx")
-            RowCellRef(text, page & "?ID=" & HttpUtility.UrlEncode(CStr(id)), "", attributes)
-        End Sub
     End Class
 
 End Namespace

@@ -90,14 +90,6 @@ Namespace Exact.Core
 
     End Class
 
-    Partial Public NotInheritable Class Tools
-        ''' <summary>The value of NAME=value (or /NAME=value) in a command line; Nothing when it is absent.</summary>
-        Public Shared Function GetCommandLineOption(command As String, name As String) As String
-            Dim m = System.Text.RegularExpressions.Regex.Match(If(command, ""), "(?:^|\s)[/-]?" & System.Text.RegularExpressions.Regex.Escape(name) & "[=:](""[^""]*""|\S*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
-            If Not m.Success Then Return Nothing
-            Return m.Groups(1).Value.Trim(""""c)
-        End Function
-    End Class
 
 End Namespace
 
@@ -438,10 +430,6 @@ Namespace Exact.Data
 End Namespace
 
 Namespace Exact.Common
-
-    Public Enum LicensedRole
-        Integration = 1
-    End Enum
 
     Public Enum LicenseReturnType
         Active = 3

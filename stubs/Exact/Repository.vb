@@ -1,6 +1,9 @@
 ' Stand-in for the host ERP's Exact.Repository: an entity (business component) over the table of the
-' same name, its columns being its props. New records get a new GUID key and SysCreated/SysModified;
-' a save refuses an empty mandatory (NOT NULL, no default) column.
+' same name (a host entity over its host table), its columns being its props, with the props that
+' the parts' registration files add ("prop <Entity> <Name> <column or (SQL expression)>", where
+' @Name stands for the value of a prop).
+' New records get a new GUID key and SysCreated/SysModified; a save refuses an empty mandatory
+' (NOT NULL, no default) column.
 Imports Exact.Core
 Imports Exact.Data
 
@@ -14,6 +17,7 @@ Namespace Exact.Repository
         RowForUpdate
         EditLock
         Update
+        WithUpdLock
     End Enum
 
     Public Enum EREditOptions
@@ -66,11 +70,13 @@ Namespace Exact.Repository
             End Get
         End Property
 
-        Public Function Prop(name As String) As Prop
-            Dim p As Prop = Nothing
-            If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
-            Return p
-        End Function
+        Public ReadOnly Property Prop(name As String) As Prop
+            Get
+                Dim p As Prop = Nothing
+                If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
+                Return p
+            End Get
+        End Property
 
         Public Function HasProp(name As String) As Boolean
             Return props.ContainsKey(name)
@@ -82,6 +88,7 @@ Namespace Exact.Repository
             End Get
         End Property
 
+        ''' <summary>Starts a new record; a prop name and value given set that prop first.</summary>
         Public Sub AddNew(Optional a As Object = Nothing, Optional b As Object = Nothing)
             isNew = True
             For Each p In props.Values
@@ -123,6 +130,7 @@ Namespace Exact.Repository
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
             Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
+            EvaluateRegisteredProps(False)
             If Not RunRules(mode) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then

@@ -21,6 +21,7 @@ Namespace Exact.Web.UI.Page
             Green
             QuestionMark
             Check
+            Checkmark
         End Enum
 
         Protected env As Environment

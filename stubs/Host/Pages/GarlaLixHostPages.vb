@@ -1,17 +1,6 @@
-' Stand-ins for the host's request and request-type pages, which GarlaLix links to and extends:
-' each shows its record's fields through the data source bc.
+' Stand-in for the host's request-type page, which GarlaLix extends: it shows its record's fields
+' through the data source bc.
 Imports Exact.Web.UI.Controls
-
-''' <summary>The host's request page (entity Request).</summary>
-Public Class WflRequest
-    Inherits Exact.Web.UI.Page.Base
-
-    Protected WithEvents bc As BCDataSource
-
-    Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
-        bc.Apply()
-    End Sub
-End Class
 
 ''' <summary>The host's request-type page (entity RequestType): the field RequestTypeID, the tab tabGeneral with its table tblGeneral.</summary>
 Public Class WflRequestType
