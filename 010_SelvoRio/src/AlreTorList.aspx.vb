@@ -20,8 +20,8 @@ Public Class AlreTorList
     Protected WithEvents inscript As Global.Exact.Web.UI.Controls.InputField
     Protected WithEvents jquery As Global.Exact.Web.UI.Controls.InputField
     Protected WithEvents json As Global.Exact.Web.UI.Controls.InputField
-    Protected WithEvents Title As Global.Exact.Web.UI.Controls.InputField
-    Protected WithEvents ID As Global.Exact.Web.UI.Controls.InputField
+    Protected Title As Global.Exact.Web.UI.Controls.InputField
+    Protected ID As Global.Exact.Web.UI.Controls.InputField
     Protected WithEvents HID As Global.Exact.Web.UI.Controls.InputField
     Protected WithEvents Excel As Global.Exact.Web.UI.Controls.InputField
     Protected WithEvents Card As Global.Exact.Web.UI.Controls.CardControl
@@ -102,9 +102,9 @@ Public Class AlreTorList
         'init list
         If Not elWorker.InitList Then
             If elWorker.EasyListRequestInfo IsNot Nothing AndAlso elWorker.NeedSQLParameters Then
-                If elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.Never Then
+                If elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.No Then
                     Me.errNoDataFound.Errors.Add(Me.term.ConstructTerm(20005, "Missing", 26031, ":Parameters")) 'Missing:Parameters"
-                ElseIf elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.Always Then
+                ElseIf elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.Button Then
                     Dim URLParams As String = "AlreTorListParams.aspx?" & Me.Request.QueryString.ToString
                     Me.RedirectClient(URLParams, True)
                 End If
@@ -120,7 +120,7 @@ Public Class AlreTorList
         ' This override runs after the InitList check above, so it does not stop the redirect to
         ' the parameter page made there.
         If Me.noparam.Value = 1 Then
-            elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.Never
+            elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.No
         End If
 
         If Me.notitle.Value = 1 Then
@@ -130,12 +130,12 @@ Public Class AlreTorList
 
         'create params input
         Me.btnParameters.Visible = False
-        If elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.Always Then
+        If elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.Button Then
             'params button
             SetParamsButton(elWorker.NeedSQLParameters, elWorker.GetParams)
 
             elWorker.InitListData()
-        ElseIf elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.OnlyEmpty Then
+        ElseIf elWorker.EasyListRequestInfo.AskParameter = RequestInformation.AskParameters.AboveEasyList Then
             ' The list is only loaded once the parameter screen reports success. Otherwise the
             ' page shows just the inputs.
             If CreateParamsInput(elWorker) Then

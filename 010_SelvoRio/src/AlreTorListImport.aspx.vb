@@ -287,7 +287,7 @@ Public Class AlreTorListImport
                 ' The sort direction and column are written only when sorting is allowed. A sort
                 ' column of 0 or less is not written.
                 If Def.AllowSorting Then
-                    If Def.DefaultSortDirection = RequestInformation.SortDirections.Ascending Then
+                    If Def.DefaultSortDirection = RequestInformation.SortDirections.ASC Then
                         .Prop("FreeTextField_05").Value = "JA"
                     Else
                         .Prop("FreeTextField_05").Value = "JD"
@@ -297,24 +297,24 @@ Public Class AlreTorListImport
                     End If
                 End If
                 If Def.CustomPageTitle <> "" Then .Prop("FreeTextField_06").Value = Def.CustomPageTitle
-                If Def.ShowNoDataFound = RequestInformation.NoDataFound.ShowInfoMessage Then
+                If Def.ShowNoDataFound = RequestInformation.NoDataFound.Yes Then
                     .Prop("FreeTextField_07").Value = "Y"
                     .Prop("FreeTextField_08").Value = ""
-                ElseIf Def.ShowNoDataFound = RequestInformation.NoDataFound.NoMessage Then
+                ElseIf Def.ShowNoDataFound = RequestInformation.NoDataFound.No Then
                     .Prop("FreeTextField_07").Value = "N"
                     .Prop("FreeTextField_08").Value = ""
-                ElseIf Def.ShowNoDataFound = RequestInformation.NoDataFound.CustomMessage Then
+                ElseIf Def.ShowNoDataFound = RequestInformation.NoDataFound.Custom Then
                     .Prop("FreeTextField_07").Value = "C"
                     .Prop("FreeTextField_08").Value = Def.NoDataFoundMessage
                 End If
                 .Prop("FreeBoolField_05").Value = Def.ShowNoDataFoundInResultList
                 .Prop("FreeBoolField_01").Value = Def.AllowBulkActions
                 ' Any unrecognised ask-parameter value is stored as "0", the same as AlwaysAsk.
-                If Def.AskParameter = RequestInformation.AskParameters.AlwaysAsk Then
+                If Def.AskParameter = RequestInformation.AskParameters.No Then
                     .Prop("FreeTextField_09").Value = "0"
-                ElseIf Def.AskParameter = RequestInformation.AskParameters.AskIfEmpty Then
+                ElseIf Def.AskParameter = RequestInformation.AskParameters.AboveEasyList Then
                     .Prop("FreeTextField_09").Value = "1"
-                ElseIf Def.AskParameter = RequestInformation.AskParameters.AskIfNotFilled Then
+                ElseIf Def.AskParameter = RequestInformation.AskParameters.Button Then
                     .Prop("FreeTextField_09").Value = "2"
                 Else
                     .Prop("FreeTextField_09").Value = "0"

@@ -20,7 +20,7 @@ Partial Public Class AlreTorListParams
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents ID As Global.Exact.Web.UI.Controls.InputField
+    Protected ID As Global.Exact.Web.UI.Controls.InputField
 
     '''<summary>
     '''HID control.
@@ -38,7 +38,7 @@ Partial Public Class AlreTorListParams
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents Title As Global.Exact.Web.UI.Controls.InputField
+    Protected Title As Global.Exact.Web.UI.Controls.InputField
 
     '''<summary>
     '''noheader control.
@@ -110,7 +110,7 @@ Partial Public Class AlreTorListParams
     '''Auto-generated field.
     '''To modify move field declaration from designer file to code-behind file.
     '''</remarks>
-    Protected WithEvents IsModal As Global.Exact.Web.UI.Controls.InputField
+    Protected IsModal As Global.Exact.Web.UI.Controls.InputField
 
     '''<summary>
     '''Card control.

@@ -126,7 +126,7 @@ Partial Class AlreTorListParams
 
                     ' Break entries are layout only and are skipped. The output is ordered by
                     ' ParamNumber.
-                    For Each p In elWorker.EasyListRequestInfo.Parameters_Info.Where(Function(x) x.ParamType <> ParameterInfo.EParameterType.Break).OrderBy(Function(y) y.ParamNumber)
+                    For Each p In elWorker.EasyListRequestInfo.Parameters_Info.Where(Function(x) x.ParamType <> ParameterInfo.ParamTypes.Seperator).OrderBy(Function(y) y.ParamNumber)
                         Dim iSource As Integer = paramScreen.ParameterSource(p.ParamNumber)
                         Dim sValue As String = Nothing
                         ' Only source 1 carries a value. Other sources send Value as null.
@@ -159,7 +159,7 @@ Partial Class AlreTorListParams
                     AddUrlParam(sURL, "IsModal", IsModal.Value, sQueryStringSeperator)
                 End If
 
-                For Each p In elWorker.EasyListRequestInfo.Parameters_Info.Where(Function(x) x.ParamType <> ParameterInfo.EParameterType.Break).OrderBy(Function(y) y.ParamNumber)
+                For Each p In elWorker.EasyListRequestInfo.Parameters_Info.Where(Function(x) x.ParamType <> ParameterInfo.ParamTypes.Seperator).OrderBy(Function(y) y.ParamNumber)
                     ' Parameters are always written, even when empty, e.g. "P3=".
                     AddUrlParam(sURL, String.Format("P{0}", p.ParamNumber), p.CurrentValueFormatted(), sQueryStringSeperator, True)
                 Next

@@ -409,8 +409,8 @@ Public Class EasyListWorker
 
     Private Sub InitLicenseInfo()
 
-        Dim easyLicense As LicenseHelper = New LicenseHelper(env)
-        Dim licObject As LicenseModule = easyLicense.GetLicenseModule(Modules.EasyLists)
+        Dim easyLicense As GarlaTor.General.LicenseHelper = New GarlaTor.General.LicenseHelper(env)
+        Dim licObject As LicenseModule = easyLicense.GetLicenseModule(Modules.EasyList)
         Dim errors As List(Of String)
 
         If licObject IsNot Nothing AndAlso licObject.IsValid Then
@@ -455,7 +455,7 @@ Public Class EasyListWorker
         ElseIf useConn.ConnectionType = ConnectionString.ConnectionTypes.Globe Then
             requestInfo.DataSource = RequestInformation.DataSources.Globe
             Return True
-        ElseIf useConn.ConnectionType = ConnectionString.ConnectionTypes.SQL Then
+        ElseIf useConn.ConnectionType = ConnectionString.ConnectionTypes.Custom Then
             requestInfo.DataSource = RequestInformation.DataSources.SQL
             Return True
         Else
@@ -803,14 +803,14 @@ Public Class EasyListWorker
         ' parameters P1..Pn instead.
         If useConn.ConnectionType = ConnectionString.ConnectionTypes.Synergy OrElse
             useConn.ConnectionType = ConnectionString.ConnectionTypes.Globe Then
-            exeQuery.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.JustBefore
+            exeQuery.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.ExactTransaction
             If Not Params Is Nothing AndAlso Params.Length > 0 Then
                 exeQuery.ParamValues = New List(Of Object)
                 Dim lst As List(Of Object) = exeQuery.ParamValues
                 lst.AddRange(Params)
             End If
         Else
-            exeQuery.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.BeginCommit
+            exeQuery.UseTransaction = ConnectionStringHelper.ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction
             If Not Params Is Nothing AndAlso Params.Length > 0 Then
                 Dim names As New List(Of String)
                 Dim values As New List(Of Object)

@@ -177,7 +177,7 @@ Public Class ParameterScreenHelper
         If (pi.ParamType = ParameterInfo.ParamTypes.AmountField) Then
             fld = GetInputFieldNumeric(pi, ControlID)
 
-        ElseIf (pi.ParamType = ParameterInfo.ParamTypes.Browse2Field) Then
+        ElseIf (pi.ParamType = ParameterInfo.ParamTypes.Browser) Then
             fld = GetBrowseField(pi, ControlID, IgnoreValue)
 
         ElseIf (pi.ParamType = ParameterInfo.ParamTypes.ComboBox) Then

@@ -11,6 +11,18 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
+        None
+        AlreTor
+        EasyListenAdmin
+        Author
+        FullUser
+        Enterprise
+        Consultant
+        StandardUser
+        Easy
+        Accountant
+        IntentDevelop
+        Exact_Employee
     End Enum
 
     Public Enum DateTimeFormat
@@ -19,6 +31,10 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        DatesWithoutSeconds
+        LongTime
+        DateAndTime
+        ShortTime
     End Enum
 
     Partial Public Class Language

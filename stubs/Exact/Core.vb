@@ -13,6 +13,12 @@ Namespace Exact.Core
         User
         Company_Setting
         Sub_Level
+        Session
+        Web
+        Application
+        [Option]
+        Settings
+        ESpace
     End Enum
 
     Partial Public Class LicenseInfo
@@ -111,6 +117,9 @@ Namespace Exact.Core
             Select Case format
                 Case Exact.Common.DateTimeFormat.Time : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.ISODateOnly : Return d.ToString("yyyy-MM-dd")
+                Case Exact.Common.DateTimeFormat.DatesWithoutSeconds, Exact.Common.DateTimeFormat.DateAndTime : Return d.ToString("yyyy-MM-dd HH:mm")
+                Case Exact.Common.DateTimeFormat.LongTime : Return d.ToString("HH:mm:ss")
+                Case Exact.Common.DateTimeFormat.ShortTime : Return d.ToString("HH:mm")
                 Case Else : Return d.ToString("yyyy-MM-dd")
             End Select
         End Function
@@ -174,7 +183,7 @@ Namespace Exact.Core
         Public Property Ref As String
 
         Public Sub Add(name As String, value As Object)
-            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", value.ToString())))
+            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", If(TypeOf value Is [Enum], Convert.ToInt64(value).ToString(), value.ToString()))))
         End Sub
 
         Public Overrides Function ToString() As String

@@ -27,6 +27,14 @@ Namespace Exact.Data
         ' Read without locks, or inside the open transaction: their callers read one column as a list.
         noLock = 2048 Or 256
         UseTransaction = 2048 Or 512
+        ReturnNullIfNoData = 4
+        NoCache = 128
+        Text = 16
+        Scalar = 16
+        OneRecord = 32
+        SingleResult = 32
+        ' Rows as a 2-D array, also for one row of one column.
+        [Default] = 64
     End Enum
 
     Public Enum JoinType
@@ -35,7 +43,7 @@ Namespace Exact.Data
         InnerJoin
         Left
         LeftOuterJoin
-        LeftJoin
+        LeftJoin = LeftOuterJoin
     End Enum
 
     Public Enum Operators
@@ -55,6 +63,8 @@ Namespace Exact.Data
         IsNull = 9
         IsNotNull = 10
         NotIn_ = 11
+        NotIn = 11
+        OpIn = 8
         notInRange = 11
         IsEmpty = 12
         Empty = 12
@@ -132,7 +142,11 @@ Namespace Exact.Data
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
             (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
             (New Regex("\bsys\.foreign_keys\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as object_id, m.name as parent_object_id, p.""table"" as referenced_object_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table' group by m.name, p.id)"),
-            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')")
+            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')"),
+            (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
+            (New Regex("INFORMATION_SCHEMA\.TABLES", RegexOptions.IgnoreCase), "(select name as TABLE_NAME from sqlite_master where type = 'table')"),
+            (New Regex("\btry_cast\s*\(\s*([\w\.]+)\s+as\s+uniqueidentifier\s*\)", RegexOptions.IgnoreCase), "tsql_guid($1)"),
+            (New Regex("(?<='\)?\s+)\+(?=\s)|(?<=\s)\+(?=\s+')|(?<=\bend\s+)\+(?=\s+case\b)", RegexOptions.IgnoreCase), "||")
         }
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
@@ -338,6 +352,8 @@ Namespace Exact.Data
                     Dim v = kv.Value
                     If v Is Nothing Then v = DBNull.Value
                     If TypeOf v Is Guid Then v = v.ToString()
+                    Dim g As Guid
+                    If TypeOf v Is String AndAlso (Guid.TryParseExact(CStr(v), "B", g) OrElse Guid.TryParseExact(CStr(v), "D", g)) Then v = g.ToString()
                     If TypeOf v Is Boolean Then v = If(CBool(v), 1, 0)
                     cmd.Parameters.Add(New SqliteParameter(kv.Key, v))
                 Next
@@ -369,6 +385,7 @@ Namespace Exact.Data
                 reader.GetValues(values)
                 For k = 0 To values.Length - 1
                     If TypeOf values(k) Is DBNull Then values(k) = Nothing
+                    If TypeOf values(k) Is Guid Then values(k) = CType(values(k), Guid).ToString("B").ToUpperInvariant()
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do

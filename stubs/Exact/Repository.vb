@@ -12,6 +12,8 @@ Namespace Exact.Repository
         Optimistic
         EditLock
         Update
+        NoLock
+        Wait_Indefinite
     End Enum
 
     Public Enum EREditOptions
@@ -47,6 +49,7 @@ Namespace Exact.Repository
                 props(c.Name) = New Prop With {.Name = c.Name, .BasicType = BasicTypeOf(c.Type)}
             Next
             AddRegisteredProps()
+            AddPropAliases()
         End Sub
 
         Public ReadOnly Property Entity As String
@@ -87,7 +90,7 @@ Namespace Exact.Repository
                 p.Value = Nothing : p.Original = Nothing
             Next
             Dim key = columns.First(Function(c) c.Key)
-            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid()
+            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString("B").ToUpperInvariant()
             NextHumanID()
             If TypeOf a Is String Then Prop(CStr(a)).Value = b
             RunDefaults()
@@ -122,7 +125,7 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
-            Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
+            Dim written = columns.Where(Function(c) Not (isNew AndAlso (c.Key OrElse c.HasDefault) AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
                 env.Connection.ExecUnsecure("insert into " & table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())

@@ -22,6 +22,9 @@ Namespace Exact.Web.UI.Controls
         Save = 3
         SaveNew = 4
         Delete = 5
+        Add = 0
+        DataInsert = 0
+        InsertNew = 0
     End Enum
 
     Public Enum ListViewMode
@@ -97,7 +100,7 @@ Namespace Exact.Web.UI.Controls
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             writer.Write("<div id=""" & ClientID & """ class=""" & Me.GetType().Name & """>")
-            If Not String.IsNullOrEmpty(Caption) Then writer.Write("<" & CaptionTag & ">" & Enc(FullCaption()) & "</" & CaptionTag & ">")
+            If Not String.IsNullOrEmpty(Caption) AndAlso ShowHeader Then writer.Write("<" & CaptionTag & ">" & Enc(FullCaption()) & "</" & CaptionTag & ">")
             RenderChildren(writer)
             writer.Write("</div>")
         End Sub
@@ -137,6 +140,8 @@ Namespace Exact.Web.UI.Controls
         Inherits ExactControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
+            Dim js = If(String.IsNullOrEmpty(navigateURL), OnClick, "location.href='" & HttpUtility.JavaScriptStringEncode(navigateURL) & "'")
+            If Not String.IsNullOrEmpty(js) Then writer.Write("<button type=""button"" id=""" & ClientID & """ onclick=""" & HttpUtility.HtmlAttributeEncode(js) & """>" & Enc(If(Caption, ID)) & "</button> ")
         End Sub
     End Class
 
@@ -207,6 +212,9 @@ Namespace Exact.Web.UI.Controls
             Warning
             Alert
             Information
+            BCErrorMode = [Error]
+            NormalError = [Error]
+            BCInformationMode = Information
         End Enum
 
         Partial Public Class ErrorList
@@ -244,6 +252,8 @@ Namespace Exact.Web.UI.Controls
             MyBase.OnInit(e)
             If Page IsNot Nothing AndAlso Page.IsPostBack Then
                 LoadPosted()
+            ElseIf Page IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.Request.QueryString(ID)) Then
+                Value = Page.Request.QueryString(ID)
             ElseIf ValidationDefault IsNot Nothing Then
                 Value = ValidationDefault
             End If
@@ -256,7 +266,8 @@ Namespace Exact.Web.UI.Controls
 
         Protected Function InputAttributes() As String
             Dim a = " id=""" & ClientID & """ name=""" & UniqueID & """"
-            If Not Enabled OrElse PageReadOnly Then a &= " readonly"
+            If Not Enabled OrElse PageReadOnly OrElse [ReadOnly] Then a &= " readonly"
+            If AutoPostBack Then a &= " onchange=""SysSubmit()"""
             If StartFocus Then a &= " autofocus"
             If Not Valid Then a &= " class=""invalid"" title=""" & Enc(ValidationError) & """"
             Return a
@@ -441,12 +452,31 @@ Namespace Exact.Web.UI.Controls
         Private rowCount As Integer
 
         Public Property Data As Object
-        Public Property SortColumn As String
-        Public Property SortDescending As Boolean
+        Private mSortColumn As String
+        Private mSortDescending As Boolean
 
-        Public ReadOnly Property Columns As IEnumerable(Of ListViewColumn)
+        ''' <summary>The column sorted on: the one clicked, else the default.</summary>
+        Public Property SortColumn As String
             Get
-                Return Controls.OfType(Of ListViewColumn)()
+                Return If(String.IsNullOrEmpty(mSortColumn), DefaultSortColumn, mSortColumn)
+            End Get
+            Set(value As String)
+                mSortColumn = value
+            End Set
+        End Property
+
+        Public Property SortDescending As Boolean
+            Get
+                Return If(String.IsNullOrEmpty(mSortColumn), DefaultSortDescending, mSortDescending)
+            End Get
+            Set(value As Boolean)
+                mSortDescending = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Columns As ListViewColumnCollection
+            Get
+                Return New ListViewColumnCollection(Me)
             End Get
         End Property
 
@@ -465,6 +495,8 @@ Namespace Exact.Web.UI.Controls
                 SortColumn = sort
                 SortDescending = Posted("$desc") = "1"
             End If
+            Dim pageNumber As Integer
+            If Integer.TryParse(Posted("$page"), pageNumber) Then Paging.PageNumber = pageNumber
         End Sub
 
         Protected Overrides Sub OnPreRender(e As EventArgs)
@@ -486,7 +518,12 @@ Namespace Exact.Web.UI.Controls
             html.Append("<td " & attributes & ">" & If(encode, Enc(value), If(value Is Nothing, "", value.ToString())) & "</td>")
         End Sub
 
+        ''' <summary>A link; the third argument is a target name, or the cell's attributes when it holds a '='.</summary>
         Public Sub RowCellRef(value As Object, url As String, Optional target As String = "", Optional attributes As String = "")
+            If target IsNot Nothing AndAlso target.Contains("=") Then
+                html.Append("<td " & target & "><a href=""" & Enc(url) & """ " & attributes & ">" & Enc(value) & "</a></td>")
+                Return
+            End If
             html.Append("<td " & attributes & "><a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(target), "", " target=""" & target & """") & ">" & Enc(value) & "</a></td>")
         End Sub
 
@@ -507,12 +544,30 @@ Namespace Exact.Web.UI.Controls
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$sort"" value=""" & Enc(SortColumn) & """/>")
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$desc"" value=""" & If(SortDescending, "1", "") & """/>")
-            writer.Write("<table id=""" & ClientID & """ class=""ListView""><thead><tr>")
-            For Each c In Columns
-                Dim desc = If(c.ID = SortColumn AndAlso Not SortDescending, "1", "")
-                writer.Write("<th><a href=""javascript:SysListSort('" & UniqueID & "','" & c.ID & "','" & desc & "')"">" & Enc(c.Caption) & "</a></th>")
+            writer.Write("<input type=""hidden"" name=""" & UniqueID & "$page"" value=""" & Paging.PageNumber & """/>")
+            For Each b In Controls.OfType(Of Button)()
+                b.RenderControl(writer)
             Next
-            writer.Write("</tr></thead><tbody>" & html.ToString() & "</tbody></table>")
+            If Not String.IsNullOrEmpty(Caption) AndAlso Not HideCaption Then writer.Write("<div class=""ListViewCaption"">" & Enc(Caption) & "</div>")
+            writer.Write("<table id=""" & ClientID & """ class=""ListView"">")
+            If Not HideHeader Then
+                writer.Write("<thead><tr>")
+                For Each c In Columns
+                    If TypeOf c Is ListViewCheckBoxColumn Then
+                        writer.Write("<th><input type=""checkbox"" onclick=""SysListCheckAll(this, '" & UniqueID & "$" & c.ID & "')""/></th>")
+                        Continue For
+                    End If
+                    Dim desc = If(c.ID = SortColumn AndAlso Not SortDescending, "1", "")
+                    writer.Write("<th><a href=""javascript:SysListSort('" & UniqueID & "','" & c.ID & "','" & desc & "')"">" & Enc(c.Caption) & "</a></th>")
+                Next
+                writer.Write("</tr></thead>")
+            End If
+            writer.Write("<tbody>" & html.ToString() & "</tbody></table>")
+            If Paging.ShowPageNumber Then
+                If Paging.PageNumber > 1 Then writer.Write("<a href=""javascript:SysListPage('" & UniqueID & "'," & (Paging.PageNumber - 1) & ")"">&lt;</a> ")
+                writer.Write("<span class=""ListViewPage"">" & Paging.PageNumber & "</span>")
+                If Paging.Value IsNot Nothing Then writer.Write(" <a href=""javascript:SysListPage('" & UniqueID & "'," & (Paging.PageNumber + 1) & ")"">&gt;</a>")
+            End If
         End Sub
     End Class
 
@@ -588,6 +643,9 @@ Namespace Exact.Web.UI.Controls
             Dim key = If(Page.IsPostBack, Page.Request.Form("BCKey"), Page.Request.QueryString("ID"))
             If String.IsNullOrEmpty(key) OrElse (Not Page.IsPostBack AndAlso StartAction = BCDataSourceAction.New) Then
                 component.AddNew(Nothing, Nothing)
+                For Each name In Page.Request.QueryString.AllKeys.Where(Function(k) k IsNot Nothing AndAlso k <> "ID" AndAlso component.HasProp(k))
+                    component.Prop(name).Value = Page.Request.QueryString(name)
+                Next
             ElseIf Not component.Edit(key, ERLockMode.Updating) Then
                 component.AddNew(Nothing, Nothing)
             End If
@@ -609,10 +667,14 @@ Namespace Exact.Web.UI.Controls
                     Dim wasNew = component.IsNewRecord
                     If Not component.Update() Then
                         ShowErrors(component.Errors)
-                    ElseIf Action = BCDataSourceAction.SaveNew Then
-                        Page.Response.Redirect(Page.Request.Path & "?BCAction=0", False)
+                        Return
+                    End If
+                    RaiseEvent AfterUpdate(Me, EventArgs.Empty)
+                    Dim others = String.Concat(Page.Request.QueryString.AllKeys.Where(Function(k) k IsNot Nothing AndAlso k <> "ID" AndAlso k <> "BCAction").Select(Function(k) "&" & k & "=" & HttpUtility.UrlEncode(Page.Request.QueryString(k))))
+                    If Action = BCDataSourceAction.SaveNew Then
+                        Page.Response.Redirect(Page.Request.Path & "?BCAction=0" & others, False)
                     ElseIf wasNew Then
-                        Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()), False)
+                        Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()) & others, False)
                     End If
                 Case BCDataSourceAction.Delete
                     component.Delete()

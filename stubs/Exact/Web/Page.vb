@@ -20,6 +20,7 @@ Namespace Exact.Web.UI.Page
             Standard
             Green
             QuestionMark
+            rcChecked
         End Enum
 
         Protected env As Environment

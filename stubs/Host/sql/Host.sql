@@ -15,14 +15,14 @@ insert into Taal (taalcode, oms_org, oms_native) values ('EN', 'English', null);
 insert into Taal (taalcode, oms_org, oms_native) values ('NL', 'Dutch', 'Nederlands');
 
 create table Terms (ID int not null, LanguageCode nvarchar(2) not null, Description nvarchar(255) null);
-create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null);
+create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null, RequestType int null, FieldID int null, FieldIDGUID uniqueidentifier null);
 
 create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) not null, DatabaseChar nvarchar(10) not null, Description nvarchar(100) null, TermID int not null default 0);
 
 create table HrRoleDefs (ID int not null primary key, Description nvarchar(100) null, Type int not null default 0);
 create table AbsenceMainTypes (ID int not null primary key, Description nvarchar(100) null, DescriptionTermID int not null default 0);
 create table AbsenceTypes (ID int not null primary key, MainType int not null, Description nvarchar(100) null, DescriptionTermID int not null default 0, Active bit not null default 1);
-create table Absences (ID int identity(1,1) primary key, Type int null, EmpID int null, Description nvarchar(255) null, FreeTextField_03 nvarchar(255) null, RequestComments nvarchar(max) null, SysCreated datetime null, SysModified datetime null);
+create table Absences (ID uniqueidentifier not null primary key, HID int null, Type int null, Status int not null default 0, EmpID int null, ProjectNumber nvarchar(30) null, SecurityLevel int null, Description nvarchar(255) null, LineID uniqueidentifier null, RequestComments nvarchar(max) null, FreeTextField_01 nvarchar(255) null, FreeTextField_02 nvarchar(255) null, FreeTextField_03 nvarchar(255) null, FreeTextField_04 nvarchar(255) null, FreeTextField_05 nvarchar(255) null, FreeTextField_06 nvarchar(255) null, FreeTextField_07 nvarchar(255) null, FreeTextField_08 nvarchar(255) null, FreeTextField_09 nvarchar(255) null, FreeTextField_10 nvarchar(255) null, FreeTextField_11 nvarchar(255) null, FreeBoolField_01 bit null, FreeBoolField_02 bit null, FreeBoolField_03 bit null, FreeBoolField_04 bit null, FreeBoolField_05 bit null, FreeIntField_01 int null, FreeIntField_02 int null, FreeIntField_03 int null, FreeIntField_04 int null, FreeIntField_05 int null, SysCreated datetime null, SysModified datetime null);
 create table BacoDiscussionFixedGroups (ID int not null primary key, Description nvarchar(100) null);
 create table BacoDiscussionFixedTypes (TypeID int not null primary key, GroupID int not null, Description nvarchar(100) null, Active bit not null default 1);
 

@@ -9,6 +9,8 @@ function SysSetValue(name, value) { SysSet(name, value); }
 function SysSubmit() { SysGetForm().submit(); }
 function SysButton(event, url) { location.href = url; }
 function SysListSort(list, column, desc) { SysSet(list + '$sort', column); SysSet(list + '$desc', desc); SysSubmit(); }
+function SysListPage(list, page) { SysSet(list + '$page', page); SysSubmit(); }
+function SysListCheckAll(box, name) { var els = document.getElementsByName(name); for (var i = 0; i < els.length; i++) els[i].checked = box.checked; }
 function SysCloseModalPopup() { window.close(); }
 function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit(); }
 function ResizeColumnLayout() { }

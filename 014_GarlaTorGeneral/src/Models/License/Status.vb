@@ -9,5 +9,6 @@ Public Enum Status
     AboutToExpire
     NotLicensed
     Unlimited
+    Blocked
 End Enum
 End Namespace

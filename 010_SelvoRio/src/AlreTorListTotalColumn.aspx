@@ -1,0 +1,34 @@
+<%@ Page Inherits="SelvoRio.AlreTorListTotalColumn" %>
+<!DOCTYPE html>
+<html>
+<head><title>Easy List - Total column</title><link id="ExactCSS" runat="server" rel="stylesheet" href="sys.css" /><script src="AlreTorList.js"></script></head>
+<body>
+<form id="Baco" runat="server">
+<ex:CardControl ID="Card" runat="server">
+  <ex:Header ID="hdr" runat="server">
+    <ex:HeaderProperties ID="hdrProps" runat="server" />
+  </ex:Header>
+  <ex:ButtonBar ID="Buttons" runat="server">
+    <ex:Button ID="btnSave" runat="server" Caption="Save" Action="Save" />
+    <ex:Button ID="btnSaveNew" runat="server" Caption="Save + New" Action="SaveNew" />
+    <ex:Button ID="btnDelete" runat="server" Caption="Delete" Action="Delete" />
+    <ex:Button ID="btnClose" runat="server" Caption="Close" />
+  </ex:ButtonBar>
+  <ex:BCErrorMessages ID="errMsg" runat="server" />
+  <ex:BCErrorMessages ID="errInfo" runat="server" Mode="Information" />
+  <ex:BCDataSource ID="bc" runat="server" Entity="AlreTorListTotalColumns" ErrorMessages="errMsg" />
+  <ex:InputField ID="EasyListID" runat="server" Hidden="true" />
+  <ex:CardRow ID="cr" runat="server">
+    <ex:CardColumn ID="cc" runat="server">
+      <ex:CardSection ID="csColumn" runat="server" Caption="Column">
+        <ex:CardField ID="cfColumnNr" runat="server" Caption="Column"><ex:ComboBox ID="ColumnNr" runat="server" /></ex:CardField>
+        <ex:CardField ID="cfAggregate" runat="server" Caption="Aggregate"><ex:ComboBox ID="Aggregate" runat="server" /></ex:CardField>
+        <ex:CardField ID="cfIncludeNulls" runat="server" Caption="Count empty values"><ex:CheckBox ID="IncludeNulls" runat="server" /></ex:CardField>
+        <ex:CardField ID="cfDecimals" runat="server" Caption="Decimals"><ex:InputField ID="Decimals" runat="server" /></ex:CardField>
+      </ex:CardSection>
+    </ex:CardColumn>
+  </ex:CardRow>
+</ex:CardControl>
+</form>
+</body>
+</html>
