@@ -43,7 +43,7 @@ Inherits Page.Base
 
     Private Sub InitUI()
         'Create the caption
-        Dim lsTitle As Object = conn.QueryUnsecure("select Description, HID from Absences where ID = @P1", EasyListID.Value)
+        Dim lsTitle As Object = conn.QueryUnsecure("select Description, HID from Absences where ID = @P1", EasyListID.Value, EDLQueryOptions.OneRecord)
         If lsTitle IsNot Nothing Then
             hdr.CaptionSuffix = String.Format("- Bulkacties: {0} {1}", Core.Tools.FormatHumanID(CStr(lsTitle(1))), lsTitle(0))
             hdr.CaptionSuffixID = 0

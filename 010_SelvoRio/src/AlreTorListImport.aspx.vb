@@ -471,7 +471,7 @@ Public Class AlreTorListImport
     ''' The query result is a two-dimensional array, and the ID is in column 0.
     ''' </summary>
     Private Sub DeleteBulkActions(easyListID As String)
-        Dim data = conn.QueryUnsecure("select ID from AlreTorListActions where EasyListID = @P1", easyListID)
+        Dim data = conn.QueryUnsecure("select ID from AlreTorListActions where EasyListID = @P1", easyListID, EDLQueryOptions.Default)
         If data IsNot Nothing Then
             For i As Integer = 0 To UBound(data)
                 Dim bc As New BusinessComponent(env, "AlreTorListActions")
@@ -535,7 +535,7 @@ Public Class AlreTorListImport
     Private Sub DeleteTotalsRows(tableName As String, easyListID As String)
         ' The table name is put into the SQL text directly. In this class it is only called with
         ' the two fixed totals table names.
-        Dim data = conn.QueryUnsecure($"select ID from {tableName} where EasyListID = @P1", easyListID)
+        Dim data = conn.QueryUnsecure($"select ID from {tableName} where EasyListID = @P1", easyListID, EDLQueryOptions.Default)
         If data IsNot Nothing Then
             For i As Integer = 0 To UBound(data)
                 Dim bc As New BusinessComponent(env, tableName)

@@ -53,7 +53,7 @@ Public Class AlreTorListTotals
 
 	Private Sub InitUI()
 		'Set header caption
-		Dim lstData = conn.QueryUnsecure("select Description, HID from Absences where ID = @P1", EasyListID.Value, Exact.Data.EDLQueryOptions.NoCache)
+		Dim lstData = conn.QueryUnsecure("select Description, HID from Absences where ID = @P1", EasyListID.Value, Exact.Data.EDLQueryOptions.NoCache Or Exact.Data.EDLQueryOptions.OneRecord)
 		If lstData IsNot Nothing Then
 			' Index 1 is HID and index 0 is Description, following the select order.
 			hdr.CaptionSuffix = $"- Totalen: {Exact.Core.Tools.FormatHumanID(lstData(1))} {lstData(0)}"

@@ -369,7 +369,8 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing.
+        ''' or rows as a 2-D array. An empty result is Nothing. In the arrays a GUID is text in braces
+        ''' and a bit is 1 or 0, as the callers compare them.
         ''' </summary>
         Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
@@ -386,6 +387,7 @@ Namespace Exact.Data
                 For k = 0 To values.Length - 1
                     If TypeOf values(k) Is DBNull Then values(k) = Nothing
                     If TypeOf values(k) Is Guid Then values(k) = CType(values(k), Guid).ToString("B").ToUpperInvariant()
+                    If TypeOf values(k) Is Boolean Then values(k) = If(CBool(values(k)), 1, 0)
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do

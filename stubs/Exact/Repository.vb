@@ -102,6 +102,7 @@ Namespace Exact.Repository
             isNew = False
             For i = 0 To columns.Count - 1
                 Dim v = If(TypeOf row(i) Is DBNull, Nothing, row(i))
+                If v IsNot Nothing AndAlso props(columns(i).Name).BasicType = ERBasicType.Boolean Then v = CBool(v)
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next

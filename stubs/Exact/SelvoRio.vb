@@ -199,6 +199,15 @@ Namespace Exact.Web.UI.Page
             Return "WflRequest.aspx?BCAction=1&ID=" & HttpUtility.UrlEncode(CStr(id))
         End Function
 
+        ''' <summary>
+        ''' A page that has turned its answer into a download (XML, JSON, a workbook) and ended it
+        ''' writes no markup after it, also when its own code caught the end of the response (which
+        ''' stops the page on the host but not on this runtime).
+        ''' </summary>
+        Protected Overrides Sub Render(writer As HtmlTextWriter)
+            If Response.ContentType.StartsWith("text/html", StringComparison.OrdinalIgnoreCase) Then MyBase.Render(writer)
+        End Sub
+
         Public Sub RedirectClient(url As String, Optional endResponse As Boolean = False)
             Response.Redirect(url, endResponse)
         End Sub
