@@ -65,6 +65,63 @@ Public Class SelvoRioPagesTests
         End Using
     End Sub
 
+    Private Const ParamsXml As String = "<table><rows><row><columns><column name=""paramnumber"" value=""1""/><column name=""type"" value=""4""/><column name=""label"" value=""From id""/><column name=""browsername"" value=""""/><column name=""sql"" value=""""/><column name=""defaultvalue"" value=""1""/></columns></row>" &
+        "<row><columns><column name=""paramnumber"" value=""2""/><column name=""type"" value=""1""/><column name=""label"" value=""Person""/><column name=""browsername"" value=""""/><column name=""sql"" value=""select res_id, fullname from humres where res_id &gt;= @P1""/></columns></row></rows></table>"
+
+    <Fact>
+    Public Sub TheParametersScreenFillsALaterChoiceFromAnEarlierOneAndHandsBothToTheList()
+        Dim id = NewList("Range", "select res_id, fullname from humres where res_id >= @P1 and res_id <= @P2", "FreeTextField_09", "2", "XmlData", ParamsXml)
+        Dim eid = HttpUtility.UrlEncode(id)
+        Assert.Contains("name=""NeedParameters"" value=""1""", web.Get("AlreTorListParamsCallback.aspx?ID=" & eid))
+        Assert.Contains("name=""NeedParameters"" value=""0""", web.Get("AlreTorListParamsCallback.aspx?ID=" & HttpUtility.UrlEncode(NewList("People", PeopleSql))))
+
+        web.Get("AlreTorListParams.aspx?ID=" & eid)
+        Assert.Matches("<select id=""param2""[^>]*><option value=""""></option><option value=""1"">Administrator</option><option value=""2"">Ann Example</option>", web.Html)
+        web.Post(Fields("ID", id, "param1", "2", "param2", ""))
+        Assert.Matches("<select id=""param2""[^>]*><option value=""""></option><option value=""2"">Ann Example</option><option value=""3"">Bob Blocked</option></select>", web.Html)
+        web.Post(Fields("ID", id, "param1", "2", "param2", "3", "param2_p", "2", "ParamAction", "1"))
+        Dim shown = Rows()
+        Assert.Contains("Ann Example", shown(0))
+        Assert.Contains("Total number of records: 2", shown(2))
+        Assert.Equal("[{""res_id"":2,""fullname"":""Ann Example""},{""res_id"":3,""fullname"":""Bob Blocked""}]", web.Get("AlreTorList.aspx?ID=" & eid & "&json=1&P1=2&P2=3"))
+    End Sub
+
+    <Fact>
+    Public Sub TotalsCardsMakeTheGrandTotalAndASubtotalPerGroupOfTheList()
+        Dim id = NewList("People", PeopleSql)
+        Dim eid = HttpUtility.UrlEncode(id)
+        web.Get("AlreTorListTotalColumn.aspx?BCAction=0&EasyListID=" & eid)
+        Assert.Contains("<option value=""4"">4 &#183; Amount (decimaal)</option>", web.Html)
+        web.Post(Fields("BCAction", "Save", "EasyListID", id, "ColumnNr", "4", "Aggregate", "sum", "Decimals", "1"))
+        web.Get("AlreTorListTotalGroup.aspx?BCAction=0&EasyListID=" & eid)
+        web.Post(Fields("BCAction", "Save", "EasyListID", id, "Level", "1", "ColumnNr", "3", "Caption", "Blocked: {value}", "ShowCount", "1"))
+        web.Get("AlreTorListTotals.aspx?EasyListID=" & eid)
+        Assert.Contains(">0 &#183; totaal generaal</a>", web.Html)
+        Assert.Contains(">3 &#183; blocked</td>", web.Html)
+        web.Get("AlreTorList.aspx?ID=" & eid)
+        Dim shown = Rows()
+        Assert.Equal({"|1||Administrator||||1.50|", "|2||Ann Example||||3.00|", "|||||Blocked: No (2)||4.5|", "| |"}, shown.Take(4).ToArray())
+        Assert.Contains("|Total||9.0|", shown)
+    End Sub
+
+    <Fact>
+    Public Sub BulkActionsAreListedToggledAndReordered()
+        Dim id = NewList("People", PeopleSql)
+        Dim eid = HttpUtility.UrlEncode(id)
+        For Each caption In {"First", "Second"}
+            web.Get("AlreTorListAction.aspx?BCAction=0&EasyListID=" & eid)
+            web.Post(Fields("BCAction", "Save", "EasyListID", id, "Caption", caption, "Enabled", "1", "SortOrder", "0"))
+        Next
+        web.Get("AlreTorListActions.aspx?EasyListID=" & eid)
+        Dim first = Regex.Match(web.Html, "MoveUpDown\('D', '([^']+)'\)").Groups(1).Value
+        Assert.Equal({"First", "Second"}, Regex.Matches(web.Html, ">(First|Second)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
+        web.Post(Fields("EasyListID", id, "MoveDirection", "D", "MoveID", first))
+        Assert.Equal({"Second", "First"}, Regex.Matches(web.Html, ">(First|Second)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
+        web.Post(Fields("EasyListID", id, "ChangeState", first))
+        Assert.Equal({"&#10004;", ""}, Regex.Matches(web.Html, "<td align=""center""[^>]*>(.*?)</td>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
+        Assert.Contains("EasyVerify zit niet in de licentie", String.Join(" ", web.Messages()))
+    End Sub
+
     Private Function WebRequestBytes(page As String) As Byte()
         Dim app = CType(GetType(HostSession).GetField("app", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Host.WebHost)
         Dim parts = page.Split({"?"c}, 2)
