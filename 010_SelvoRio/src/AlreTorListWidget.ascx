@@ -1,4 +1,5 @@
 <%@ Control Inherits="SelvoRio.AlreTorListWidget" %>
+<%@ Register TagPrefix="ex" Namespace="Exact.Web.UI.Controls.WebParts" Assembly="Exact" %>
 <ex:WebPartProperties ID="Properties" runat="server">
   <ex:WebPartProperty ID="wpTitle" runat="server" Caption="Title"><ex:InputField ID="TitleField" runat="server" /></ex:WebPartProperty>
   <ex:WebPartProperty ID="wpEasyList" runat="server" Caption="Easy List"><ex:BrowseField ID="bfEasyList" runat="server" BrowserName="EasyLists" /></ex:WebPartProperty>

@@ -418,9 +418,9 @@ Namespace Exact.Web.UI.Controls
         Public ReadOnly Property Value As Object
             Get
                 If Page Is Nothing OrElse Not Page.IsPostBack Then Return Nothing
-                Dim values = Page.Request.Form.GetValues(InputName)
-                If values Is Nothing OrElse values.Length = 0 Then Return Nothing
-                Return values
+                Dim values = Page.Request.Form(InputName)
+                If String.IsNullOrEmpty(values) Then Return Nothing
+                Return values.Split(","c)
             End Get
         End Property
 

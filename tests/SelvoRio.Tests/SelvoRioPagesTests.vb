@@ -122,6 +122,75 @@ Public Class SelvoRioPagesTests
         Assert.Contains("EasyVerify zit niet in de licentie", String.Join(" ", web.Messages()))
     End Sub
 
+    <Fact>
+    Public Sub TwoListsExportedToXmlAreImportedAgainWithTheirBulkActionsTotalsAndCategory()
+        Dim category = Guid.NewGuid()
+        Dim env As New Exact.Core.Environment()
+        env.Connection.ExecUnsecure("insert into GarlaTorCategories (ID, Description) values (@P1, 'Reports')", category)
+        Dim one = NewList("People", PeopleSql, "FreeTextField_11", category.ToString())
+        Dim two = NewList("Range", "select res_id from humres where res_id >= @P1", "XmlData", ParamsXml)
+        web.Get("AlreTorListAction.aspx?BCAction=0&EasyListID=" & HttpUtility.UrlEncode(one))
+        web.Post(Fields("BCAction", "Save", "EasyListID", one, "Caption", "Block", "Enabled", "1"))
+        web.Get("AlreTorListTotalColumn.aspx?BCAction=0&EasyListID=" & HttpUtility.UrlEncode(one))
+        web.Post(Fields("BCAction", "Save", "EasyListID", one, "ColumnNr", "4", "Aggregate", "avg"))
+
+        web.Get("AlreTorListExport.aspx")
+        Dim xml = web.Post(Fields("DoExport", "1", "ListDefinitions$cCheck", one & "," & two))
+        Assert.Equal(2, Regex.Matches(xml, "<RequestInformation>").Count)
+        Assert.DoesNotContain("<html", xml)
+
+        env.Connection.ExecUnsecure("delete from Absences")
+        env.Connection.ExecUnsecure("delete from GarlaTorCategories")
+        web.Get("AlreTorListImport.aspx")
+        web.Post(New Dictionary(Of String, String), "FileAttachment", System.Text.Encoding.UTF8.GetBytes(xml))
+        Assert.Equal(2, Regex.Matches(web.Html, "name=""lvConfirm\$cCheck""").Count)
+        web.Post(Fields("lvConfirm$cCheck", one & "," & two))
+
+        Assert.Equal(2L, env.Connection.QueryUnsecure("select count(*) from Absences where Type = 9300"))
+        Assert.Equal("Block", env.Connection.QueryUnsecure("select Caption from AlreTorListActions where EasyListID = @P1", one))
+        Assert.Equal("avg", env.Connection.QueryUnsecure("select Aggregate from AlreTorListTotalColumns where EasyListID = @P1", one))
+        Assert.Equal("Reports", env.Connection.QueryUnsecure("select c.Description from Absences a join GarlaTorCategories c on c.ID = a.FreeTextField_11 where a.ID = @P1", one))
+        Assert.Equal("[{""res_id"":3}]", web.Get("AlreTorList.aspx?ID=" & HttpUtility.UrlEncode(two) & "&json=1&P1=3&P2=3"))
+    End Sub
+
+    <Fact>
+    Public Sub TheRequestCardOfAListGetsItsSqlEditorAndItsActionsAndTotalsButtons()
+        Dim id = NewList("People", PeopleSql, "FreeBoolField_01", "1")
+        web.Get("WflRequest.aspx?BCAction=1&ID=" & HttpUtility.UrlEncode(id))
+        Assert.Contains("font-family: Consolas", web.Html)
+        Assert.Contains("AlreTorList.js?v=9", web.Html)
+        Assert.Matches("id=""btnAlreTorActions""[^>]*onclick=""OpenEasyPopUp\(&#39;AlreTorListActions.aspx\?EasyListID=" & Regex.Escape(id), web.Html)
+        Assert.Contains("id=""btnAlreTorTotals""", web.Html)
+        Assert.DoesNotContain("btnAlreTorActions", web.Get("WflRequest.aspx?BCAction=0&Type=9300"))
+    End Sub
+
+    <Fact>
+    Public Sub TheRequestTypeCardStoresTheEasyListThatTheWizardHandsBack()
+        Dim id = NewList("People", PeopleSql)
+        Dim env As New Exact.Core.Environment()
+        env.Connection.ExecUnsecure("create table BribeNoSupportedPages (ID int not null primary key, ASPXPage nvarchar(100) not null)")
+        env.Connection.ExecUnsecure("insert into BribeNoSupportedPages (ID, ASPXPage) values (7, 'WflRequest.aspx')")
+        Assert.DoesNotContain("btnAddEasyList", web.Get("WflRequestType.aspx?BCAction=1&ID=9300"))
+        Assert.Contains("PageID=7&IsRequest=0", web.Get("WflRequestType.aspx?BCAction=1&ID=5"))
+        Assert.Contains("id=""btnAddEasyList""", web.Html)
+        web.Post(Fields("RequestTypeID", "5", "txtEasyListAction", "1", "txtEasyListJS", "var Url = 'AlreTorList.aspx?ID=" & id & "&js=1';"))
+        Dim field = env.Connection.QueryUnsecure("select FieldID, Position, DefaultString from RequestFieldOptions where RequestType = 5", Nothing, Exact.Data.EDLQueryOptions.Row)
+        Assert.Equal({92L, 1L}, {CLng(field(0)), CLng(field(1))})
+        Assert.Contains(id, CStr(field(2)))
+        Assert.Equal("<langs><lang code=""EN"">People</lang><lang code=""NL"">People</lang></langs>", env.Connection.QueryUnsecure("select XMLValue from RequestFieldLabels where RequestType = 5"))
+    End Sub
+
+    <Fact>
+    Public Sub TheWidgetShowsTheChosenListOnTheDashboard()
+        Dim id = NewList("People", PeopleSql, "FreeTextField_06", "Our people")
+        web.Get("Dashboard.aspx")
+        web.Post(Fields("wp1$Properties$save", "1", "wp1$bfEasyList", id, "wp1$ShowColumnHeaders", "N"))
+        Dim page = web.Get("Dashboard.aspx")
+        Assert.Contains("<h3>Our people</h3>", page)
+        Assert.Contains(">Administrator</td>", page)
+        Assert.DoesNotContain("<thead>", Regex.Match(page, "<table id=""wp1_ResultList"".*?</table>", RegexOptions.Singleline).Value)
+    End Sub
+
     Private Function WebRequestBytes(page As String) As Byte()
         Dim app = CType(GetType(HostSession).GetField("app", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Host.WebHost)
         Dim parts = page.Split({"?"c}, 2)
