@@ -518,13 +518,9 @@ Namespace Exact.Web.UI.Controls
             html.Append("<td " & attributes & ">" & If(encode, Enc(value), If(value Is Nothing, "", value.ToString())) & "</td>")
         End Sub
 
-        ''' <summary>A link; the third argument is a target name, or the cell's attributes when it holds a '='.</summary>
-        Public Sub RowCellRef(value As Object, url As String, Optional target As String = "", Optional attributes As String = "")
-            If target IsNot Nothing AndAlso target.Contains("=") Then
-                html.Append("<td " & target & "><a href=""" & Enc(url) & """ " & attributes & ">" & Enc(value) & "</a></td>")
-                Return
-            End If
-            html.Append("<td " & attributes & "><a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(target), "", " target=""" & target & """") & ">" & Enc(value) & "</a></td>")
+        ''' <summary>A link: the cell's attributes (style, ...), then the link's (target, onclick, ...).</summary>
+        Public Sub RowCellRef(value As Object, url As String, Optional attributes As String = "", Optional linkAttributes As String = "")
+            html.Append("<td " & attributes & "><a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(linkAttributes), "", " " & linkAttributes) & ">" & Enc(value) & "</a></td>")
         End Sub
 
         Public Sub RowCellCheck(value As Boolean, Optional checkmark As Exact.Web.UI.Page.Base.Checkmark = Exact.Web.UI.Page.Base.Checkmark.X, Optional attributes As String = "")
