@@ -23,6 +23,15 @@ Namespace Exact.Common
         Accountant
         IntentDevelop
         Exact_Employee
+        General
+        Standard
+        Develop
+        Administrative
+        Base
+        All
+        Admin
+        Light
+        Enduser
     End Enum
 
     Public Enum DateTimeFormat
@@ -35,6 +44,10 @@ Namespace Exact.Common
         LongTime
         DateAndTime
         ShortTime
+        DateTime
+        Oracle_ShortDate
+        SQLServer_HHNN
+        Date_LDML_dd_MMMM_yyyy
     End Enum
 
     Partial Public Class Language

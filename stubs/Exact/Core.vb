@@ -19,6 +19,8 @@ Namespace Exact.Core
         [Option]
         Settings
         ESpace
+        PerCompany
+        Solution
     End Enum
 
     Partial Public Class LicenseInfo
@@ -115,11 +117,14 @@ Namespace Exact.Core
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
             Dim d = CDate(value)
             Select Case format
-                Case Exact.Common.DateTimeFormat.Time : Return d.ToString("yyyy-MM-dd HH:mm")
+                Case Exact.Common.DateTimeFormat.Time, Exact.Common.DateTimeFormat.DateTime : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.ISODateOnly : Return d.ToString("yyyy-MM-dd")
                 Case Exact.Common.DateTimeFormat.DatesWithoutSeconds, Exact.Common.DateTimeFormat.DateAndTime : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.LongTime : Return d.ToString("HH:mm:ss")
                 Case Exact.Common.DateTimeFormat.ShortTime : Return d.ToString("HH:mm")
+                Case Exact.Common.DateTimeFormat.Oracle_ShortDate : Return d.ToString("dd-MM-yyyy")
+                Case Exact.Common.DateTimeFormat.SQLServer_HHNN : Return d.ToString("HH:mm")
+                Case Exact.Common.DateTimeFormat.Date_LDML_dd_MMMM_yyyy : Return d.ToString("dd MMMM yyyy")
                 Case Else : Return d.ToString("yyyy-MM-dd")
             End Select
         End Function
@@ -147,7 +152,7 @@ Namespace Exact.Core
         End Function
 
         ''' <summary>Joins texts: one starting with ':' follows as ": x", one starting with '-' as " - x".</summary>
-        Public Function ConstructTerm(id1 As Integer, text1 As String, id2 As Integer, text2 As String, Optional id3 As Integer = 0, Optional text3 As String = Nothing) As String
+        Public Function ConstructTerm(id1 As Integer, text1 As String, Optional id2 As Integer = 0, Optional text2 As String = Nothing, Optional id3 As Integer = 0, Optional text3 As String = Nothing) As String
             Return Join(Join([String](id1, text1), [String](id2, text2)), [String](id3, text3))
         End Function
 

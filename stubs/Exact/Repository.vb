@@ -14,6 +14,8 @@ Namespace Exact.Repository
         Update
         NoLock
         Wait_Indefinite
+        WriteNoWait
+        LockDiscard
     End Enum
 
     Public Enum EREditOptions
@@ -35,7 +37,7 @@ Namespace Exact.Repository
 
         Private ReadOnly env As Environment
         Private ReadOnly columns As List(Of (Name As String, Type As String, NotNull As Boolean, HasDefault As Boolean, Key As Boolean))
-        Private ReadOnly props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
         Private isNew As Boolean
         Private ReadOnly table As String
 
@@ -90,8 +92,8 @@ Namespace Exact.Repository
                 p.Value = Nothing : p.Original = Nothing
             Next
             Dim key = columns.First(Function(c) c.Key)
-            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString("B").ToUpperInvariant()
-            NextHumanID()
+            If key.Type.ToLowerInvariant().Contains("uniqueidentifier") Then props(key.Name).Value = Guid.NewGuid().ToString()
+            NewRecordValues()
             If TypeOf a Is String Then Prop(CStr(a)).Value = b
             RunDefaults()
         End Sub
@@ -106,6 +108,7 @@ Namespace Exact.Repository
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
+            DefaultRegisteredProps()
             Return True
         End Function
 
@@ -114,7 +117,7 @@ Namespace Exact.Repository
         End Function
 
         ''' <summary>Writes the record; False, with Errors filled, when a mandatory prop is empty.</summary>
-        Public Function Update(Optional reserved As Boolean = False) As Boolean
+        Public Function Update(Optional SaveMessagesAsError As Boolean = False) As Boolean
             Errors.Clear()
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
@@ -126,7 +129,9 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
-            Dim written = columns.Where(Function(c) Not (isNew AndAlso (c.Key OrElse c.HasDefault) AndAlso props(c.Name).Value Is Nothing)).ToList()
+            BeginWrite()
+            Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
+            Dim written = columns.Where(Function(c) Not (isNew AndAlso c.Key AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
                 env.Connection.ExecUnsecure("insert into " & table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())
@@ -136,6 +141,7 @@ Namespace Exact.Repository
                 values.Add(props(KeyName).Value)
                 env.Connection.ExecUnsecure("update " & table & " set " & String.Join(", ", written.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & values.Count, values.ToArray())
             End If
+            If Not EndWrite(mode) Then Return False
             For Each p In props.Values
                 p.Original = p.Value
             Next

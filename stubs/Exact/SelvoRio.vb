@@ -117,13 +117,14 @@ Namespace Exact.Data
     End Enum
 
     Partial Public Class QueryBuilder
-        ''' <summary>Equal to the next positional parameter.</summary>
+        ''' <summary>Equal to the next positional parameter; the rows come as they are asked for (no key look-up).</summary>
         Public Sub AppendWhereParameter(column As String, type As QueryParameterTypes)
-            AppendWhereParameter(column)
+            parameterCount += 1
+            wheres.Add(column & " = @P" & parameterCount)
         End Sub
 
         Public Sub AppendWhereParameter(column As String, type As DataType)
-            AppendWhereParameter(column)
+            AppendWhereParameter(column, QueryParameterTypes.EQ)
         End Sub
     End Class
 
@@ -208,10 +209,6 @@ Namespace Exact.Web.UI.Page
             If Response.ContentType.StartsWith("text/html", StringComparison.OrdinalIgnoreCase) Then MyBase.Render(writer)
         End Sub
 
-        Public Sub RedirectClient(url As String, Optional endResponse As Boolean = False)
-            Response.Redirect(url, endResponse)
-        End Sub
-
         Public ReadOnly Property IsInModal As Boolean
             Get
                 Return IsModal OrElse Request.QueryString("IsModal") = "1"
@@ -276,18 +273,6 @@ Namespace Exact.Web.UI.Controls
         Public Property NumberOfColumns As Integer = 1
     End Class
 
-    Partial Public Class Button
-        ''' <summary>The client script of the button.</summary>
-        Public Property OnClick As String
-            Get
-                Return Script
-            End Get
-            Set(value As String)
-                Script = value
-            End Set
-        End Property
-    End Class
-
     Partial Public Class HeaderButton
         Public Property navigateURL As String
         Public Property OnClick As String
@@ -304,11 +289,6 @@ Namespace Exact.Web.UI.Controls
     Partial Public Class BCDataSource
         Public Event AfterUpdate As EventHandler
 
-        Public ReadOnly Property Errors As List(Of String)
-            Get
-                Return If(component Is Nothing, New List(Of String), component.Errors)
-            End Get
-        End Property
     End Class
 
     Partial Public Class BaseValidatedControl
@@ -320,8 +300,6 @@ Namespace Exact.Web.UI.Controls
     Partial Public Class InputField
         Public Property ValidationAs As ValidationAs
         Public Property Digits As Integer
-        Public Property InputSize As Integer
-        Public Property MaxLength As Integer
     End Class
 
     ''' <summary>A field that picks a record of a host browser; its value is typed, with the reference text beside it.</summary>
@@ -354,18 +332,42 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public MustInherit Class ListControlBase
-        ''' <summary>The SQL whose rows (value, caption[, term ID]) are the choices after those of ListItems.</summary>
-        Public Property ListValues As String
         Public Property Layout As Orientation
 
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            If String.IsNullOrEmpty(ListValues) Then Return
-            Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(ListValues, Nothing, EDLQueryOptions.Rows)
+        ''' <summary>The rows (value, caption) of a query as choices, read once the control is on its page.</summary>
+        Protected Sub AddItems(sql As String)
+            If String.IsNullOrEmpty(sql) Then Return
+            Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(sql, Nothing, EDLQueryOptions.Rows)
             If rows Is Nothing Then Return
             For i = 0 To UBound(rows)
                 ListItems.Add(New ListItem(rows(i, 0), CStr(If(rows(i, 1), rows(i, 0)))))
             Next
+        End Sub
+    End Class
+
+    Partial Public Class CheckBoxList
+        Public Property ListValues As String
+
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            AddItems(ListValues)
+        End Sub
+    End Class
+
+    Partial Public Class RadioButtonList
+        Public Property ListValues As String
+
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            AddItems(ListValues)
+        End Sub
+    End Class
+
+    ''' <summary>A combo box made in code gets the choices of its query once it is on its page.</summary>
+    Partial Public Class ComboBox
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            If ListItems.Count = 0 Then AddItems(mListValues)
         End Sub
     End Class
 
@@ -403,34 +405,8 @@ Namespace Exact.Web.UI.Controls
         End Property
     End Class
 
-    ''' <summary>A column of check boxes; its value is the array of the ticked rows' values.</summary>
     Partial Public Class ListViewCheckBoxColumn
-        Inherits ListViewColumn
-
         Public Property SelectAllPrefix As String
-
-        Private ReadOnly Property InputName As String
-            Get
-                Return Parent.UniqueID & "$" & ID
-            End Get
-        End Property
-
-        Public ReadOnly Property Value As Object
-            Get
-                If Page Is Nothing OrElse Not Page.IsPostBack Then Return Nothing
-                Dim values = Page.Request.Form(InputName)
-                If String.IsNullOrEmpty(values) Then Return Nothing
-                Return values.Split(","c)
-            End Get
-        End Property
-
-        Public Sub RowCellCheck(value As Object)
-            RowCellCheck(False, value)
-        End Sub
-
-        Public Sub RowCellCheck(checked As Boolean, value As Object)
-            CType(Parent, ListView).RowCell("<input type=""checkbox"" name=""" & InputName & """ value=""" & Enc(value) & """" & If(checked, " checked", "") & "/>", "", False)
-        End Sub
     End Class
 
     ''' <summary>The columns of a list, in order; a column added here becomes a child of the list.</summary>
@@ -474,7 +450,10 @@ Namespace Exact.Web.UI.Controls
         Public Property Value As Object
     End Class
 
+    ''' <summary>A list names its columns' inputs (check boxes) after itself: List$column.</summary>
     Partial Public Class ListView
+        Implements INamingContainer
+
         Public Property DefaultSortColumn As String
         Public Property DefaultSortDescending As Boolean
         Public Property Setting As String
@@ -505,12 +484,6 @@ Namespace Exact.Web.UI.Controls
         Public Sub RowCellNumber(value As Object, Optional decimals As Integer = 0, Optional attributes As String = "")
             Dim text = If(value Is Nothing OrElse TypeOf value Is DBNull, "", Convert.ToDecimal(value).ToString("F" & decimals, CultureInfo.InvariantCulture))
             html.Append("<td " & attributes & ">" & text & "</td>")
-        End Sub
-
-        Public Sub RowCellSpace(Optional count As Integer = 1, Optional attributes As String = "")
-            For i = 1 To count
-                html.Append("<td " & attributes & ">&nbsp;</td>")
-            Next
         End Sub
 
         Public Sub RowCellImageRef(image As String, url As String, Optional target As String = "", Optional attributes As String = "")

@@ -135,7 +135,7 @@ Public Class SelvoRioPagesTests
         web.Post(Fields("BCAction", "Save", "EasyListID", one, "ColumnNr", "4", "Aggregate", "avg"))
 
         web.Get("AlreTorListExport.aspx")
-        Dim xml = web.Post(Fields("DoExport", "1", "ListDefinitions$cCheck", one & "," & two))
+        Dim xml = PostChecked("AlreTorListExport.aspx", "DoExport=1", "ListDefinitions$cCheck", one, two)
         Assert.Equal(2, Regex.Matches(xml, "<RequestInformation>").Count)
         Assert.DoesNotContain("<html", xml)
 
@@ -144,7 +144,7 @@ Public Class SelvoRioPagesTests
         web.Get("AlreTorListImport.aspx")
         web.Post(New Dictionary(Of String, String), "FileAttachment", System.Text.Encoding.UTF8.GetBytes(xml))
         Assert.Equal(2, Regex.Matches(web.Html, "name=""lvConfirm\$cCheck""").Count)
-        web.Post(Fields("lvConfirm$cCheck", one & "," & two))
+        PostChecked("AlreTorListImport.aspx", "", "lvConfirm$cCheck", one, two)
 
         Assert.Equal(2L, env.Connection.QueryUnsecure("select count(*) from Absences where Type = 9300"))
         Assert.Equal("Block", env.Connection.QueryUnsecure("select Caption from AlreTorListActions where EasyListID = @P1", one))
@@ -172,7 +172,7 @@ Public Class SelvoRioPagesTests
         env.Connection.ExecUnsecure("insert into BribeNoSupportedPages (ID, ASPXPage) values (7, 'WflRequest.aspx')")
         Assert.DoesNotContain("btnAddEasyList", web.Get("WflRequestType.aspx?BCAction=1&ID=9300"))
         Assert.Contains("PageID=7&IsRequest=0", web.Get("WflRequestType.aspx?BCAction=1&ID=5"))
-        Assert.Contains("id=""btnAddEasyList""", web.Html)
+        Assert.Contains("id=""FieldList_btnAddEasyList""", web.Html)
         web.Post(Fields("RequestTypeID", "5", "txtEasyListAction", "1", "txtEasyListJS", "var Url = 'AlreTorList.aspx?ID=" & id & "&js=1';"))
         Dim field = env.Connection.QueryUnsecure("select FieldID, Position, DefaultString from RequestFieldOptions where RequestType = 5", Nothing, Exact.Data.EDLQueryOptions.Row)
         Assert.Equal({92L, 1L}, {CLng(field(0)), CLng(field(1))})
@@ -191,9 +191,23 @@ Public Class SelvoRioPagesTests
         Assert.DoesNotContain("<thead>", Regex.Match(page, "<table id=""wp1_ResultList"".*?</table>", RegexOptions.Singleline).Value)
     End Sub
 
+    Private Shared ReadOnly Property App As Host.WebHost
+        Get
+            Return CType(GetType(HostSession).GetField("app", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Host.WebHost)
+        End Get
+    End Property
+
     Private Function WebRequestBytes(page As String) As Byte()
-        Dim app = CType(GetType(HostSession).GetField("app", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), Host.WebHost)
         Dim parts = page.Split({"?"c}, 2)
-        Return app.Process("GET", "/docs/" & parts(0), parts(1), New String()() {}, New Byte() {}).Body
+        Return App.Process("GET", "/docs/" & parts(0), parts(1), New String()() {}, New Byte() {}).Body
+    End Function
+
+    ''' <summary>Posts the last page's view state with rows ticked in a check-box column, which a browser sends as a repeated field.</summary>
+    Private Function PostChecked(page As String, fields As String, column As String, ParamArray values As String()) As String
+        Dim body = "__VIEWSTATE=" & HttpUtility.UrlEncode(Regex.Match(web.Html, "name=""__VIEWSTATE"" id=""__VIEWSTATE"" value=""([^""]*)""").Groups(1).Value) & "&" & fields &
+            String.Concat(values.Select(Function(v) "&" & HttpUtility.UrlEncode(column) & "=" & HttpUtility.UrlEncode(v)))
+        Dim bytes = System.Text.Encoding.UTF8.GetBytes(body)
+        Dim headers = {New String() {"Content-Type", "application/x-www-form-urlencoded"}, New String() {"Content-Length", bytes.Length.ToString()}}
+        Return System.Text.Encoding.UTF8.GetString(App.Process("POST", "/docs/" & page, "", headers, bytes).Body)
     End Function
 End Class

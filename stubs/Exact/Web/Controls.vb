@@ -13,6 +13,12 @@ Namespace Exact.Web.UI.Controls
     Public Enum ListItemStyles
         Normal
         Group
+        Standard = Normal
+        [Sub] = Normal
+        Indent = Normal
+        Header = Group
+        Disabled = Group
+        Bold = Group
     End Enum
 
     Public Enum BCDataSourceAction
@@ -25,6 +31,11 @@ Namespace Exact.Web.UI.Controls
         Add = 0
         DataInsert = 0
         InsertNew = 0
+        None = [New]
+        Edit = SetActive
+        Insert = Save
+        Update = Save
+        Copy = 7
     End Enum
 
     Public Enum ListViewMode
@@ -215,6 +226,12 @@ Namespace Exact.Web.UI.Controls
             BCErrorMode = [Error]
             NormalError = [Error]
             BCInformationMode = Information
+            ErrorDisplay = [Error]
+            Page = [Error]
+            List = [Error]
+            SuccessInfo = Information
+            InfoBox = Information
+            Info = Information
         End Enum
 
         Partial Public Class ErrorList
@@ -378,9 +395,9 @@ Namespace Exact.Web.UI.Controls
             writer.Write("<select" & InputAttributes() & "><option value=""""></option>")
             For Each item In ListItems
                 If item.ListItemStyle = ListItemStyles.Group Then
-                    writer.Write("<option disabled>" & Enc(item.Caption) & "</option>")
+                    writer.Write("<option disabled>" & Enc(item.FullCaption) & "</option>")
                 Else
-                    writer.Write("<option value=""" & Enc(item.Value) & """" & If(Selected(item), " selected", "") & ">" & Enc(item.Caption) & "</option>")
+                    writer.Write("<option value=""" & Enc(item.Value) & """" & If(Selected(item), " selected", "") & ">" & Enc(item.FullCaption) & "</option>")
                 End If
             Next
             writer.Write("</select>")
@@ -612,6 +629,7 @@ Namespace Exact.Web.UI.Controls
         End Property
 
         Public Function Prop(name As String) As Prop
+            If component Is Nothing Then component = New BusinessComponent(Env, Entity)
             Return component.Prop(name)
         End Function
 
@@ -659,7 +677,7 @@ Namespace Exact.Web.UI.Controls
                 Case BCDataSourceAction.Save, BCDataSourceAction.SaveNew
                     Dim args As New UpdateEventArgs
                     RaiseEvent BeforeUpdate(Me, args)
-                    If args.Cancel Then Return
+                    If args.Cancel OrElse Errors.Count > 0 Then ShowErrors(Errors) : Return
                     Dim wasNew = component.IsNewRecord
                     If Not component.Update() Then
                         ShowErrors(component.Errors)

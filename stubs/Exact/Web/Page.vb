@@ -21,6 +21,8 @@ Namespace Exact.Web.UI.Page
             Green
             QuestionMark
             rcChecked
+            Custom
+            Checked
         End Enum
 
         Protected env As Environment

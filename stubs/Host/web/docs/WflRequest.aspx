@@ -13,7 +13,6 @@
   <ex:InputField ID="RequestID" runat="server" Hidden="true" />
   <ex:InputField ID="Type" runat="server" Hidden="true" />
   <ex:CardField ID="cfDescription" runat="server" Caption="Description"><ex:InputField ID="Description" runat="server" /></ex:CardField>
-  <ex:CardField ID="cfStatus" runat="server" Caption="Status"><ex:InputField ID="Status" runat="server" /></ex:CardField>
   <ex:CardField ID="cfRequestComments" runat="server" Caption="Comments"><ex:MemoField ID="RequestComments" runat="server" /></ex:CardField>
   <ex:CardField ID="cfXmlData" runat="server" Caption="Table (XML)"><ex:MemoField ID="XmlData" runat="server" /></ex:CardField>
   <ex:CardField ID="cfFreeTextField_01" runat="server" Caption="Free text 1"><ex:InputField ID="FreeTextField_01" runat="server" /></ex:CardField>
