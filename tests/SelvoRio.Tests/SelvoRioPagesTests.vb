@@ -105,8 +105,8 @@ Public Class SelvoRioPagesTests
     End Sub
 
     <Fact>
-    Public Sub BulkActionsAreListedToggledAndReordered()
-        Dim id = NewList("People", PeopleSql)
+    Public Sub BulkActionsAreListedToggledAndReorderedAndUnlicensedNeitherShownNorRun()
+        Dim id = NewList("People", "select res_id as CHKKEY, fullname as Name from humres", "FreeBoolField_01", "1")
         Dim eid = HttpUtility.UrlEncode(id)
         For Each caption In {"First", "Second"}
             web.Get("AlreTorListAction.aspx?BCAction=0&EasyListID=" & eid)
@@ -120,6 +120,11 @@ Public Class SelvoRioPagesTests
         web.Post(Fields("EasyListID", id, "ChangeState", first))
         Assert.Equal({"&#10004;", ""}, Regex.Matches(web.Html, "<td align=""center""[^>]*>(.*?)</td>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).ToArray())
         Assert.Contains("EasyVerify zit niet in de licentie", String.Join(" ", web.Messages()))
+        Dim answer = PostChecked("AlreTorListBulk.aspx", "EasyListID=" & eid & "&Data=" & HttpUtility.UrlEncode("{""ActionID"":""" & first & """,""Keys"":[""1"",""2""]}"), "x")
+        Assert.DoesNotContain("Succeeded", answer)
+        Dim list = web.Get("AlreTorList.aspx?ID=" & eid)
+        Assert.Matches("name=""List\$col\d+chk"" value=""1""", list)
+        Assert.DoesNotContain("AlreTorListBulkExecute", list)
     End Sub
 
     <Fact>
