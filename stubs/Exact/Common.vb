@@ -20,6 +20,26 @@ Namespace Exact.Common
         Admin
         Administrator
         SelmeRo
+        None
+        AlreTor
+        EasyListenAdmin
+        Author
+        FullUser
+        Enterprise
+        Consultant
+        StandardUser
+        Easy
+        Accountant
+        IntentDevelop
+        Exact_Employee
+        General
+        Standard
+        Develop
+        Administrative
+        Base
+        All
+        Light
+        Enduser
     End Enum
 
     Public Enum DateTimeFormat
@@ -29,11 +49,15 @@ Namespace Exact.Common
         ISODateOnly
         Unformatted
         ShortDateLongTime
+        DatesWithoutSeconds
+        LongTime
+        DateAndTime
+        ShortTime
+        DateTime
         Oracle_ShortDate
         SQLServer_HHNN
         Date_LDML_dd_MMMM_yyyy
         [Default]
-        DateTime
         WeekDayShort
         CCYYMMDDHH
         ddMMMyyyy

@@ -29,6 +29,14 @@ Namespace Exact.Core
         Standard
         UserChosen
         stSystem
+        Session
+        Web
+        Application
+        [Option]
+        Settings
+        ESpace
+        PerCompany
+        Solution
     End Enum
 
     Partial Public Class LicenseInfo
@@ -134,8 +142,11 @@ Namespace Exact.Core
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
             Dim d = CDate(value)
             Select Case format
-                Case Exact.Common.DateTimeFormat.Time : Return d.ToString("yyyy-MM-dd HH:mm")
+                Case Exact.Common.DateTimeFormat.Time, Exact.Common.DateTimeFormat.DateTime : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.ISODateOnly : Return d.ToString("yyyy-MM-dd")
+                Case Exact.Common.DateTimeFormat.DatesWithoutSeconds, Exact.Common.DateTimeFormat.DateAndTime : Return d.ToString("yyyy-MM-dd HH:mm")
+                Case Exact.Common.DateTimeFormat.LongTime : Return d.ToString("HH:mm:ss")
+                Case Exact.Common.DateTimeFormat.ShortTime : Return d.ToString("HH:mm")
                 Case Exact.Common.DateTimeFormat.Oracle_ShortDate : Return d.ToString("dd-MM-yyyy")
                 Case Exact.Common.DateTimeFormat.SQLServer_HHNN : Return d.ToString("HH:mm")
                 Case Exact.Common.DateTimeFormat.Date_LDML_dd_MMMM_yyyy : Return d.ToString("dd MMMM yyyy")
@@ -202,7 +213,7 @@ Namespace Exact.Core
         Public Property Ref As String
 
         Public Sub Add(name As String, value As Object)
-            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", value.ToString())))
+            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", If(TypeOf value Is [Enum], Convert.ToInt64(value).ToString(), value.ToString()))))
         End Sub
 
         Public Overrides Function ToString() As String
@@ -232,9 +243,10 @@ Namespace Exact.Core
             Return value.ToString().Trim()
         End Function
 
+        ''' <summary>A human ID as typed; dots that group its digits are dropped.</summary>
         Public Function ParseHumanID(value As String) As Integer
             Dim result As Integer
-            Integer.TryParse(If(value, "").Trim(), result)
+            Integer.TryParse(If(value, "").Trim().Replace(".", ""), result)
             Return result
         End Function
 
@@ -249,6 +261,17 @@ Namespace Exact.Core
             Dim m = System.Text.RegularExpressions.Regex.Match(If(command, ""), "(?:^|\s)[/-]?" & System.Text.RegularExpressions.Regex.Escape(name) & "[=:](""[^""]*""|\S*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
             If Not m.Success Then Return Nothing
             Return m.Groups(1).Value.Trim(""""c)
+        End Function
+        ''' <summary>The GUID in a text, written with braces; Nothing when it holds none.</summary>
+        Public Function ValidateGuid(value As Object) As String
+            Dim g As Guid
+            If value Is Nothing OrElse Not Guid.TryParse(value.ToString(), g) Then Return Nothing
+            Return g.ToString("B").ToUpperInvariant()
+        End Function
+
+        ''' <summary>A text for a single-quoted script string: quotes and line breaks escaped.</summary>
+        Public Function JavaScriptEncode(value As String) As String
+            Return If(value, "").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
         End Function
     End Module
 

@@ -47,6 +47,16 @@ Namespace Exact.Data
         ' The one caller of these two reads the result as one row.
         QSO_DataSet = 32
         QSO_ImportSchema = 32
+        ReturnNullIfNoData = 4
+        NoCache = 16384
+        Text = 16
+        Scalar = 16
+        OneRecord = 32
+        SingleResult = 32
+        ' Rows as a 2-D array, also for one row of one column.
+        [Default] = 64
+        ' Terms of all languages: its callers read one column as a list.
+        UseGlobalTerms = 2048 Or 1024
     End Enum
 
     Public Enum JoinType
@@ -58,6 +68,7 @@ Namespace Exact.Data
         LeftJoin = Left
         Left_Join = Left
         jtLeftOuter = Left
+        LEFTOUTER = Left
     End Enum
 
     Public Enum Operators
@@ -82,10 +93,13 @@ Namespace Exact.Data
         IsNull = 9
         IsNotNull = 10
         NotIn_ = 11
+        NotIn = 11
+        OpIn = 8
         notInRange = 11
         IsEmpty = 12
         Empty = 12
         IsNotEmpty = 13
+        GreaterOrEqual = 14
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -117,6 +131,7 @@ Namespace Exact.Data
 
         ''' <summary>Makes the database from every schema file in App_Data/sql when it does not exist yet.</summary>
         Public Shared Sub EnsureCreated()
+            EDLConnection.RegisterFunctions()
             SyncLock CreateLock
                 If File.Exists(FilePath) Then Return
                 Directory.CreateDirectory(Path.GetDirectoryName(FilePath))
@@ -163,7 +178,10 @@ Namespace Exact.Data
             (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
             (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
             (New Regex("\bsys\.foreign_keys\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as object_id, m.name as parent_object_id, p.""table"" as referenced_object_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table' group by m.name, p.id)"),
-            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')")
+            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')"),
+            (New Regex("INFORMATION_SCHEMA\.TABLES", RegexOptions.IgnoreCase), "(select name as TABLE_NAME from sqlite_master where type = 'table')"),
+            (New Regex("\btry_cast\s*\(\s*([\w\.]+)\s+as\s+uniqueidentifier\s*\)", RegexOptions.IgnoreCase), "tsql_guid($1)"),
+            (New Regex("(?<='\)?\s+)\+(?=\s)|(?<=\s)\+(?=\s+')|(?<=\bend\s+)\+(?=\s+case\b)", RegexOptions.IgnoreCase), "||")
         }
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
@@ -237,14 +255,25 @@ Namespace Exact.Data
             End Get
         End Property
 
+        ''' <summary>A transaction inside another one: a savepoint of that name.</summary>
+        Friend Property Savepoint As String
+
         Public Sub Commit()
-            tran.Commit()
-            conn.EndTransaction(Me)
+            If Savepoint IsNot Nothing Then
+                conn.ExecUnsecure("commit tran " & Savepoint)
+            Else
+                tran.Commit()
+                conn.EndTransaction(Me)
+            End If
         End Sub
 
         Public Sub Rollback()
-            If tran.Connection IsNot Nothing Then tran.Rollback()
-            conn.EndTransaction(Me)
+            If Savepoint IsNot Nothing Then
+                conn.ExecUnsecure("rollback tran " & Savepoint)
+            Else
+                If tran.Connection IsNot Nothing Then tran.Rollback()
+                conn.EndTransaction(Me)
+            End If
         End Sub
     End Class
 
@@ -260,6 +289,10 @@ Namespace Exact.Data
             Next
         End Sub
 
+        ''' <summary>Makes sure that SQLite knows the SQL Server functions, also for the schemas' defaults.</summary>
+        Friend Shared Sub RegisterFunctions()
+        End Sub
+
         Public Sub New(env As Exact.Core.Environment)
             HostDatabase.EnsureCreated()
             cn = New SqliteConnection(HostDatabase.ConnectionString(HostDatabase.FilePath))
@@ -270,7 +303,13 @@ Namespace Exact.Data
             cn.Close()
         End Sub
 
+        ''' <summary>A transaction; inside an open one it is a savepoint, which SQLite nests.</summary>
         Public Function CreateTransaction(level As IsolationLevel) As EDLTransaction
+            If transaction IsNot Nothing OrElse savepoints > 0 Then
+                Dim name = "EDL" & Guid.NewGuid().ToString("N")
+                ExecUnsecure("save tran " & name)
+                Return New EDLTransaction(Me, If(transaction Is Nothing, Nothing, transaction.Inner)) With {.Savepoint = name}
+            End If
             transaction = New EDLTransaction(Me, cn.BeginTransaction())
             Return transaction
         End Function
@@ -397,8 +436,8 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing, and so is a NULL outside a DataSet; a GUID
-        ''' comes as its text.
+        ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing, a GUID its text and
+        ''' a bit 1 or 0, as the callers compare them.
         ''' </summary>
         Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions, Optional sql As String = Nothing) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
@@ -410,9 +449,10 @@ Namespace Exact.Data
             Do While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 reader.GetValues(values)
-                For i = 0 To values.Length - 1
-                    If TypeOf values(i) Is DBNull Then values(i) = Nothing
-                    If TypeOf values(i) Is Guid Then values(i) = values(i).ToString()
+                For k = 0 To values.Length - 1
+                    If TypeOf values(k) Is DBNull Then values(k) = Nothing
+                    If TypeOf values(k) Is Guid Then values(k) = values(k).ToString()
+                    If TypeOf values(k) Is Boolean Then values(k) = If(CBool(values(k)), 1, 0)
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
@@ -538,6 +578,7 @@ Namespace Exact.Data
                 Case Operators.StartsWith : Return column & " like " & p & " || '%'"
                 Case Operators.NotEqual : Return column & " <> " & p
                 Case Operators.Greater : Return column & " > " & p
+                Case Operators.GreaterOrEqual : Return column & " >= " & p
                 Case Operators.Less : Return column & " < " & p
                 Case Operators.NotLike : Return column & " not like " & p
                 Case Operators.GreaterThanOrEqual : Return column & " >= " & p

@@ -76,7 +76,7 @@ Namespace Exact.Repository
                     ercs = New List(Of Object)
                     For Each t In Registrations.Find("erc", Entity)
                         Dim erc = Activator.CreateInstance(t)
-                        If TypeOf erc Is ERCBase Then CType(erc, ERCBase).Attach(env)
+                        If TypeOf erc Is ERCBase Then CType(erc, ERCBase).Attach(env) : CType(erc, ERCBase).m_relationValue = Entity
                         ercs.Add(erc)
                     Next
                 End If

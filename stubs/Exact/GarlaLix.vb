@@ -12,6 +12,7 @@ Namespace Exact.Core
         Warning
         [Error]
         Error_Message
+        Exception
         pltStart
         pltEnd
         pltInfo
@@ -19,9 +20,6 @@ Namespace Exact.Core
     End Enum
 
     Partial Public Class Environment
-        ''' <summary>The company (division) of the session.</summary>
-        Public ReadOnly Property Division As String = "100"
-
         ''' <summary>A line of a scheduled job's log, written to the host's console.</summary>
         Public Sub LogProcess(processName As String, type As ProcessLogTypes, message As String)
             Console.WriteLine(processName & " " & type.ToString() & ": " & message)

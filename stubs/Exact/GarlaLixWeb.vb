@@ -50,7 +50,6 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ComboBox
-        Public Property AllowEmpty As Boolean = True
     End Class
 
     Partial Public Class BCDataSource
@@ -74,6 +73,8 @@ Namespace Exact.Web.Standard
         Employee = 6
         sfrDossier = 7
         MoneyOrder = 8
+        Request = 9
+        SelvoRio = 10
     End Enum
 
 End Namespace
@@ -81,18 +82,6 @@ End Namespace
 Namespace Exact.Web.UI.Controls
 
     Partial Public Class ListItem
-        ''' <summary>A caption with a suffix: one starting with ':' follows as ": x", one with '-' as " - x".</summary>
-        Public Sub New(value As Object, caption As String, captionID As Integer, suffix As String, Optional suffixID As Integer = 0)
-            Me.New(value, caption, captionID)
-            If String.IsNullOrEmpty(suffix) Then Return
-            If suffix.StartsWith(":") Then
-                Me.Caption = caption & ": " & suffix.Substring(1)
-            ElseIf suffix.StartsWith("-") Then
-                Me.Caption = caption & " - " & suffix.Substring(1)
-            Else
-                Me.Caption = caption & " " & suffix
-            End If
-        End Sub
     End Class
 
     Partial Public Class DateField

@@ -17,6 +17,14 @@ Namespace Exact.Repository
         DateTime
         Guid
         Binary
+        Blob = Binary
+        Picture
+        HID
+        Number = [Double]
+        Money
+        conString = [String]
+        conBoolean = [Boolean]
+        conBinary = Binary
     End Enum
 
     Partial Public Class Prop

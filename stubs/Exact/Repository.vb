@@ -18,6 +18,10 @@ Namespace Exact.Repository
         EditLock
         Update
         WithUpdLock
+        NoLock
+        Wait_Indefinite
+        WriteNoWait
+        LockDiscard
     End Enum
 
     Public Enum EREditOptions
@@ -40,7 +44,7 @@ Namespace Exact.Repository
 
         Private ReadOnly env As Environment
         Private ReadOnly columns As List(Of (Name As String, Type As String, NotNull As Boolean, HasDefault As Boolean, Key As Boolean))
-        Private ReadOnly props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
+        Public ReadOnly Props As New Dictionary(Of String, Prop)(StringComparer.OrdinalIgnoreCase)
         Private isNew As Boolean
 
         Public Sub New(env As Environment, entity As String)
@@ -109,10 +113,12 @@ Namespace Exact.Repository
             isNew = False
             For i = 0 To columns.Count - 1
                 Dim v = If(TypeOf row(i) Is DBNull, Nothing, row(i))
+                If v IsNot Nothing AndAlso props(columns(i).Name).BasicType = ERBasicType.Boolean Then v = CBool(v)
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
             LoadRegisteredProps()
+            DefaultRegisteredProps()
             Return True
         End Function
 
@@ -124,7 +130,7 @@ Namespace Exact.Repository
         ''' Writes the record; False, with Errors filled, when a rule refuses or a mandatory prop is
         ''' empty. The rules process the written record; what they change is written too.
         ''' </summary>
-        Public Function Update(Optional reserved As Boolean = False) As Boolean
+        Public Function Update(Optional SaveMessagesAsError As Boolean = False) As Boolean
             Errors.Clear()
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
@@ -138,8 +144,9 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
+            BeginWrite()
             Dim written = WriteColumns()
-            If Not RunProcess(mode) Then Return False
+            If Not EndWrite(mode) Then Return False
             If Rules.Count > 0 Then
                 PullProps()
                 If written.Any(Function(w) Not Exact.Repository.Prop.SameValue(w.Value, props(w.Key).Value)) Then WriteColumns()

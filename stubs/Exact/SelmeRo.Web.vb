@@ -42,12 +42,6 @@ End Namespace
 
 Namespace Exact.Core
 
-    Partial Public Class UrlCreator
-        Public Sub New(ref As String, env As Environment)
-            Me.Ref = ref
-        End Sub
-    End Class
-
     Partial Public Class Term
         ''' <summary>Joins the texts of three host terms (from the Terms table, in the user's language).</summary>
         Public Function ConstructTerm(id1 As Integer, id2 As Integer, id3 As Integer) As String
@@ -67,9 +61,6 @@ Namespace Exact.Web.UI.Page
             End Get
         End Property
 
-        Public Sub RedirectClient(url As String, Optional endResponse As Boolean = True)
-            Response.Redirect(url, endResponse)
-        End Sub
     End Class
 
 End Namespace
@@ -81,59 +72,13 @@ Namespace Exact.Web.UI.Controls
         Auto
     End Enum
 
-    Public Enum ValidationAs
-        [Text] = 0
-        Number = 2
-        Numeric = 2
-        [Date] = 7
-        [Boolean] = 10
-    End Enum
-
     Partial Public MustInherit Class BaseValidatedControl
         Public Property ValidationAs As ValidationAs
         Public Property ValidationLowerRange As Object
         Public Property ValidationUpperRange As Object
-        Public Property [ReadOnly] As Boolean
-        Public Property AllowEmpty As Boolean = True
         Public Property InputSize As Integer
         Public Property MaxLength As Integer
         Public Property DataSource As String
-    End Class
-
-    Partial Public Class Button
-        ''' <summary>The client script that a click runs.</summary>
-        Public Property OnClick As String
-            Get
-                Return Script
-            End Get
-            Set(value As String)
-                Script = value
-            End Set
-        End Property
-    End Class
-
-    Partial Public Class ComboBox
-        ''' <summary>An SQL query whose rows (value, caption) are the items.</summary>
-        Public Property ListValues As String
-
-        ''' <summary>An empty combo shows its ValidationDefault.</summary>
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            If Value Is Nothing Then Value = ValidationDefault
-            If String.IsNullOrEmpty(ListValues) OrElse ListItems.Count > 0 Then Return
-            Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(ListValues, Nothing, Exact.Data.EDLQueryOptions.Rows)
-            If rows Is Nothing Then Return
-            For i = 0 To UBound(rows)
-                ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1))))
-            Next
-        End Sub
-    End Class
-
-    ''' <summary>A field that picks a record; BrowserWhereClause limits the records offered.</summary>
-    Partial Public Class BrowseField
-        Inherits InputField
-
-        Public Property BrowserWhereClause As String
     End Class
 
     Partial Public Class TimeField
@@ -160,37 +105,8 @@ Namespace Exact.Web.UI.Controls
         Inherits ContainerControl
     End Class
 
-    ''' <summary>Where the next page of a list starts: the sort value of the last row shown.</summary>
-    Partial Public Class ListViewPaging
-        Public Property Value As Object
-        Public Property ValidationAs As ValidationAs
-    End Class
-
     Partial Public Class ListView
-        Public Property ShowPageSize As Boolean
         Public Property ScrollBar As ListScrollbar
-        Public Property EnableSetting As Boolean
-        ''' <summary>Rows per page; 0 shows all.</summary>
-        Public Property PageSize As Integer
-        Public ReadOnly Property Paging As New ListViewPaging
-
-        Public ReadOnly Property ColSpan As Integer
-            Get
-                Return Columns.Count()
-            End Get
-        End Property
-
-        Public Sub RowCellSpace(Optional count As Integer = 1, Optional attributes As String = "")
-            For i = 1 To count
-                html.Append("<td " & attributes & "></td>")
-            Next
-        End Sub
-
-        Public Sub RowCellNumber(value As Object, Optional decimals As Integer = 0, Optional attributes As String = "")
-            Dim text = If(value Is Nothing, "", CDbl(value).ToString("F" & decimals, System.Globalization.CultureInfo.InvariantCulture))
-            html.Append("<td " & attributes & ">" & text & "</td>")
-        End Sub
-
         ''' <summary>A term and a suffix term: ":x" follows as ": x".</summary>
         Public Sub RowCellTerm(termID As Integer, text As String, suffixID As Integer, suffix As String)
             RowCellTerm(termID, text & If(String.IsNullOrEmpty(suffix), "", If(suffix.StartsWith(":"), ": " & suffix.Substring(1), " " & suffix)), "")

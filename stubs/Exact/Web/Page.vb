@@ -22,6 +22,9 @@ Namespace Exact.Web.UI.Page
             QuestionMark
             Check
             Checkmark
+            rcChecked
+            Custom
+            Checked
         End Enum
 
         Protected env As Environment

@@ -2,7 +2,7 @@
 ' with the fields of its request type (RequestTypeFields: caption, default, choices), the buttons
 ' that the extensions look up (btnBar with btnSave, btnDelete, btnReject, ...) and the field
 ' RequestID that holds the request's ID. A new request takes its type and any field from the
-' query string.
+' query string. The request's parameter table (XmlData) is kept in XMLData under the request's ID.
 Imports System.Web.UI.WebControls
 Imports Exact.Web.UI.Controls
 
@@ -14,6 +14,7 @@ Public Class WflRequest
     Protected WithEvents Type As InputField
     Protected WithEvents Status As InputField
     Protected WithEvents csFields As CardSection
+    Protected WithEvents XmlData As MemoField
 
     Private ReadOnly defaults As New Dictionary(Of BaseValidatedControl, String)
 
@@ -51,11 +52,19 @@ Public Class WflRequest
     Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
         bc.Apply()
         RequestID.Value = If(bc.BusinessComponent.IsNewRecord, Nothing, bc.Prop("ID").Value)
+        If Not IsPostBack AndAlso RequestID.Value IsNot Nothing Then XmlData.Value = conn.QueryUnsecure("select Data from XMLData where ID = @P1", RequestID.Value, Exact.Data.EDLQueryOptions.SingleValue)
         If Not IsPostBack AndAlso bc.BusinessComponent.IsNewRecord Then
             Type.Value = Request.QueryString("Type")
             For Each d In defaults.Where(Function(x) x.Value IsNot Nothing AndAlso x.Key.Value Is Nothing)
                 d.Key.Value = d.Value
             Next
         End If
+    End Sub
+
+    ''' <summary>The parameter table of the request is stored under the request's ID.</summary>
+    Private Sub bc_AfterUpdate(sender As Object, e As EventArgs) Handles bc.AfterUpdate
+        Dim id = bc.Prop("ID").Value
+        conn.ExecUnsecure("delete from XMLData where ID = @P1", id)
+        If XmlData.Value IsNot Nothing Then conn.ExecUnsecure("insert into XMLData (ID, Data, Syscreated, Syscreator) values (@P1, @P2, @P3, @P4)", New Object() {id, XmlData.Value, Date.Now, env.ResourceID})
     End Sub
 End Class

@@ -17,7 +17,7 @@ insert into Taal (taalcode, oms_org, oms_native) values ('EN', 'English', null);
 insert into Taal (taalcode, oms_org, oms_native) values ('NL', 'Dutch', 'Nederlands');
 
 create table Terms (ID int not null, LanguageCode nvarchar(2) not null, Description nvarchar(255) null);
-create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null);
+create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null, RequestType int null, FieldID int null, FieldIDGUID uniqueidentifier null);
 
 create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) not null, DatabaseChar nvarchar(10) not null, Description nvarchar(100) null, TermID int not null default 0);
 
@@ -51,6 +51,11 @@ end;
 create table RequestTypeFields (AbsenceTypesID int not null, Sequence int not null, FieldName nvarchar(60) not null, Caption nvarchar(100) null, DefaultValue nvarchar(255) null, Options nvarchar(255) null);
 create table RequestTypeStatus (AbsenceTypesID int not null, StatusID int not null, Description nvarchar(100) null, DescriptionTermID int not null default 0, OrderID int not null default 0);
 create table XMLData (ID uniqueidentifier not null primary key, Data nvarchar(max) null, Syscreated datetime null, Syscreator int null, Sysmodified datetime null, Sysmodifier int null);
+-- The fields of a request type, with their options.
+create table RequestFieldOptions (ID uniqueidentifier not null primary key default (newid()), RequestType int not null, FieldID int not null, Position int not null default 0,
+  DefaultString nvarchar(max) null, Columns int null, Front bit not null default 0, Edit_Open bit not null default 1, Edit_Approved bit not null default 1,
+  Edit_Realized bit not null default 0, Edit_Processed bit not null default 0, EditOption_1 int null, Mandatory_Open bit not null default 0,
+  Mandatory_Approved bit not null default 0, Selection nvarchar(max) null, RefType int null, SelectionOption_1 int null, IsLeadingAccount bit not null default 0);
 -- Accounts and contacts.
 create table cicmpy (cmp_wwn uniqueidentifier not null primary key, cmp_name nvarchar(100) null);
 create table cicntp (cnt_id nvarchar(40) not null primary key, cmp_wwn uniqueidentifier null, FullName nvarchar(100) null, cnt_email nvarchar(255) null, cnt_f_mobile nvarchar(50) null, active_y bit not null default 1, sysmodified datetime null);

@@ -24,6 +24,7 @@
   <ex:InputField ID="Type" runat="server" Hidden="true" />
   <ex:InputField ID="Status" runat="server" Hidden="true" />
   <ex:CardSection ID="csFields" runat="server" />
+  <ex:CardField ID="cfXmlData" runat="server" Caption="Table (XML)"><ex:MemoField ID="XmlData" runat="server" /></ex:CardField>
 </ex:CardControl>
 </form>
 </body>
