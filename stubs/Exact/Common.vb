@@ -11,21 +11,35 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
-        General
-        Standard
-        Develop
-        Administrative
-        Base
-        All
-        Admin
-        Light
-        Enduser
         Searcher
         Employee
         Business
         CrmBusiness
         UserOrProcess
         Tapas
+        Admin
+        Administrator
+        SelmeRo
+        None
+        AlreTor
+        EasyListenAdmin
+        Author
+        FullUser
+        Enterprise
+        Consultant
+        StandardUser
+        Easy
+        Accountant
+        IntentDevelop
+        Exact_Employee
+        General
+        Standard
+        Develop
+        Administrative
+        Base
+        All
+        Light
+        Enduser
     End Enum
 
     Public Enum DateTimeFormat
@@ -34,11 +48,21 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
-        DateTime
         ShortDateLongTime
+        DatesWithoutSeconds
+        LongTime
+        DateAndTime
+        ShortTime
+        DateTime
         Oracle_ShortDate
         SQLServer_HHNN
         Date_LDML_dd_MMMM_yyyy
+        [Default]
+        WeekDayShort
+        CCYYMMDDHH
+        ddMMMyyyy
+        ddMMMyyyy_HHmm
+        HHmm
     End Enum
 
     Partial Public Class Language

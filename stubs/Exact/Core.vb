@@ -19,6 +19,22 @@ Namespace Exact.Core
         _Local
         Company_Setting
         Sub_Level
+        Administration
+        AdministrationVal
+        Absences
+        Person
+        [Public]
+        R_Module
+        Sage
+        Standard
+        UserChosen
+        stSystem
+        Session
+        Web
+        Application
+        [Option]
+        Settings
+        ESpace
         PerCompany
         Solution
     End Enum
@@ -87,11 +103,20 @@ Namespace Exact.Core
             End Get
         End Property
 
-        ''' <summary>One store keyed by name, whatever the scope; Booleans are kept as 1 and 0.</summary>
+        ''' <summary>
+        ''' One store keyed by name, whatever the scope; Booleans are kept as 1 and 0. A value comes
+        ''' back in the type of the default asked for, when it converts.
+        ''' </summary>
         Public Property Setting(type As SettingType, name As String, Optional defaultValue As Object = Nothing) As Object
             Get
                 Dim v = Connection.QueryUnsecure("select Value from HostSettings where Name = @P1", name, EDLQueryOptions.SingleValue)
                 If v Is Nothing OrElse TypeOf v Is DBNull Then Return defaultValue
+                If defaultValue IsNot Nothing AndAlso Not TypeOf defaultValue Is String Then
+                    Try
+                        Return Convert.ChangeType(v, defaultValue.GetType(), System.Globalization.CultureInfo.InvariantCulture)
+                    Catch ex As FormatException
+                    End Try
+                End If
                 Return v
             End Get
             Set(value As Object)
@@ -119,6 +144,9 @@ Namespace Exact.Core
             Select Case format
                 Case Exact.Common.DateTimeFormat.Time, Exact.Common.DateTimeFormat.DateTime : Return d.ToString("yyyy-MM-dd HH:mm")
                 Case Exact.Common.DateTimeFormat.ISODateOnly : Return d.ToString("yyyy-MM-dd")
+                Case Exact.Common.DateTimeFormat.DatesWithoutSeconds, Exact.Common.DateTimeFormat.DateAndTime : Return d.ToString("yyyy-MM-dd HH:mm")
+                Case Exact.Common.DateTimeFormat.LongTime : Return d.ToString("HH:mm:ss")
+                Case Exact.Common.DateTimeFormat.ShortTime : Return d.ToString("HH:mm")
                 Case Exact.Common.DateTimeFormat.Oracle_ShortDate : Return d.ToString("dd-MM-yyyy")
                 Case Exact.Common.DateTimeFormat.SQLServer_HHNN : Return d.ToString("HH:mm")
                 Case Exact.Common.DateTimeFormat.Date_LDML_dd_MMMM_yyyy : Return d.ToString("dd MMMM yyyy")
@@ -185,7 +213,7 @@ Namespace Exact.Core
         Public Property Ref As String
 
         Public Sub Add(name As String, value As Object)
-            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", value.ToString())))
+            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", If(TypeOf value Is [Enum], Convert.ToInt64(value).ToString(), value.ToString()))))
         End Sub
 
         Public Overrides Function ToString() As String
@@ -207,6 +235,45 @@ Namespace Exact.Core
 
         Public MustOverride Sub OnStartProcess()
     End Class
+
+    ''' <summary>The host's helpers: human IDs (the numbers by which users know records) and the job's command line.</summary>
+    Public Module Tools
+        Public Function FormatHumanID(value As Object) As String
+            If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
+            Return value.ToString().Trim()
+        End Function
+
+        ''' <summary>A human ID as typed; dots that group its digits are dropped.</summary>
+        Public Function ParseHumanID(value As String) As Integer
+            Dim result As Integer
+            Integer.TryParse(If(value, "").Trim().Replace(".", ""), result)
+            Return result
+        End Function
+
+        Public Function ValidateInt32(value As String) As Integer
+            Dim i As Integer
+            Integer.TryParse(value, i)
+            Return i
+        End Function
+
+        ''' <summary>The value of NAME=value (or /NAME=value) in a command line; Nothing when it is absent.</summary>
+        Public Function GetCommandLineOption(command As String, name As String) As String
+            Dim m = System.Text.RegularExpressions.Regex.Match(If(command, ""), "(?:^|\s)[/-]?" & System.Text.RegularExpressions.Regex.Escape(name) & "[=:](""[^""]*""|\S*)", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If Not m.Success Then Return Nothing
+            Return m.Groups(1).Value.Trim(""""c)
+        End Function
+        ''' <summary>The GUID in a text, written with braces; Nothing when it holds none.</summary>
+        Public Function ValidateGuid(value As Object) As String
+            Dim g As Guid
+            If value Is Nothing OrElse Not Guid.TryParse(value.ToString(), g) Then Return Nothing
+            Return g.ToString("B").ToUpperInvariant()
+        End Function
+
+        ''' <summary>A text for a single-quoted script string: quotes and line breaks escaped.</summary>
+        Public Function JavaScriptEncode(value As String) As String
+            Return If(value, "").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
+        End Function
+    End Module
 
     ''' <summary>A menu entry of the host's top menu.</summary>
     Partial Public Class Application

@@ -13,31 +13,19 @@ Namespace Exact.Core
         [Error]
         Error_Message
         Exception
+        pltStart
+        pltEnd
+        pltInfo
+        pltError = [Error]
     End Enum
 
     Partial Public Class Environment
-        ''' <summary>The company (division) of the session.</summary>
-        Public ReadOnly Property Division As String = "100"
-
         ''' <summary>A line of a scheduled job's log, written to the host's console.</summary>
         Public Sub LogProcess(processName As String, type As ProcessLogTypes, message As String)
             Console.WriteLine(processName & " " & type.ToString() & ": " & message)
         End Sub
     End Class
 
-    Partial Public NotInheritable Class Tools
-        ''' <summary>A request's or document's human ID as shown to users.</summary>
-        Public Shared Function FormatHumanID(hid As Object) As String
-            If hid Is Nothing OrElse TypeOf hid Is DBNull Then Return ""
-            Return CStr(hid)
-        End Function
-
-        Public Shared Function ValidateInt32(value As String) As Integer
-            Dim i As Integer
-            Integer.TryParse(value, i)
-            Return i
-        End Function
-    End Class
 
     Partial Public MustInherit Class ProcessBase
         Protected Sub New()

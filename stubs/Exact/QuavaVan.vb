@@ -103,6 +103,12 @@ Namespace Exact.Repository
             Return False
         End Function
 
+        Private Function EndWrite(mode As EREditMode) As Boolean
+            If Not ProcessWrite(mode) Then Return False
+            CommitWrite()
+            Return True
+        End Function
+
         Private Sub CommitWrite()
             If writeTransaction Is Nothing Then Return
             writeTransaction.Commit()
@@ -115,35 +121,20 @@ Namespace Exact.Repository
             End Get
         End Property
 
-        ''' <summary>Prop(name), as C# code calls the SDK's parameterized property.</summary>
-        Public Function get_Prop(name As String) As Prop
-            Return Prop(name)
-        End Function
     End Class
 
 End Namespace
 
-Namespace Exact.Core
-
-    Partial Public NotInheritable Class Tools
-        ''' <summary>The GUID in a text, written with braces; Nothing when it holds none.</summary>
-        Public Shared Function ValidateGuid(value As Object) As String
-            Dim g As Guid
-            If value Is Nothing OrElse Not Guid.TryParse(value.ToString(), g) Then Return Nothing
-            Return g.ToString("B").ToUpperInvariant()
-        End Function
-
-        ''' <summary>A text for a single-quoted script string: quotes and line breaks escaped.</summary>
-        Public Shared Function JavaScriptEncode(value As String) As String
-            Return If(value, "").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
-        End Function
-    End Class
-
-End Namespace
 
 Namespace Exact.Web.UI.Controls
 
     Partial Public Class ListItem
+        Public Sub New(value As Object, caption As String, captionID As Integer, captionSuffix As String, Optional captionSuffixID As Integer = 0)
+            Me.New(value, caption, captionID)
+            Me.CaptionSuffix = captionSuffix
+            Me.CaptionSuffixID = captionSuffixID
+        End Sub
+
         Public Property CaptionSuffix As String
         Public Property CaptionSuffixID As Integer
 
@@ -224,12 +215,6 @@ End Namespace
 Namespace Exact.Web.UI.Controls
 
     Partial Public Class InputField
-        ''' <summary>A page that is opened (not posted) gives a field the query value of its name.</summary>
-        Protected Overrides Sub OnInit(e As EventArgs)
-            MyBase.OnInit(e)
-            If Page IsNot Nothing AndAlso Not Page.IsPostBack AndAlso Value Is Nothing AndAlso Page.Request.QueryString(ID) IsNot Nothing Then Value = Page.Request.QueryString(ID)
-        End Sub
-
         Public Property InputSize As Integer
         Public Property MaxLength As Integer
 
@@ -270,17 +255,24 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ComboBox
-        ''' <summary>Without an empty choice (AllowEmpty off), a combo box that holds no value has its first item.</summary>
-        Public Overrides Property Value As Object
+        Private mListValues As String
+
+        ''' <summary>The items as a query of value, caption and (optionally) caption term.</summary>
+        Public Property ListValues As String
             Get
-                If MyBase.Value Is Nothing AndAlso Not AllowEmpty Then Return ListItems.Where(Function(i) i.ListItemStyle <> ListItemStyles.Group).Select(Function(i) i.Value).FirstOrDefault()
-                Return MyBase.Value
+                Return mListValues
             End Get
-            Set(v As Object)
-                MyBase.Value = v
+            Set(sql As String)
+                mListValues = sql
+                ListItems.Clear()
+                If Page Is Nothing Then Return
+                Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(sql, Nothing, Exact.Data.EDLQueryOptions.Rows)
+                If rows Is Nothing Then Return
+                For i = 0 To UBound(rows)
+                    ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1)), If(UBound(rows, 2) > 1 AndAlso rows(i, 2) IsNot Nothing, CInt(rows(i, 2)), 0)))
+                Next
             End Set
         End Property
-
     End Class
 
     Partial Public MustInherit Class ListControlBase
@@ -302,6 +294,12 @@ Namespace Exact.Web.UI.Controls
             html.Append("<tr data-key=""" & Enc(key) & """ " & attributes & ">")
         End Sub
 
+        Public Sub RowCellSpace(Optional count As Integer = 1, Optional attributes As String = "")
+            For i = 1 To count
+                html.Append("<td " & attributes & "></td>")
+            Next
+        End Sub
+
         Public Sub RowCellTerm(termID As Integer, text As String, suffixID As Integer, suffix As String, Optional suffixID2 As Integer = 0, Optional suffix2 As String = Nothing)
             Dim t As New Exact.Core.Term(Nothing, "EN", "EN", False)
             html.Append("<td>" & Enc(t.ConstructTerm(termID, text, suffixID, suffix, suffixID2, suffix2)) & "</td>")
@@ -315,6 +313,13 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class BCDataSource
+        ''' <summary>A new record's value of a field: its prop's, or for a combo box without an empty choice (AllowEmpty off) its first item.</summary>
+        Private Shared Function NewValue(field As BaseValidatedControl, value As Object) As Object
+            Dim combo = TryCast(field, ComboBox)
+            If value IsNot Nothing OrElse combo Is Nothing OrElse combo.AllowEmpty Then Return value
+            Return combo.ListItems.Where(Function(i) i.ListItemStyle <> ListItemStyles.Group).Select(Function(i) i.Value).FirstOrDefault()
+        End Function
+
         ''' <summary>Errors that the page adds before the save; a save with errors is refused and shows them.</summary>
         Public ReadOnly Property Errors As New List(Of String)
     End Class

@@ -1,6 +1,9 @@
 ' Stand-in for the host ERP's Exact.Repository: an entity (business component) over the table of the
-' same name, its columns being its props. New records get a new GUID key and SysCreated/SysModified;
-' a save refuses an empty mandatory (NOT NULL, no default) column.
+' same name (a host entity over its host table), its columns being its props, with the props that
+' the parts' registration files add ("prop <Entity> <Name> <column or (SQL expression)>", where
+' @Name stands for the value of a prop).
+' New records get a new GUID key and SysCreated/SysModified; a save refuses an empty mandatory
+' (NOT NULL, no default) column.
 Imports Exact.Core
 Imports Exact.Data
 
@@ -14,6 +17,9 @@ Namespace Exact.Repository
         RowForUpdate
         EditLock
         Update
+        WithUpdLock
+        NoLock
+        Wait_Indefinite
         WriteNoWait
         LockDiscard
     End Enum
@@ -68,11 +74,13 @@ Namespace Exact.Repository
             End Get
         End Property
 
-        Public Function Prop(name As String) As Prop
-            Dim p As Prop = Nothing
-            If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
-            Return p
-        End Function
+        Public ReadOnly Property Prop(name As String) As Prop
+            Get
+                Dim p As Prop = Nothing
+                If Not props.TryGetValue(name, p) Then Throw New ArgumentException("Unknown prop " & name & " of " & Entity)
+                Return p
+            End Get
+        End Property
 
         Public Function HasProp(name As String) As Boolean
             Return props.ContainsKey(name)
@@ -84,6 +92,7 @@ Namespace Exact.Repository
             End Get
         End Property
 
+        ''' <summary>Starts a new record; a prop name and value given set that prop first.</summary>
         Public Sub AddNew(Optional a As Object = Nothing, Optional b As Object = Nothing)
             isNew = True
             For Each p In props.Values
@@ -104,6 +113,7 @@ Namespace Exact.Repository
             isNew = False
             For i = 0 To columns.Count - 1
                 Dim v = If(TypeOf row(i) Is DBNull, Nothing, row(i))
+                If v IsNot Nothing AndAlso props(columns(i).Name).BasicType = ERBasicType.Boolean Then v = CBool(v)
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next
@@ -126,6 +136,7 @@ Namespace Exact.Repository
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
             Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
+            EvaluateRegisteredProps(False)
             If Not RunRules(mode) Then Return False
             For Each c In columns
                 If c.NotNull AndAlso Not c.HasDefault AndAlso Not (c.Key AndAlso c.Type.ToLowerInvariant().Contains("int")) AndAlso IsEmpty(props(c.Name).Value) Then
@@ -134,20 +145,13 @@ Namespace Exact.Repository
             Next
             If Errors.Count > 0 Then Return False
             BeginWrite()
-            Dim written As Dictionary(Of String, Object)
-            Try
-                written = WriteColumns()
-            Catch
-                CancelWrite()
-                Throw
-            End Try
-            If Not ProcessWrite(mode) Then Return False
+            Dim written = WriteColumns()
+            If Not EndWrite(mode) Then Return False
             If Rules.Count > 0 Then
                 PullProps()
                 If written.Any(Function(w) Not Exact.Repository.Prop.SameValue(w.Value, props(w.Key).Value)) Then WriteColumns()
             End If
             SaveRegisteredProps()
-            CommitWrite()
             For Each p In props.Values
                 p.Original = p.Value
             Next

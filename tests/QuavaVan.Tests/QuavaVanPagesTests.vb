@@ -56,7 +56,7 @@ Public Class QuavaVanPagesTests
     Public Sub AnN8nRulePostsTheSavedRequestToItsWebhookWithTheConnectionsHeader()
         Dim hook = Global.N8n.WebhookServer.Start(0, "X-Key", "secret")
         Try
-            web.Get("QuavaVanSettings.ascx")
+            web.Get("QuavaVanSettings.aspx")
             web.Post(Fields("Action", "1"))
             web.Post(Fields("Action", "2", "Disable", "1", "N8nEnabled", "1", "N8nTimeout", "10", "N8nName1", "Local", "N8nUrl1", "http://127.0.0.1:" & hook.Port & "/", "N8nHeaderName1", "X-Key", "N8nHeaderValue1", "secret"))
             Assert.Empty(web.Messages().Where(Function(m) Not m.Contains("licen") AndAlso Not m.Contains("contact")))
@@ -100,7 +100,8 @@ Public Class QuavaVanPagesTests
         NewRule(web, "Description", "Blocked", "CategoryID", category.ToString("B"), "Criteria", "@Description = 'Blocked'", "Message", "No")
         NewRule(web, "Description", "Ann", "PageID", EmployeePage, "MessageTiming", "D", "Message", "Mind")
         web.Get("QuavaVanExport.aspx")
-        PostRepeated(web, {"DoExport", "1"}.Concat(Values(web.Html, "name=""cCheck"" value=""([^""]+)""").SelectMany(Function(id) {"cCheck", id})).ToArray())
+        Dim check = Regex.Match(web.Html, "name=""([^""]*cCheck)"" value=").Groups(1).Value
+        PostRepeated(web, {"DoExport", "1"}.Concat(Values(web.Html, "name=""[^""]*cCheck"" value=""([^""]+)""").SelectMany(Function(id) {check, id})).ToArray())
         ' The harness's request thread goes on after Response.End, so the page follows the file.
         Dim file = web.Html.Substring(0, web.Html.IndexOf("</ExportImport>") + "</ExportImport>".Length)
         Assert.Equal(2, Regex.Matches(file, "<Verification>").Count)
@@ -112,9 +113,10 @@ Public Class QuavaVanPagesTests
         otherEnv.Setting(Exact.Core.SettingType.Custom, "AlreTorConnection1") = "Reporting".PadRight(30) & helper.EncryptConnectionString("Server=127.0.0.1,1;Database=host;", "Reporting")
         other.Get("Import.aspx")
         other.Post(New Dictionary(Of String, String), "FileAttachment", Text.Encoding.UTF8.GetBytes(file))
-        Dim checks = Values(other.Html, "name=""cCheck"" value=""([^""]+)""")
+        check = Regex.Match(other.Html, "name=""([^""]*cCheck)"" value=").Groups(1).Value
+        Dim checks = Values(other.Html, "name=""[^""]*cCheck"" value=""([^""]+)""")
         Assert.Equal(2, checks.Count)
-        PostRepeated(other, checks.SelectMany(Function(id) {"cCheck", id}).Concat(Values(other.Html, "<select name=""(UseConn\w+)""").SelectMany(Function(n) {n, "Reporting"})).ToArray())
+        PostRepeated(other, checks.SelectMany(Function(id) {check, id}).Concat(Values(other.Html, "<select name=""(UseConn\w+)""").SelectMany(Function(n) {n, "Reporting"})).ToArray())
         Assert.Equal({"Ann/Reporting", "Blocked/Reporting"}, Query("select concat(Description, '/', Connection) from QuavaVanVerifications order by Description").Cast(Of String))
         Assert.Equal({"Travel"}, Query("select c.Description from GarlaTorCategories c inner join QuavaVanVerifications v on v.CategoryID = c.ID").Cast(Of String))
     End Sub
@@ -126,7 +128,7 @@ Public Class QuavaVanPagesTests
         IO.File.WriteAllText(store, "<TaskServer><User Name=""bpa"" Password=""pw"" /><Folder Name=""Requests""><Task ID=""7"" Name=""Archive request"" Disabled=""false""><Variable Name=""Request"" Value="""" Flags=""1"" /><Variable Name=""Result"" Value="""" Flags=""2"" /></Task></Folder></TaskServer>")
         Dim server = IO.Path.GetFileNameWithoutExtension(store)
         Try
-            web.Get("QuavaVanSettings.ascx")
+            web.Get("QuavaVanSettings.aspx")
             Assert.Contains("CREATE ASSEMBLY QuavaVanRegExFunctions", web.Html)
             web.Post(Fields("Action", "1"))
             web.Post(Fields("Action", "2", "Disable", "1", "OrbisEnabled", "1", "OrbisServer", server, "OrbisUser", "bpa", "OrbisPass", "wrong"))

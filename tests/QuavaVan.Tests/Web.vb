@@ -24,11 +24,12 @@ Friend Module Web
         web.Post(form)
     End Sub
 
+    ''' <summary>Saves a request (a meeting, whose card shows its description) on the host's request page.</summary>
     Friend Sub SaveRequest(web As HostSession, description As String, Optional id As Object = Nothing)
-        web.Get(If(id Is Nothing, "WflRequest.aspx?BCAction=0", "WflRequest.aspx?BCAction=1&ID=" & CStr(id)))
+        web.Get(If(id Is Nothing, "WflRequest.aspx?BCAction=0&Type=101", "WflRequest.aspx?BCAction=1&ID=" & CStr(id)))
         ' The page's fields as the browser posts them, with the request's own values.
-        Dim form = Regex.Matches(web.Html, "<input type=""text"" id=""(\w+)"" name=""\w+"" value=""([^""]*)""").Cast(Of Match).ToDictionary(Function(m) m.Groups(1).Value, Function(m) HttpUtility.HtmlDecode(m.Groups(2).Value))
-        For Each kv In Fields("BCAction", "Save", "Description", description, "EmployeeID", "2", "Type", "1")
+        Dim form = Regex.Matches(web.Html, "<input type=""(?:text|hidden)"" id=""(\w+)"" name=""\w+"" value=""([^""]*)""").Cast(Of Match).ToDictionary(Function(m) m.Groups(1).Value, Function(m) HttpUtility.HtmlDecode(m.Groups(2).Value))
+        For Each kv In Fields("BCAction", "Save", "Description", description, "EmployeeID", "2")
             form(kv.Key) = kv.Value
         Next
         web.Post(form)

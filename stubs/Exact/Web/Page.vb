@@ -20,9 +20,11 @@ Namespace Exact.Web.UI.Page
             Standard
             Green
             QuestionMark
+            Check
+            Checkmark
+            rcChecked
             Custom
             Checked
-            Check
         End Enum
 
         Protected env As Environment

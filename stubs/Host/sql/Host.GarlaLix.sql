@@ -1,43 +1,15 @@
 -- Stand-in for the host ERP's tables and columns that GarlaLix reads and writes: requests with
 -- their workflow tasks and files, request types and fields, employees' mail and free fields,
 -- accounts and contacts, documents with their mail data and pictures, and a few seed rows.
-alter table Absences add HID int null;
-alter table Absences add Status int not null default 0;
-alter table Absences add StartDate datetime null;
-alter table Absences add EndDate datetime null;
-alter table Absences add Priority int not null default 3;
-alter table Absences add Private bit not null default 0;
-alter table Absences add Hours float null;
-alter table Absences add EntryGuid uniqueidentifier null;
-alter table Absences add CustomerID uniqueidentifier null;
-alter table Absences add CustomerContactID uniqueidentifier null;
-alter table Absences add DocumentID uniqueidentifier null;
-alter table Absences add Creator int null;
-alter table Absences add Modifier int null;
-alter table Absences add FreeTextField_01 nvarchar(255) null;
-alter table Absences add FreeTextField_02 nvarchar(255) null;
-alter table Absences add FreeTextField_04 nvarchar(255) null;
-alter table Absences add FreeTextField_05 nvarchar(255) null;
--- The host numbers its requests and gives each new one a workflow task for its employee.
-create trigger AbsencesNew after insert on Absences begin
-    update Absences set HID = (select coalesce(max(HID), 0) + 1 from Absences) where ID = new.ID and HID is null;
-    insert into RequestTasks (RequestID, EmpID, WorkflowRead) select new.ID, new.EmpID, 0 where new.EmpID is not null;
-end;
 
 alter table AbsenceTypes add UseInCalendar bit not null default 1;
 alter table AbsenceTypes add PlanAbsence bit not null default 0;
 alter table AbsenceTypes add BalanceUse int not null default 1;
 create table RequestFields (ID int not null primary key, Property nvarchar(60) not null, Description nvarchar(100) null);
-create table RequestFieldOptions (RequestType int not null, FieldID int not null, Edit_Open bit not null default 1, Edit_Approved bit not null default 1, Edit_Realized bit not null default 0, Edit_Processed bit not null default 0, EditOption_1 int null, Mandatory_Open bit not null default 0, Mandatory_Approved bit not null default 0, Selection nvarchar(max) null, RefType int null, SelectionOption_1 int null, IsLeadingAccount bit not null default 0, Position int not null default 0, Front bit not null default 0);
-alter table DDTests add SeqNr int not null default 0;
-alter table RequestFieldLabels add RequestType int null;
-alter table RequestFieldLabels add FieldID int null;
 
 alter table humres add emp_type char(1) not null default 'E';
 create table HRFreeFields (CompanyNr nvarchar(3) not null, YesNoField1 nvarchar(60) null, YesNoField2 nvarchar(60) null, YesNoField3 nvarchar(60) null, YesNoField4 nvarchar(60) null, YesNoField5 nvarchar(60) null);
 
-create table cicmpy (cmp_wwn uniqueidentifier not null primary key, cmp_name nvarchar(100) null);
-create table cicntp (cnt_id uniqueidentifier not null primary key, cmp_wwn uniqueidentifier not null, FullName nvarchar(100) null, cnt_email nvarchar(255) null, active_y bit not null default 1, sysmodified datetime null);
 
 create table MailMessages (DocumentID uniqueidentifier not null primary key, MailConversationID nvarchar(max) null, MailConversationIndex nvarchar(max) null, MailSubject nvarchar(255) null, MailFrom nvarchar(255) null, MailOnBehalf nvarchar(255) null, MailTo nvarchar(max) null, MailCC nvarchar(max) null, MailSentOn datetime null);
 create table DocumentPictures (ID nvarchar(40) not null primary key, DocumentID uniqueidentifier null, FileName nvarchar(255) null, Picture image null);
@@ -81,3 +53,13 @@ insert into BacoDiscussionFixedGroups (ID, Description) values (1, 'Corresponden
 insert into BacoDiscussionFixedTypes (TypeID, GroupID, Description) values (11, 1, 'E-mail');
 insert into cicmpy (cmp_wwn, cmp_name) values ('6f1c2d3e-0000-4000-8000-000000000001', 'Customer Ltd');
 insert into cicntp (cnt_id, cmp_wwn, FullName, cnt_email) values ('6f1c2d3e-0000-4000-8000-000000000002', '6f1c2d3e-0000-4000-8000-000000000001', 'Carl Customer', 'carl@customer.example');
+-- The agenda types' fields on the host's request page.
+insert into RequestTypeFields values (101, 1, 'Description', 'Description', null, null);
+insert into RequestTypeFields values (101, 2, 'EmployeeID', 'Employee', null, null);
+insert into RequestTypeFields values (101, 3, 'StartDate', 'Start', null, null);
+insert into RequestTypeFields values (101, 4, 'EndDate', 'End', null, null);
+insert into RequestTypeFields values (101, 5, 'FreeTextField_01', 'Location', null, null);
+insert into RequestTypeFields values (101, 6, 'CustomerContactID', 'Contact', null, null);
+insert into RequestTypeFields values (101, 7, 'RequestComments', 'Comments', null, null);
+insert into RequestTypeFields select 102, Sequence, FieldName, Caption, DefaultValue, Options from RequestTypeFields where AbsenceTypesID = 101;
+insert into RequestTypeFields select 201, Sequence, FieldName, Caption, DefaultValue, Options from RequestTypeFields where AbsenceTypesID = 101;

@@ -16,6 +16,13 @@
     </table>
   </ex:TabPage>
   <ex:Button ID="btnSave" runat="server" Caption="Save" Action="Save" />
+  <ex:CardListView ID="clvFields" runat="server" Caption="Fields">
+    <ex:ListView ID="FieldList" runat="server" OnGetData="FieldList_OnGetData">
+      <ex:ListViewColumn ID="colPosition" runat="server" Caption="Position" />
+      <ex:ListViewColumn ID="colFieldID" runat="server" Caption="Field" />
+      <ex:ListViewColumn ID="colDefault" runat="server" Caption="Default" />
+    </ex:ListView>
+  </ex:CardListView>
 </form>
 </body>
 </html>
