@@ -261,7 +261,7 @@ Partial Class BribeNoExport
             ' With nothing checked, the ID list stays empty, no rows match, and HandleExport
             ' reports that nothing was selected.
             If cCheck.Value IsNot Nothing Then
-                For Each id In cCheck.Value
+                For Each id As Object In cCheck.Value
                     idList.Add(id)
                 Next
             End If

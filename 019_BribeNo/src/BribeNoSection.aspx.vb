@@ -390,7 +390,7 @@ Public Class BribeNoSection
     End Function
 
     Private Sub bc_AfterEdit(Sender As System.Object, e As EventArgs) Handles bc.AfterEdit
-        Dim listRoleIDs As List(Of Integer) = General.MultiSelectHelper.MultiSelectToInteger(bc.Prop("RoleIDs").Value)
+        Dim listRoleIDs As List(Of Integer) = SelvoRio.General.MultiSelectHelper.MultiSelectToInteger(bc.Prop("RoleIDs").Value)
         If listRoleIDs.Count > 0 Then
             RoleIDs.Value = listRoleIDs.ToArray
         Else

@@ -577,7 +577,7 @@ Public Class BribeNoSectionWizard
         cmi.Caption = "Test 1"
         cmi.CaptionID = 0
         cmi.StandardImage = Exact.Web.Standard.MonitorImage.Chart_line
-        cmi.HRef = "BribeNos.aspx"
+        cmi.HRef = "BribeNoSections.aspx"
         cardMonitor.Controls.Add(cmi)
 
         Dim cmi2 As Exact.Web.UI.Controls.CardMonitorItem = New Exact.Web.UI.Controls.CardMonitorItem()
@@ -585,7 +585,7 @@ Public Class BribeNoSectionWizard
         cmi2.Caption = "Test 2"
         cmi2.CaptionID = 0
         cmi2.StandardImage = Exact.Web.Standard.MonitorImage.Ambulance
-        cmi2.HRef = "BribeNos.aspx"
+        cmi2.HRef = "BribeNoSections.aspx"
         cardMonitor.Controls.Add(cmi2)
 
         Dim col As Control = New Exact.Web.UI.Controls.CardColumn()
@@ -697,7 +697,7 @@ Public Class BribeNoSectionWizard
         Dim lst As List(Of MonitorData) = New List(Of MonitorData)
 
         'Do some basic checks
-        For Each data In Me.MonitorItems
+        For Each data As MonitorData In Me.MonitorItems
             ' Rows without a monitor ID, or with nothing to replace, are dropped silently.
             If String.IsNullOrWhiteSpace(data.MonitorID) Then
                 Continue For
@@ -720,7 +720,7 @@ Public Class BribeNoSectionWizard
         sb.AppendLine("<script>")
         sb.AppendLine("$(document).ready(function() { ")
 
-        For Each data In lst
+        For Each data As MonitorData In lst
             If Not String.IsNullOrWhiteSpace(data.URL) Then
                 ' Each entry rewrites the link target and the caption inside the existing element
                 ' with that id. A blank URL or title leaves that part unchanged.

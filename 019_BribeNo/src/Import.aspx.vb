@@ -101,7 +101,7 @@ Public Class BribeNoImport
             btnImport.Visible = False
         End If
 
-        UIHelpers.ShowLicenseMessage(env, errmsg)
+        BribeNo.General.UIHelpers.ShowLicenseMessage(env, errmsg)
     End Sub
 
     Private Sub HandleFileUpload()

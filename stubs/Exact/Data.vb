@@ -102,6 +102,7 @@ Namespace Exact.Data
     ''' <summary>Rewrites the T-SQL forms that the parts' SQL uses and SQLite lacks.</summary>
     Partial Public NotInheritable Class TSql
         Private Shared ReadOnly Rules As (Pattern As Regex, Replacement As String)() = {
+            (New Regex("(?<!\bas\s+)\buniqueidentifier\b", RegexOptions.IgnoreCase), "uniqueidentifier collate guid"),
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
