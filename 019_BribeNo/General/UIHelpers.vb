@@ -20,7 +20,7 @@ Public Module UIHelpers
 
         For i As Integer = 0 To UBound(res)
             Dim caption As String = env.Term.ConstructTerm(res(i, 2), res(i, 1), res(i, 4), res(i, 3))
-            If res(i, 5) Then caption = env.Term.ConstructTerm(0, caption, 25319, "Edit")
+            If res(i, 5) Then caption = env.Term.ConstructTerm(0, caption, 25319, "-Edit")
             cmb.ListItems.Add(New ListItem(res(i, 0).ToString(), caption, 0))
         Next
     End Sub

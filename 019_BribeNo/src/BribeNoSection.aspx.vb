@@ -29,7 +29,7 @@ Public Class BribeNoSection
     Protected Sub Page_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load
         Me.ReadOnly = Not env.IsAdmin
 
-        If bc.StartAction = BCDataSourceAction.Browse AndAlso Not env.IsAdmin Then
+        If bc.StartAction = BCDataSourceAction.New AndAlso Not env.IsAdmin Then
             AccessDenied()
         End If
 
@@ -67,7 +67,7 @@ Public Class BribeNoSection
         'Adds a CaptionSuffix to the Header. The suffix is read from the Caption column. The Header is used to show the name of the DataRecord and the BC Action.
         hdr.Caption = "Easy Script - " & term.String(11133, "Section")
         hdr.CaptionID = 0
-        If bc.StartAction <> BCDataSourceAction.Browse Then
+        If bc.StartAction <> BCDataSourceAction.New Then
             'First disable the PageID and SectionType as they may not be changed anymore after they are saved
             PageID.Enabled = False
             SectionType.Enabled = False

@@ -24,7 +24,7 @@ Namespace Exact.Web.UI.Controls
         ''' <summary>A term cell followed by a suffix term ("Request - Edit").</summary>
         Public Sub RowCellTerm(termID As Object, text As Object, suffixID As Integer, suffix As String)
             Dim t = If(text Is Nothing, "", text.ToString())
-            RowCell(If(String.IsNullOrEmpty(suffix), t, t & " - " & suffix))
+            RowCell(If(String.IsNullOrEmpty(suffix), t, t & " - " & suffix), "", True)
         End Sub
     End Class
 
@@ -59,6 +59,16 @@ Namespace Exact.Web.UI.Controls
         Public Sub RowCellCheck(checked As Boolean, rowValue As Object)
             CType(Parent, ListView).RowCell("<input type=""checkbox"" name=""" & UniqueID & """ value=""" & Enc(rowValue) & """" & If(checked, " checked", "") & "/>", "", False)
         End Sub
+    End Class
+
+    Partial Public MustInherit Class ListControlBase
+        ''' <summary>A value matches an item by its text; a GUID whatever its text form ("{...}", case).</summary>
+        Friend Shared Function SameValue(a As Object, b As Object) As Boolean
+            Dim x = Convert.ToString(a), y = Convert.ToString(b)
+            Dim g1, g2 As Guid
+            If Guid.TryParse(x, g1) AndAlso Guid.TryParse(y, g2) Then Return g1 = g2
+            Return String.Equals(x, y, StringComparison.OrdinalIgnoreCase)
+        End Function
     End Class
 
     ''' <summary>A combo box whose items may come from ListValues: SQL giving value, caption (and term ID).</summary>

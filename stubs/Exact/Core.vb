@@ -49,7 +49,7 @@ Namespace Exact.Core
         End Property
         Public Property IsAdmin As Boolean
         Public ReadOnly Property License As New LicenseInfo
-        Public ReadOnly Property ReleaseNumberSoftware As String = "1.0.0"
+        Public ReadOnly Property ReleaseNumberSoftware As String = "510"
 
         Public ReadOnly Property Connection As EDLConnection
             Get

@@ -103,6 +103,7 @@ Namespace Exact.Data
     Partial Public NotInheritable Class TSql
         Private Shared ReadOnly Rules As (Pattern As Regex, Replacement As String)() = {
             (New Regex("(?<!\bas\s+)\buniqueidentifier\b", RegexOptions.IgnoreCase), "uniqueidentifier collate guid"),
+            (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
@@ -326,7 +327,7 @@ Namespace Exact.Data
         End Function
 
         ''' <summary>
-        ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
+        ''' Shapes a result as the callers read it (NULL as Nothing, a GUID as its text): one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
         ''' or rows as a 2-D array. An empty result is Nothing.
         ''' </summary>
@@ -342,6 +343,10 @@ Namespace Exact.Data
             Do While reader.Read()
                 Dim values(reader.FieldCount - 1) As Object
                 reader.GetValues(values)
+                For k = 0 To values.Length - 1
+                    If TypeOf values(k) Is DBNull Then values(k) = Nothing
+                    If TypeOf values(k) Is Guid Then values(k) = values(k).ToString()
+                Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
             Loop
@@ -445,7 +450,7 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendFrom(table As String)
-            froms.Add(", " & table)
+            froms.Add(If(froms.Count = 0, table, ", " & table))
         End Sub
 
         Public Sub AppendFrom(join As JoinType, table As String, onClause As String)

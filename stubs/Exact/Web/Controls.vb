@@ -244,6 +244,8 @@ Namespace Exact.Web.UI.Controls
             MyBase.OnInit(e)
             If Page IsNot Nothing AndAlso Page.IsPostBack Then
                 LoadPosted()
+            ElseIf Page IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.Request.QueryString(ID)) Then
+                Value = Page.Request.QueryString(ID)
             ElseIf ValidationDefault IsNot Nothing Then
                 Value = ValidationDefault
             End If
@@ -259,6 +261,9 @@ Namespace Exact.Web.UI.Controls
             If Not Enabled OrElse PageReadOnly Then a &= " readonly"
             If StartFocus Then a &= " autofocus"
             If Not Valid Then a &= " class=""invalid"" title=""" & Enc(ValidationError) & """"
+            For Each key As String In Attributes.Keys
+                a &= " " & key & "=""" & Enc(Attributes(key)) & """"
+            Next
             Return a
         End Function
     End Class
@@ -355,8 +360,8 @@ Namespace Exact.Web.UI.Controls
         Protected Function Selected(item As ListItem) As Boolean
             Dim v = Value
             If v Is Nothing Then Return False
-            If TypeOf v Is Array Then Return CType(v, Array).Cast(Of Object).Any(Function(x) String.Equals(CStr(x), CStr(item.Value), StringComparison.OrdinalIgnoreCase))
-            Return String.Equals(CStr(v), CStr(item.Value), StringComparison.OrdinalIgnoreCase)
+            If TypeOf v Is Array Then Return CType(v, Array).Cast(Of Object).Any(Function(x) SameValue(x, item.Value))
+            Return SameValue(v, item.Value)
         End Function
     End Class
 
@@ -482,7 +487,7 @@ Namespace Exact.Web.UI.Controls
             html.Append("</tr>")
         End Sub
 
-        Public Sub RowCell(value As Object, Optional attributes As String = "", Optional encode As Boolean = True)
+        Public Sub RowCell(value As Object, Optional attributes As String = "", Optional encode As Boolean = False)
             html.Append("<td " & attributes & ">" & If(encode, Enc(value), If(value Is Nothing, "", value.ToString())) & "</td>")
         End Sub
 

@@ -44,6 +44,7 @@ Namespace Exact.Web.UI.Page
             env = New Environment()
             conn = env.Connection
             term = env.Term
+            IsModal = Request.QueryString("Modal") = "1"
             MyBase.OnPreInit(e)
         End Sub
 

@@ -9,6 +9,24 @@ function SysSetValue(name, value) { SysSet(name, value); }
 function SysSubmit() { SysGetForm().submit(); }
 function SysButton(event, url) { location.href = url; }
 function SysListSort(list, column, desc) { SysSet(list + '$sort', column); SysSet(list + '$desc', desc); SysSubmit(); }
-function SysCloseModalPopup() { window.close(); }
+// A modal popup: the page (url, with Modal=1) in an iframe over this one. The popup hands its answer
+// to window.returnValue of this page and closes itself; the callback reads SysDialog.returnValue.
+var SysDialog = { returnValue: null, callback: null };
+function SysShowModalPopup(url, args, width, height, callback) {
+  SysDialog.returnValue = null; window.returnValue = null; SysDialog.callback = callback;
+  var d = document.createElement('div'); d.id = 'SysModalPopup';
+  d.style.cssText = 'position:fixed;left:0;top:0;right:0;bottom:0;background:rgba(0,0,0,.3)';
+  d.innerHTML = '<iframe style="background:#fff;margin:2% auto;display:block;width:' + (width || '80%') + ';height:' + (height || '80%') + '" src="' + url + (url.indexOf('?') < 0 ? '?' : '&') + 'Modal=1"></iframe>';
+  document.body.appendChild(d);
+}
+function SysCloseModalPopup() {
+  var d = document.getElementById('SysModalPopup');
+  if (!d) { if (window.parent !== window) window.parent.SysCloseModalPopup(); else window.close(); return; }
+  d.parentNode.removeChild(d);
+  SysDialog.returnValue = window.returnValue;
+  if (SysDialog.callback) SysDialog.callback();
+}
+function SysInputOnBlur(el) { }
+function SysInputOnFocus(el) { }
 function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit(); }
 function ResizeColumnLayout() { }
