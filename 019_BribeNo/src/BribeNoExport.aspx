@@ -46,7 +46,7 @@
           </ex:ComboBox>
         </ex:CardField>
         <ex:CardField ID="cfFilterTabPage" runat="server" Caption="Tab">
-          <ex:ComboBox ID="FilterTabPage" runat="server" ListValues="select ID, Caption from BribeNoSections where SectionType = 'T' order by Caption" />
+          <ex:ComboBox ID="FilterTabPage" runat="server"/>
         </ex:CardField>
         <ex:CardField ID="cfFilterPage" runat="server" Caption="Page">
           <ex:ComboBox ID="FilterPage" runat="server" />

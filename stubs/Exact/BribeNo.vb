@@ -1,7 +1,7 @@
-' Stand-in for the host ERP's SDK members that BribeNo (019) calls: list cells (check box column,
-' image links, empty and term cells), SQL-filled combo boxes and browse fields, images, the card
-' monitor, the dashboard's web parts (their properties kept per web part in the settings store),
-' the JavaScript encoder, and SQL Server's comparison of uniqueidentifier values.
+' Stand-in for the host ERP's SDK members that BribeNo (019) calls: image links in lists, choices
+' matched by value (GUIDs in any form), browse fields, the card monitor, the dashboard's web parts
+' (their properties kept per web part in the settings store), and SQL Server's comparison of
+' uniqueidentifier values.
 Imports System.Web
 Imports System.Web.UI
 Imports Exact.Core
@@ -11,53 +11,8 @@ Imports Mono.Data.Sqlite
 Namespace Exact.Web.UI.Controls
 
     Partial Public Class ListView
-        Public Sub RowCellSpace(Optional count As Integer = 1, Optional attributes As String = "")
-            For i = 1 To count
-                RowCell("", attributes)
-            Next
-        End Sub
-
         Public Sub RowCellImageRef(image As String, url As String, Optional target As String = "", Optional attributes As String = "", Optional tooltip As String = "")
             RowCell("<a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(target), "", " target=""" & target & """") & " " & attributes & "><img src=""images/" & Enc(image) & """ alt=""" & Enc(image) & """/></a>", "", False)
-        End Sub
-
-        ''' <summary>A term cell followed by a suffix term ("Request - Edit").</summary>
-        Public Sub RowCellTerm(termID As Object, text As Object, suffixID As Integer, suffix As String)
-            Dim t = If(text Is Nothing, "", text.ToString())
-            RowCell(If(String.IsNullOrEmpty(suffix), t, t & " - " & suffix), "", True)
-        End Sub
-    End Class
-
-    Partial Public Class BCDataSource
-        ''' <summary>The errors of the last save.</summary>
-        Public ReadOnly Property Errors As List(Of String)
-            Get
-                Return component.Errors
-            End Get
-        End Property
-    End Class
-
-    ''' <summary>
-    ''' A column of check boxes named after the column; its value is the array of the ticked rows'
-    ''' values, or Nothing.
-    ''' </summary>
-    Partial Public Class ListViewCheckBoxColumn
-        Inherits ListViewColumn
-
-        Public ReadOnly Property Value As Object
-            Get
-                Dim values = If(Page.IsPostBack, Page.Request.Form.GetValues(UniqueID), Nothing)
-                If values Is Nothing OrElse values.Length = 0 Then Return Nothing
-                Return values
-            End Get
-        End Property
-
-        Public Sub RowCellCheck(rowValue As Object)
-            RowCellCheck(False, rowValue)
-        End Sub
-
-        Public Sub RowCellCheck(checked As Boolean, rowValue As Object)
-            CType(Parent, ListView).RowCell("<input type=""checkbox"" name=""" & UniqueID & """ value=""" & Enc(rowValue) & """" & If(checked, " checked", "") & "/>", "", False)
         End Sub
     End Class
 
@@ -69,27 +24,6 @@ Namespace Exact.Web.UI.Controls
             If Guid.TryParse(x, g1) AndAlso Guid.TryParse(y, g2) Then Return g1 = g2
             Return String.Equals(x, y, StringComparison.OrdinalIgnoreCase)
         End Function
-    End Class
-
-    ''' <summary>A combo box whose items may come from ListValues: SQL giving value, caption (and term ID).</summary>
-    Partial Public Class ComboBox
-        Public Property ListValues As String
-
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            LoadListValues(Me, ListValues)
-        End Sub
-
-        Friend Shared Sub LoadListValues(list As ListControlBase, sql As String)
-            If String.IsNullOrEmpty(sql) Then Return
-            Dim env = CType(list.Page, Exact.Web.UI.Page.Base).Environment
-            Dim rows = env.Connection.QueryUnsecure(sql, Nothing, EDLQueryOptions.Rows)
-            list.ListItems.Clear()
-            If rows Is Nothing Then Return
-            For i = 0 To UBound(rows)
-                list.ListItems.Add(New ListItem(rows(i, 0).ToString(), If(rows(i, 1) Is Nothing OrElse TypeOf rows(i, 1) Is DBNull, "", rows(i, 1).ToString())))
-            Next
-        End Sub
     End Class
 
     ''' <summary>
@@ -122,25 +56,18 @@ Namespace Exact.Web.UI.Controls
         End Sub
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
-            ComboBox.LoadListValues(Me, ListValues)
+            ListItems.Clear()
+            Dim rows = If(String.IsNullOrEmpty(ListValues), Nothing, CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(ListValues, Nothing, EDLQueryOptions.Rows))
+            If rows IsNot Nothing Then
+                For i = 0 To UBound(rows)
+                    ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1))))
+                Next
+            End If
             writer.Write("<select" & InputAttributes() & If(Multiple, " multiple", "") & ">" & If(Multiple, "", "<option value=""""></option>"))
             For Each item In ListItems
                 writer.Write("<option value=""" & Enc(item.Value) & """" & If(Selected(item), " selected", "") & ">" & Enc(item.Caption) & "</option>")
             Next
             writer.Write("</select>")
-        End Sub
-    End Class
-
-    ''' <summary>An image of the host's images folder; other attributes (onclick, title) are written as given.</summary>
-    Partial Public Class Image
-        Inherits ExactControl
-
-        Public Property ImageUrl As String
-
-        Protected Overrides Sub Render(writer As HtmlTextWriter)
-            writer.Write("<img id=""" & ClientID & """ src=""" & Enc(ImageUrl) & """")
-            Attributes.Render(writer)
-            writer.Write("/>")
         End Sub
     End Class
 
@@ -269,25 +196,7 @@ Namespace Exact.Web.UI.Controls.WebParts
 
 End Namespace
 
-Namespace Exact.Core
-
-    Partial Public NotInheritable Class Tools
-        ''' <summary>Escapes a text for a single-quoted JavaScript string literal.</summary>
-        Public Shared Function JavaScriptEncode(value As String) As String
-            Return HttpUtility.JavaScriptStringEncode(value)
-        End Function
-    End Class
-
-End Namespace
-
 Namespace Exact.Data
-
-    Partial Public Class QueryBuilder
-        ''' <summary>A condition on the next parameter (@P1, @P2, ...).</summary>
-        Public Sub AppendWhereParameter(column As String)
-            AppendWhereParameter(column, wheres.Where(Function(w) w.Contains("@P")).Count() + 1)
-        End Sub
-    End Class
 
     ''' <summary>
     ''' SQL Server compares uniqueidentifier values as GUIDs, whatever their text form ("{...}",

@@ -11,6 +11,15 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
+        General
+        Standard
+        Develop
+        Administrative
+        Base
+        All
+        Admin
+        Light
+        Enduser
     End Enum
 
     Public Enum DateTimeFormat
@@ -19,6 +28,10 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        DateTime
+        Oracle_ShortDate
+        SQLServer_HHNN
+        Date_LDML_dd_MMMM_yyyy
     End Enum
 
     Partial Public Class Language
