@@ -84,7 +84,7 @@
           <ex:MemoField ID="Description" runat="server" />
         </ex:CardField>
         <ex:CardField ID="cfRoleIDs" runat="server" Caption="Roles">
-          <ex:BrowseField ID="RoleIDs" runat="server" Multiple="true" ListValues="select ID, Description from HrRoleDefs order by Description" />
+          <ex:BrowseField ID="RoleIDs" runat="server" BrowserName="Roles" />
         </ex:CardField>
         <ex:CardField ID="cfCategory" runat="server" Caption="Category">
           <ex:ComboBox ID="CategoryID" runat="server" />

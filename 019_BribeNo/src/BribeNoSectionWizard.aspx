@@ -39,7 +39,7 @@
     <ex:CardColumn ID="ccEasyList" runat="server">
       <ex:CardSection ID="alreTorList" runat="server" Caption="Easy List">
         <ex:CardField ID="cfEasyList" runat="server" Caption="Easy List">
-          <ex:BrowseField ID="bfEasyList" runat="server" ListValues="select ID, Description from Absences order by Description" />
+          <ex:BrowseField ID="bfEasyList" runat="server" BrowserName="EasyLists" />
         </ex:CardField>
         <ex:CardField ID="alreTorListType" runat="server" Caption="Type">
           <ex:ComboBox ID="EasyListType" runat="server" ValidationDefault="2">

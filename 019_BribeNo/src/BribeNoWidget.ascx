@@ -4,7 +4,7 @@
     <ex:InputField ID="TitleField" runat="server" />
   </ex:WebPartProperty>
   <ex:WebPartProperty ID="wpEasyScript" runat="server" Caption="Easy Script">
-    <ex:BrowseField ID="bEasyScript" runat="server" ListValues="select s.ID, s.Caption from BribeNoSections s join BribeNoSupportedPages p on p.ID = s.PageID where p.PageType = 'W' order by s.Caption" />
+    <ex:BrowseField ID="bEasyScript" runat="server" BrowserName="EasyScripts" />
   </ex:WebPartProperty>
 </ex:WebPartProperties>
 <ex:BCErrorMessages ID="errLicense" runat="server" />

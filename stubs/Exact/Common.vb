@@ -11,6 +11,18 @@ Namespace Exact.Common
         UserLookup
         Modify
         System
+        None
+        AlreTor
+        EasyListenAdmin
+        Author
+        FullUser
+        Enterprise
+        Consultant
+        StandardUser
+        Easy
+        Accountant
+        IntentDevelop
+        Exact_Employee
         General
         Standard
         Develop
@@ -28,6 +40,10 @@ Namespace Exact.Common
         ShortDate
         ISODateOnly
         Unformatted
+        DatesWithoutSeconds
+        LongTime
+        DateAndTime
+        ShortTime
         DateTime
         Oracle_ShortDate
         SQLServer_HHNN

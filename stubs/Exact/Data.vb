@@ -29,6 +29,14 @@ Namespace Exact.Data
         ' Read without locks, or inside the open transaction: their callers read one column as a list.
         noLock = 2048 Or 256
         UseTransaction = 2048 Or 512
+        ReturnNullIfNoData = 4
+        NoCache = 16384
+        Text = 16
+        Scalar = 16
+        OneRecord = 32
+        SingleResult = 32
+        ' Rows as a 2-D array, also for one row of one column.
+        [Default] = 64
         ' Terms of all languages: its callers read one column as a list.
         UseGlobalTerms = 2048 Or 1024
     End Enum
@@ -39,7 +47,7 @@ Namespace Exact.Data
         InnerJoin
         Left
         LeftOuterJoin
-        LeftJoin
+        LeftJoin = LeftOuterJoin
         LEFTOUTER = LeftOuterJoin
     End Enum
 
@@ -60,6 +68,8 @@ Namespace Exact.Data
         IsNull = 9
         IsNotNull = 10
         NotIn_ = 11
+        NotIn = 11
+        OpIn = 8
         notInRange = 11
         IsEmpty = 12
         Empty = 12
@@ -141,7 +151,10 @@ Namespace Exact.Data
             (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
             (New Regex("\bisnull\s*\(", RegexOptions.IgnoreCase), "ifnull("),
             (New Regex("\bsys\.foreign_keys\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as object_id, m.name as parent_object_id, p.""table"" as referenced_object_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table' group by m.name, p.id)"),
-            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')")
+            (New Regex("\bsys\.foreign_key_columns\b", RegexOptions.IgnoreCase), "(select m.name || '/' || p.id as constraint_object_id, m.name as parent_object_id, p.""from"" as parent_column_id from sqlite_master m join pragma_foreign_key_list(m.name) p where m.type = 'table')"),
+            (New Regex("INFORMATION_SCHEMA\.TABLES", RegexOptions.IgnoreCase), "(select name as TABLE_NAME from sqlite_master where type = 'table')"),
+            (New Regex("\btry_cast\s*\(\s*([\w\.]+)\s+as\s+uniqueidentifier\s*\)", RegexOptions.IgnoreCase), "tsql_guid($1)"),
+            (New Regex("(?<='\)?\s+)\+(?=\s)|(?<=\s)\+(?=\s+')|(?<=\bend\s+)\+(?=\s+case\b)", RegexOptions.IgnoreCase), "||")
         }
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
@@ -364,7 +377,8 @@ Namespace Exact.Data
         ''' <summary>
         ''' Shapes a result as the callers read it (NULL as Nothing, a GUID as its text): one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
-        ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing and a GUID its text.
+        ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing, a GUID its text and
+        ''' a bit 1 or 0, as the callers compare them.
         ''' </summary>
         Private Shared Function Shape(reader As IDataReader, options As EDLQueryOptions) As Object
             If (options And EDLQueryOptions.DataSet) <> 0 Then
@@ -379,6 +393,7 @@ Namespace Exact.Data
                 For k = 0 To values.Length - 1
                     If TypeOf values(k) Is DBNull Then values(k) = Nothing
                     If TypeOf values(k) Is Guid Then values(k) = values(k).ToString()
+                    If TypeOf values(k) Is Boolean Then values(k) = If(CBool(values(k)), 1, 0)
                 Next
                 rows.Add(values)
                 If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do

@@ -271,6 +271,7 @@ Namespace Exact.Web.UI.Controls
             Set(sql As String)
                 mListValues = sql
                 ListItems.Clear()
+                If Page Is Nothing Then Return
                 Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(sql, Nothing, Exact.Data.EDLQueryOptions.Rows)
                 If rows Is Nothing Then Return
                 For i = 0 To UBound(rows)

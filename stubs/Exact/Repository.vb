@@ -12,6 +12,8 @@ Namespace Exact.Repository
         Optimistic
         EditLock
         Update
+        NoLock
+        Wait_Indefinite
         WriteNoWait
         LockDiscard
     End Enum
@@ -49,6 +51,7 @@ Namespace Exact.Repository
                 props(c.Name) = New Prop With {.Name = c.Name, .BasicType = BasicTypeOf(c.Type)}
             Next
             AddRegisteredProps()
+            AddPropAliases()
         End Sub
 
         Public ReadOnly Property Entity As String
@@ -101,6 +104,7 @@ Namespace Exact.Repository
             isNew = False
             For i = 0 To columns.Count - 1
                 Dim v = If(TypeOf row(i) Is DBNull, Nothing, row(i))
+                If v IsNot Nothing AndAlso props(columns(i).Name).BasicType = ERBasicType.Boolean Then v = CBool(v)
                 props(columns(i).Name).Value = v
                 props(columns(i).Name).Original = v
             Next

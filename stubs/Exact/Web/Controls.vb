@@ -28,6 +28,9 @@ Namespace Exact.Web.UI.Controls
         Save = 3
         SaveNew = 4
         Delete = 5
+        Add = 0
+        DataInsert = 0
+        InsertNew = 0
         None = [New]
         Edit = SetActive
         Insert = Save
@@ -108,7 +111,7 @@ Namespace Exact.Web.UI.Controls
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             writer.Write("<div id=""" & ClientID & """ class=""" & Me.GetType().Name & """>")
-            If Not String.IsNullOrEmpty(Caption) Then writer.Write("<" & CaptionTag & ">" & Enc(FullCaption()) & "</" & CaptionTag & ">")
+            If Not String.IsNullOrEmpty(Caption) AndAlso ShowHeader Then writer.Write("<" & CaptionTag & ">" & Enc(FullCaption()) & "</" & CaptionTag & ">")
             RenderChildren(writer)
             writer.Write("</div>")
         End Sub
@@ -148,6 +151,8 @@ Namespace Exact.Web.UI.Controls
         Inherits ExactControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
+            Dim js = If(String.IsNullOrEmpty(navigateURL), OnClick, "location.href='" & HttpUtility.JavaScriptStringEncode(navigateURL) & "'")
+            If Not String.IsNullOrEmpty(js) Then writer.Write("<button type=""button"" id=""" & ClientID & """ onclick=""" & HttpUtility.HtmlAttributeEncode(js) & """>" & Enc(If(Caption, ID)) & "</button> ")
         End Sub
     End Class
 
@@ -218,6 +223,9 @@ Namespace Exact.Web.UI.Controls
             Warning
             Alert
             Information
+            BCErrorMode = [Error]
+            NormalError = [Error]
+            BCInformationMode = Information
             ErrorDisplay = [Error]
             Page = [Error]
             List = [Error]
@@ -275,7 +283,8 @@ Namespace Exact.Web.UI.Controls
 
         Protected Function InputAttributes() As String
             Dim a = " id=""" & ClientID & """ name=""" & UniqueID & """"
-            If Not Enabled OrElse PageReadOnly Then a &= " readonly"
+            If Not Enabled OrElse PageReadOnly OrElse [ReadOnly] Then a &= " readonly"
+            If AutoPostBack Then a &= " onchange=""SysSubmit()"""
             If StartFocus Then a &= " autofocus"
             If Not Valid Then a &= " class=""invalid"" title=""" & Enc(ValidationError) & """"
             For Each key As String In Attributes.Keys
@@ -463,12 +472,31 @@ Namespace Exact.Web.UI.Controls
         Private rowCount As Integer
 
         Public Property Data As Object
-        Public Property SortColumn As String
-        Public Property SortDescending As Boolean
+        Private mSortColumn As String
+        Private mSortDescending As Boolean
 
-        Public ReadOnly Property Columns As IEnumerable(Of ListViewColumn)
+        ''' <summary>The column sorted on: the one clicked, else the default.</summary>
+        Public Property SortColumn As String
             Get
-                Return Controls.OfType(Of ListViewColumn)()
+                Return If(String.IsNullOrEmpty(mSortColumn), DefaultSortColumn, mSortColumn)
+            End Get
+            Set(value As String)
+                mSortColumn = value
+            End Set
+        End Property
+
+        Public Property SortDescending As Boolean
+            Get
+                Return If(String.IsNullOrEmpty(mSortColumn), DefaultSortDescending, mSortDescending)
+            End Get
+            Set(value As Boolean)
+                mSortDescending = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Columns As ListViewColumnCollection
+            Get
+                Return New ListViewColumnCollection(Me)
             End Get
         End Property
 
@@ -487,6 +515,8 @@ Namespace Exact.Web.UI.Controls
                 SortColumn = sort
                 SortDescending = Posted("$desc") = "1"
             End If
+            Dim pageNumber As Integer
+            If Integer.TryParse(Posted("$page"), pageNumber) Then Paging.PageNumber = pageNumber
         End Sub
 
         Protected Overrides Sub OnPreRender(e As EventArgs)
@@ -508,8 +538,9 @@ Namespace Exact.Web.UI.Controls
             html.Append("<td " & attributes & ">" & If(encode, Enc(value), If(value Is Nothing, "", value.ToString())) & "</td>")
         End Sub
 
-        Public Sub RowCellRef(value As Object, url As String, Optional target As String = "", Optional attributes As String = "")
-            html.Append("<td " & attributes & "><a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(target), "", " target=""" & target & """") & ">" & Enc(value) & "</a></td>")
+        ''' <summary>A link: the cell's attributes (style, ...), then the link's (target, onclick, ...).</summary>
+        Public Sub RowCellRef(value As Object, url As String, Optional attributes As String = "", Optional linkAttributes As String = "")
+            html.Append("<td " & attributes & "><a href=""" & Enc(url) & """" & If(String.IsNullOrEmpty(linkAttributes), "", " " & linkAttributes) & ">" & Enc(value) & "</a></td>")
         End Sub
 
         Public Sub RowCellCheck(value As Boolean, Optional checkmark As Exact.Web.UI.Page.Base.Checkmark = Exact.Web.UI.Page.Base.Checkmark.X, Optional attributes As String = "")
@@ -529,12 +560,30 @@ Namespace Exact.Web.UI.Controls
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$sort"" value=""" & Enc(SortColumn) & """/>")
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$desc"" value=""" & If(SortDescending, "1", "") & """/>")
-            writer.Write("<table id=""" & ClientID & """ class=""ListView""><thead><tr>")
-            For Each c In Columns
-                Dim desc = If(c.ID = SortColumn AndAlso Not SortDescending, "1", "")
-                writer.Write("<th><a href=""javascript:SysListSort('" & UniqueID & "','" & c.ID & "','" & desc & "')"">" & Enc(c.Caption) & "</a></th>")
+            writer.Write("<input type=""hidden"" name=""" & UniqueID & "$page"" value=""" & Paging.PageNumber & """/>")
+            For Each b In Controls.OfType(Of Button)()
+                b.RenderControl(writer)
             Next
-            writer.Write("</tr></thead><tbody>" & html.ToString() & "</tbody></table>")
+            If Not String.IsNullOrEmpty(Caption) AndAlso Not HideCaption Then writer.Write("<div class=""ListViewCaption"">" & Enc(Caption) & "</div>")
+            writer.Write("<table id=""" & ClientID & """ class=""ListView"">")
+            If Not HideHeader Then
+                writer.Write("<thead><tr>")
+                For Each c In Columns
+                    If TypeOf c Is ListViewCheckBoxColumn Then
+                        writer.Write("<th><input type=""checkbox"" onclick=""SysListCheckAll(this, '" & UniqueID & "$" & c.ID & "')""/></th>")
+                        Continue For
+                    End If
+                    Dim desc = If(c.ID = SortColumn AndAlso Not SortDescending, "1", "")
+                    writer.Write("<th><a href=""javascript:SysListSort('" & UniqueID & "','" & c.ID & "','" & desc & "')"">" & Enc(c.Caption) & "</a></th>")
+                Next
+                writer.Write("</tr></thead>")
+            End If
+            writer.Write("<tbody>" & html.ToString() & "</tbody></table>")
+            If Paging.ShowPageNumber Then
+                If Paging.PageNumber > 1 Then writer.Write("<a href=""javascript:SysListPage('" & UniqueID & "'," & (Paging.PageNumber - 1) & ")"">&lt;</a> ")
+                writer.Write("<span class=""ListViewPage"">" & Paging.PageNumber & "</span>")
+                If Paging.Value IsNot Nothing Then writer.Write(" <a href=""javascript:SysListPage('" & UniqueID & "'," & (Paging.PageNumber + 1) & ")"">&gt;</a>")
+            End If
         End Sub
     End Class
 
@@ -611,6 +660,9 @@ Namespace Exact.Web.UI.Controls
             Dim key = If(Page.IsPostBack, Page.Request.Form("BCKey"), Page.Request.QueryString("ID"))
             If String.IsNullOrEmpty(key) OrElse (Not Page.IsPostBack AndAlso StartAction = BCDataSourceAction.New) Then
                 component.AddNew(Nothing, Nothing)
+                For Each name In Page.Request.QueryString.AllKeys.Where(Function(k) k IsNot Nothing AndAlso k <> "ID" AndAlso component.HasProp(k))
+                    component.Prop(name).Value = Page.Request.QueryString(name)
+                Next
             ElseIf Not component.Edit(key, ERLockMode.Updating) Then
                 component.AddNew(Nothing, Nothing)
             End If
@@ -632,10 +684,14 @@ Namespace Exact.Web.UI.Controls
                     Dim wasNew = component.IsNewRecord
                     If Not component.Update() Then
                         ShowErrors(component.Errors)
-                    ElseIf Action = BCDataSourceAction.SaveNew Then
-                        Page.Response.Redirect(Page.Request.Path & "?BCAction=0", False)
+                        Return
+                    End If
+                    RaiseEvent AfterUpdate(Me, EventArgs.Empty)
+                    Dim others = String.Concat(Page.Request.QueryString.AllKeys.Where(Function(k) k IsNot Nothing AndAlso k <> "ID" AndAlso k <> "BCAction").Select(Function(k) "&" & k & "=" & HttpUtility.UrlEncode(Page.Request.QueryString(k))))
+                    If Action = BCDataSourceAction.SaveNew Then
+                        Page.Response.Redirect(Page.Request.Path & "?BCAction=0" & others, False)
                     ElseIf wasNew Then
-                        Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()), False)
+                        Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()) & others, False)
                     End If
                 Case BCDataSourceAction.Delete
                     component.Delete()

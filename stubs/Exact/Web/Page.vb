@@ -20,6 +20,7 @@ Namespace Exact.Web.UI.Page
             Standard
             Green
             QuestionMark
+            rcChecked
             Custom
             Checked
         End Enum

@@ -9,6 +9,8 @@ function SysSetValue(name, value) { SysSet(name, value); }
 function SysSubmit() { SysGetForm().submit(); }
 function SysButton(event, url) { location.href = url; }
 function SysListSort(list, column, desc) { SysSet(list + '$sort', column); SysSet(list + '$desc', desc); SysSubmit(); }
+function SysListPage(list, page) { SysSet(list + '$page', page); SysSubmit(); }
+function SysListCheckAll(box, name) { var els = document.getElementsByName(name); for (var i = 0; i < els.length; i++) els[i].checked = box.checked; }
 // A modal popup: the page (url, with Modal=1) in an iframe over this one. The popup hands its answer
 // to window.returnValue of this page and closes itself; the callback reads SysDialog.returnValue.
 var SysDialog = { returnValue: null, callback: null };
