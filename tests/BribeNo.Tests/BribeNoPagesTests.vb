@@ -1,4 +1,5 @@
 Imports System.Text.RegularExpressions
+Imports System.Xml.Linq
 Imports System.Web
 Imports Xunit
 
@@ -23,20 +24,21 @@ Public Class BribeNoPagesTests
         Return d
     End Function
 
-    ''' <summary>A section saved (enabled) on the section card; its ID.</summary>
+    ''' <summary>A section saved (enabled, unless Enabled is given as Nothing) on the section card; its ID.</summary>
     Friend Shared Function NewSection(web As HostSession, pageID As String, ParamArray more As String()) As String
         web.Get("BribeNoSection.aspx?BCAction=0")
         Dim f = Fields("BCAction", "Save", "PageID", pageID, "Enabled", "1", "IsSqlCriteria", "1")
         For Each kv In Fields(more)
             f(kv.Key) = kv.Value
         Next
+        If f("Enabled") Is Nothing Then f.Remove("Enabled")
         web.Post(f)
         Return Regex.Match(web.Html, "name=""BCKey"" id=""BCKey"" value=""([^""]+)""").Groups(1).Value
     End Function
 
-    ''' <summary>The rows of the list List on the last page, each as its cells' texts joined by "|".</summary>
-    Friend Shared Function Rows(web As HostSession) As List(Of String)
-        Dim body = Regex.Match(web.Html, "<table id=""List"" class=""ListView"">.*?<tbody>(.*?)</tbody>", RegexOptions.Singleline).Groups(1).Value
+    ''' <summary>The rows of a list on the last page, each as its cells' texts joined by "|".</summary>
+    Friend Shared Function Rows(web As HostSession, Optional list As String = "List") As List(Of String)
+        Dim body = Regex.Match(web.Html, "<table id=""" & list & """ class=""ListView"">.*?<tbody>(.*?)</tbody>", RegexOptions.Singleline).Groups(1).Value
         Return Regex.Matches(body, "<tr>(.*?)</tr>").Cast(Of Match).Select(Function(m) String.Join("|", Regex.Matches(m.Groups(1).Value, "<td[^>]*>(.*?)</td>").Cast(Of Match).Select(Function(c) HttpUtility.HtmlDecode(Regex.Replace(c.Groups(1).Value, "<[^>]+>", "")).Trim()))).ToList()
     End Function
 
@@ -165,5 +167,54 @@ Public Class BribeNoPagesTests
         web.Get("WflRequestType.aspx?BCAction=1&ID=5")
         web.Post(Fields("RequestTypeID", "5", "txtEasyListAction", "1", "txtEasyListJS", js))
         Assert.Equal(js, New Exact.Core.Environment().Connection.QueryUnsecure("select DefaultString from RequestFieldOptions where RequestType = 5"))
+    End Sub
+
+    <Fact>
+    Public Sub TwoSectionsExportedAreImportedElsewhereParentFirstWithTheirConnectionsAndCategory()
+        web.Get("GarlaTorCategory.aspx?BCAction=0")
+        web.Post(Fields("BCAction", "Save", "Description", "Finance"))
+        web.Get("BribeNoSection.aspx?BCAction=0")
+        Dim category = Regex.Match(web.Html, "<option value=""\{([^}]+)\}"">Finance</option>").Groups(1).Value
+        Dim tab = NewSection(web, EmployeePage, "Caption", "Details", "SectionType", "T", "CategoryID", "{" & category & "}")
+        Dim child = NewSection(web, EmployeePage, "Caption", "Notes", "SectionType", "S", "ParentSectionID", tab, "Script", "<b>Notes</b>", "Criteria", "1 = 1")
+        web.Get("BribeNoExport.aspx")
+        Dim file = XDocument.Parse(PostRepeated("BribeNoExport.aspx", web.Html, Fields("DoExport", "1"), "List$cCheck", tab, child))
+        Assert.Equal({"Finance", Nothing}, file.Root.Elements("EasySection").Select(Function(x) CStr(x.Element("CategoryDescription"))))
+        Dim sections = file.Root.Elements("EasySection").Reverse().ToList()
+        file.Root.ReplaceNodes(sections)
+
+        HostSession.FreshDatabase()
+        Dim sql = SqlServer.TdsServer.Start(0)
+        Try
+            web.Get("GarlaTorSettings.aspx")
+            web.Post(Fields("Action", "1"))
+            web.Post(Fields("Action", "2", "ifConnName1", "Reporting", "ifConnString1", "Server=127.0.0.1," & sql.Port & ";Database=host;User Id=sa;Password=x;"))
+        Finally
+            sql.Stop()
+        End Try
+        web.Get("BribeNoImport.aspx")
+        web.Post(New Dictionary(Of String, String), "FileAttachment", Text.Encoding.UTF8.GetBytes(file.ToString()))
+        Assert.Equal({"Notes||Synergy|-- Please select -- SynergyReporting", "Details||Synergy|-- Please select -- SynergyReporting"}, Rows(web, "lvConfirm").Select(Function(r) r.Substring(1)))
+        Dim connection = Function(id As String) "UseConn" & id.Replace("-", "")
+        PostRepeated("BribeNoImport.aspx", web.Html, Fields(connection(tab), "Synergy", connection(child), "Reporting"), "lvConfirm$cCheck", tab, child)
+
+        Dim env As New Exact.Core.Environment()
+        Assert.Equal("Finance", env.Connection.QueryUnsecure("select Description from GarlaTorCategories where ID = @P1", category))
+        Dim imported = env.Connection.QueryUnsecure("select ID, ParentSectionID, CategoryID, Connection, Criteria from BribeNoSections order by rowid", Nothing, Exact.Data.EDLQueryOptions.Rows)
+        Assert.Equal({tab, Nothing, category, "Synergy", Nothing, child, tab, Nothing, "Reporting", "1 = 1"}, CType(imported, Object(,)).Cast(Of Object).Select(Function(v) If(v Is Nothing, Nothing, CStr(v))))
+    End Sub
+
+    ''' <summary>The dashboard after BribeNo's widget was set to show this section.</summary>
+    Friend Shared Function DashboardShowing(web As HostSession, sectionID As String) As String
+        web.Get("Dashboard.aspx")
+        Dim part = Regex.Match(web.Html, "name=""(wp\d+)\$bEasyScript""").Groups(1).Value
+        web.Post(Fields(part & "$Properties$save", "1", part & "$bEasyScript", sectionID))
+        Return web.Get("Dashboard.aspx")
+    End Function
+
+    <Fact>
+    Public Sub TheWidgetShowsTheChosenScriptOnTheDashboard()
+        Dim hello = NewSection(web, DashboardPage, "Caption", "Hello", "SectionType", "W", "Script", "<p id=""hello"">Hello</p>")
+        Assert.Contains("<p id=""hello"">Hello</p>", DashboardShowing(web, hello))
     End Sub
 End Class
