@@ -7,7 +7,7 @@ create table BribeNoSections (ID uniqueidentifier not null primary key, PageID u
 -- The host pages (page types: E edit, V view, S search, W workspace).
 insert into BribeNoSupportedPages (ID, Caption, CaptionID, IsMaintScreen, PageType, ASPXPage, ContainsMonitor, BusinessComponent, KeyInputField) values ('6f1d3c2a-0b1e-4c55-9a01-000000000001', 'Request', 0, 1, 'E', 'WflRequest.aspx', 0, 'Request', 'RequestID');
 insert into BribeNoSupportedPages (ID, Caption, CaptionID, IsMaintScreen, PageType, ASPXPage, ContainsMonitor, BusinessComponent, KeyInputField) values ('6f1d3c2a-0b1e-4c55-9a01-000000000002', 'Easy List', 0, 0, 'V', 'AlreTorList.aspx', 0, null, 'ID');
-insert into BribeNoSupportedPages (ID, Caption, CaptionID, IsMaintScreen, PageType, ASPXPage, ContainsMonitor, BusinessComponent, KeyInputField) values ('6f1d3c2a-0b1e-4c55-9a01-000000000003', 'Employee', 0, 0, 'V', 'HRMResourceCard.aspx', 1, 'Resource', 'ID');
+insert into BribeNoSupportedPages (ID, Caption, CaptionID, IsMaintScreen, PageType, ASPXPage, ContainsMonitor, BusinessComponent, KeyInputField) values ('6f1d3c2a-0b1e-4c55-9a01-000000000003', 'Employee', 0, 0, 'V', 'HRMResourceCard.aspx', 1, 'humres', 'ID');
 insert into BribeNoSupportedPages (ID, Caption, CaptionID, IsMaintScreen, PageType, ASPXPage, ContainsMonitor, BusinessComponent, KeyInputField) values ('6f1d3c2a-0b1e-4c55-9a01-000000000004', 'People', 0, 0, 'S', 'HRMResourceSearch.aspx', 0, null, null);
 insert into BribeNoSupportedPages (ID, Caption, CaptionID, IsMaintScreen, PageType, ASPXPage, ContainsMonitor, BusinessComponent, KeyInputField) values ('6f1d3c2a-0b1e-4c55-9a01-000000000005', 'Dashboard', 0, 0, 'W', 'Dashboard.aspx', 0, null, null);
 

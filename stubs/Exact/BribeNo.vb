@@ -1,6 +1,5 @@
-' Stand-in for the host ERP's SDK members that BribeNo (019) calls: image links in lists, choices
-' matched by value (GUIDs in any form), the card monitor, and SQL Server's comparison of
-' uniqueidentifier values.
+' Stand-in for the host ERP's SDK members that BribeNo (019) calls: image links in lists, the card
+' monitor, and SQL Server's comparison of uniqueidentifier values.
 Imports System.Web.UI
 Imports Mono.Data.Sqlite
 
@@ -10,16 +9,6 @@ Namespace Exact.Web.UI.Controls
         Public Sub RowCellImageRef(image As String, url As String, target As String, attributes As String, tooltip As String)
             RowCellImageRef(image, url, target, attributes)
         End Sub
-    End Class
-
-    Partial Public MustInherit Class ListControlBase
-        ''' <summary>A value matches an item by its text; a GUID whatever its text form ("{...}", case).</summary>
-        Friend Shared Function SameValue(a As Object, b As Object) As Boolean
-            Dim x = Convert.ToString(a), y = Convert.ToString(b)
-            Dim g1, g2 As Guid
-            If Guid.TryParse(x, g1) AndAlso Guid.TryParse(y, g2) Then Return g1 = g2
-            Return String.Equals(x, y, StringComparison.OrdinalIgnoreCase)
-        End Function
     End Class
 
     ''' <summary>A monitor: a grid of items, each an image and a caption linking to HRef.</summary>

@@ -363,14 +363,6 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    ''' <summary>A combo box made in code gets the choices of its query once it is on its page.</summary>
-    Partial Public Class ComboBox
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            If ListItems.Count = 0 Then AddItems(mListValues)
-        End Sub
-    End Class
-
     Public Interface IListViewColumn
         Property ID As String
         Property Caption As String

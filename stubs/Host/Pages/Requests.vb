@@ -1,5 +1,6 @@
 ' Stand-ins for the host's request pages that SelvoRio's extensions extend or open: the request
-' card (WflRequest, with the fields of a request and its parameter table kept in XMLData), the
+' card (WflRequest, with the fields of a request and its parameter table kept in XMLData; QuavaVan's
+' rules run on it when it is shown and saved), the
 ' request-type card (WflRequestType, with the list of the type's fields), the card of one such field
 ' (WflRequestField), and the dashboard (Dashboard) that shows the web parts registered for it
 ' ("webpart Dashboard <control>.ascx").
@@ -15,6 +16,7 @@ Public Class WflRequest
     Protected WithEvents XmlData As MemoField
 
     Private Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
+        bc.ListPage = "TopMenu.aspx"
         bc.Apply()
         If Not bc.BusinessComponent.IsNewRecord Then RequestID.Value = bc.Prop("ID").Value
         If Not IsPostBack AndAlso RequestID.Value IsNot Nothing Then XmlData.Value = conn.QueryUnsecure("select Data from XMLData where ID = @P1", RequestID.Value, Exact.Data.EDLQueryOptions.SingleValue)
