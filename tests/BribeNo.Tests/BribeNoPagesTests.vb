@@ -24,14 +24,16 @@ Public Class BribeNoPagesTests
         Return d
     End Function
 
-    ''' <summary>A section saved (enabled, unless Enabled is given as Nothing) on the section card; its ID.</summary>
+    ''' <summary>A section saved on the section card (enabled, SQL criteria, unless these are given as Nothing); its ID.</summary>
     Friend Shared Function NewSection(web As HostSession, pageID As String, ParamArray more As String()) As String
         web.Get("BribeNoSection.aspx?BCAction=0")
         Dim f = Fields("BCAction", "Save", "PageID", pageID, "Enabled", "1", "IsSqlCriteria", "1")
         For Each kv In Fields(more)
             f(kv.Key) = kv.Value
         Next
-        If f("Enabled") Is Nothing Then f.Remove("Enabled")
+        For Each unticked In f.Where(Function(kv) kv.Value Is Nothing).Select(Function(kv) kv.Key).ToList()
+            f.Remove(unticked)
+        Next
         web.Post(f)
         Return Regex.Match(web.Html, "name=""BCKey"" id=""BCKey"" value=""([^""]+)""").Groups(1).Value
     End Function

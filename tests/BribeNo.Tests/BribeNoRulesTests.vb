@@ -71,4 +71,16 @@ Public Class BribeNoRulesTests
         Assert.Equal("S", env.Connection.QueryUnsecure("select SectionType from BribeNoSections where ID = @P1", tab))
         Assert.Null(env.Connection.QueryUnsecure("select ID from BribeNoSections where ID = @P1", child))
     End Sub
+
+    <Fact>
+    Public Sub PropertyCriteriaAreOfferedOnlyForAPageWithAMaintenancePage()
+        web.Get("BribeNoSection.aspx?BCAction=0")
+        web.Post(Fields("PageID", RequestPage))
+        Assert.Contains("<option value=""Description"">Description Description</option>", Regex.Match(web.Html, "<select id=""cmbPropsCriteria"".*?</select>").Value)
+        Dim onRequest = NewSection(web, RequestPage, "Caption", "Check", "SectionType", "J", "IsSqlCriteria", Nothing, "Criteria", "@Description = 'x'")
+        Dim onEmployee = NewSection(web, EmployeePage, "Caption", "Notes", "SectionType", "S", "IsSqlCriteria", Nothing, "Criteria", "@fullname = 'x'")
+        Assert.DoesNotContain("id=""cmbPropsCriteria""", web.Html)
+        Dim env As New Exact.Core.Environment()
+        Assert.Equal({0L, 1L}, {onRequest, onEmployee}.Select(Function(id) CLng(env.Connection.QueryUnsecure("select IsSqlCriteria from BribeNoSections where ID = @P1", id))))
+    End Sub
 End Class
