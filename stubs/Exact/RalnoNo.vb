@@ -279,10 +279,10 @@ Namespace Exact.Data
                 Case Operators.IsNotEmpty : Return "(" & column & " is not null and " & column & " <> '')"
             End Select
             Dim items = If(TypeOf value Is Array, CType(value, Array).Cast(Of Object)().ToList(), New List(Of Object) From {value})
+            If items.Count = 0 Then Return If(op = Operators.NotIn_, "1 = 1", "1 = 0")
             If op = Operators.Like OrElse op = Operators.IsInList_Like Then
                 Return "(" & String.Join(" or ", items.Select(Function(v) column & " like " & AddValue(v))) & ")"
             End If
-            If items.Count = 0 Then Return If(op = Operators.NotIn_, "1 = 1", "1 = 0")
             Return column & If(op = Operators.NotIn_, " not in (", " in (") & String.Join(", ", items.Select(Function(v) AddValue(v))) & ")"
         End Function
     End Class

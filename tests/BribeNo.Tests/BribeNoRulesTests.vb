@@ -60,7 +60,7 @@ Public Class BribeNoRulesTests
     End Function
 
     <Fact>
-    Public Sub AnImportedSectionWithoutAConnectionFailsAloneAndAnUnknownTypeBecomesASection()
+    Public Sub AnImportedSectionWithoutAConnectionFailsAloneAnUnknownTypeBecomesASectionAndAnEmptyExportIsRefused()
         Dim tab = Guid.NewGuid(), child = Guid.NewGuid()
         Dim file = <ArrayOfEasySection><%= Section(child, "Notes", "S", tab) %><%= Section(tab, "Details", "X", Guid.Empty) %></ArrayOfEasySection>
         web.Get("BribeNoImport.aspx")
@@ -69,6 +69,9 @@ Public Class BribeNoRulesTests
 
         Dim env As New Exact.Core.Environment()
         Assert.Equal("S", env.Connection.QueryUnsecure("select SectionType from BribeNoSections where ID = @P1", tab))
+        web.Get("BribeNoExport.aspx")
+        web.Post(Fields("DoExport", "1"))
+        Assert.Contains("You haven't selected anything.", web.Messages())
         Assert.Null(env.Connection.QueryUnsecure("select ID from BribeNoSections where ID = @P1", child))
     End Sub
 
