@@ -166,6 +166,7 @@ Namespace Exact.Data
     ''' <summary>Rewrites the T-SQL forms that the parts' SQL uses and SQLite lacks.</summary>
     Partial Public NotInheritable Class TSql
         Private Shared ReadOnly Rules As (Pattern As Regex, Replacement As String)() = {
+            (New Regex("(?<!\bas\s+)\buniqueidentifier\b", RegexOptions.IgnoreCase), "uniqueidentifier collate guid"),
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
@@ -173,6 +174,10 @@ Namespace Exact.Data
             (New Regex("\s+collate\s+database_default\b", RegexOptions.IgnoreCase), ""),
             (New Regex("\[dbo\]\.|\bdbo\.", RegexOptions.IgnoreCase), ""),
             (New Regex("\bint\s+identity\s*\(\s*1\s*,\s*1\s*\)(\s+not\s+null)?\s+primary\s+key", RegexOptions.IgnoreCase), "integer primary key autoincrement"),
+            (New Regex("INFORMATION_SCHEMA\.TABLES", RegexOptions.IgnoreCase), "(select name as TABLE_NAME, 'BASE TABLE' as TABLE_TYPE from sqlite_master where type = 'table')"),
+            (New Regex("INFORMATION_SCHEMA\.ROUTINES", RegexOptions.IgnoreCase), "(select 'dbo' as ROUTINE_SCHEMA, Name as ROUTINE_NAME, 'PROCEDURE' collate nocase as ROUTINE_TYPE from HostProcedures where Name not like 'sp\_%' escape '\')"),
+            (New Regex("INFORMATION_SCHEMA\.PARAMETERS", RegexOptions.IgnoreCase), "(select 'dbo' as SPECIFIC_SCHEMA, ProcedureName as SPECIFIC_NAME, '@' || Name as PARAMETER_NAME, Position as ORDINAL_POSITION, DataType as DATA_TYPE, MaxLength as CHARACTER_MAXIMUM_LENGTH, Mode as PARAMETER_MODE from HostProcedureParameters)"),
+            (New Regex("\bOBJECT_ID\s*\(\s*([\w.]+)\s*\+\s*'\.'\s*\+\s*([\w.]+)\s*\)", RegexOptions.IgnoreCase), "object_id($1 || '.' || $2)"),
             (New Regex("INFORMATION_SCHEMA\.COLUMNS", RegexOptions.IgnoreCase), "(select m.name as TABLE_NAME, p.name as COLUMN_NAME, p.type as DATA_TYPE from sqlite_master m join pragma_table_info(m.name) p where m.type = 'table')"),
             (New Regex("\b(\w+)\.query\(\s*'((?:[^']|'')*)'\s*\)", RegexOptions.IgnoreCase), "xmlquery($1, '$2', @P1)"),
             (New Regex("\bright\s*\(", RegexOptions.IgnoreCase), "tsql_right("),
@@ -186,6 +191,8 @@ Namespace Exact.Data
         Private Shared ReadOnly TopRule As New Regex("^\s*select\s+(distinct\s+)?top\s*\(?\s*(\d+)\s*\)?\s", RegexOptions.IgnoreCase)
 
         Public Shared Function ToSqlite(sql As String) As String
+            Dim definition = ProcedureDefinition(sql)
+            If definition IsNot Nothing Then Return definition
             sql = MoreForms(sql)
             For Each r In Rules
                 sql = r.Pattern.Replace(sql, r.Replacement)
@@ -408,6 +415,7 @@ Namespace Exact.Data
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
             If DescribeStatement(sql, special) Then Return special
+            If ProcedureCall(sql, parameters, options, special) Then Return special
             ' A positional parameter that the caller leaves out is NULL.
             For Each m As Match In Regex.Matches(sql, "@P\d+")
                 If Not parameters.ContainsKey(m.Value) Then parameters(m.Value) = Nothing
@@ -434,7 +442,7 @@ Namespace Exact.Data
         End Function
 
         ''' <summary>
-        ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
+        ''' Shapes a result as the callers read it (NULL as Nothing, a GUID as its text): one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
         ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing, a GUID its text and
         ''' a bit 1 or 0, as the callers compare them.
@@ -461,7 +469,7 @@ Namespace Exact.Data
             If (options And EDLQueryOptions.ExistsCheck) <> 0 Then Return True
             If (options And EDLQueryOptions.SingleValue) <> 0 Then Return rows(0)(0)
             If (options And EDLQueryOptions.Row) <> 0 Then Return rows(0)
-            If (options And EDLQueryOptions.Record) <> 0 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
+            If (options And EDLQueryOptions.Record) <> 0 AndAlso rows.Count = 1 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
             If (options And EDLQueryOptions.FirstColumn) <> 0 Then Return rows.Select(Function(r) r(0)).ToArray()
             Dim columns = rows(0).Length
             If (options And EDLQueryOptions.Rows) = 0 AndAlso rows.Count = 1 AndAlso columns = 1 Then Return rows(0)(0)
@@ -621,8 +629,10 @@ Namespace Exact.Data
             wheres.Add(condition)
         End Sub
 
+        ''' <summary>A condition on parameter n; one on the table's key column ID is a key look-up (see ShapeOf).</summary>
         Public Sub AppendWhereParameter(column As String, parameterNumber As Integer)
             wheres.Add(column & " = @P" & parameterNumber)
+            If column.Equals("ID", StringComparison.OrdinalIgnoreCase) Then keyLookup = True
         End Sub
 
         Public Sub AppendWhereParameter(column As String, op As Operators, parameterNumber As Integer)

@@ -6,7 +6,6 @@ alter table AbsenceTypes add UseInCalendar bit not null default 1;
 alter table AbsenceTypes add PlanAbsence bit not null default 0;
 alter table AbsenceTypes add BalanceUse int not null default 1;
 create table RequestFields (ID int not null primary key, Property nvarchar(60) not null, Description nvarchar(100) null);
-alter table DDTests add SeqNr int not null default 0;
 
 alter table humres add emp_type char(1) not null default 'E';
 create table HRFreeFields (CompanyNr nvarchar(3) not null, YesNoField1 nvarchar(60) null, YesNoField2 nvarchar(60) null, YesNoField3 nvarchar(60) null, YesNoField4 nvarchar(60) null, YesNoField5 nvarchar(60) null);

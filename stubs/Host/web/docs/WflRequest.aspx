@@ -23,8 +23,11 @@
   <ex:InputField ID="RequestID" runat="server" Hidden="true" />
   <ex:InputField ID="Type" runat="server" Hidden="true" />
   <ex:InputField ID="Status" runat="server" Hidden="true" />
-  <ex:CardSection ID="csFields" runat="server" />
-  <ex:CardField ID="cfXmlData" runat="server" Caption="Table (XML)"><ex:MemoField ID="XmlData" runat="server" /></ex:CardField>
+  <div class="ScrollableContent">
+    <ex:CardSection ID="csFields" runat="server" />
+    <ex:CardField ID="cfXmlData" runat="server" Caption="Table (XML)"><ex:MemoField ID="XmlData" runat="server" /></ex:CardField>
+  </div>
+  <table class="WorkflowBlock"><tr><td>Workflow</td></tr></table>
 </ex:CardControl>
 </form>
 </body>
