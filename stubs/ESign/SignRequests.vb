@@ -98,7 +98,7 @@ Public Class SignRequest
     ''' <summary>Adds a progress entry; entries keep their order in time, a millisecond apart at least.</summary>
     Public Sub Log(signer As Signer, action As String, Optional value As String = Nothing)
         Dim at = Date.Now
-        If Progress.Count > 0 AndAlso at <= Progress.Last().CreatedAt Then at = Progress.Last().CreatedAt.AddMilliseconds(1)
+        If Progress.Count > 0 AndAlso at < Progress.Last().CreatedAt.AddMilliseconds(1) Then at = Progress.Last().CreatedAt.AddMilliseconds(1)
         Progress.Add(New ProgressEntry With {.SignerId = If(signer Is Nothing, 0, signer.Id), .Action = action, .Value = value, .CreatedAt = at})
         UpdatedAt = at
         If signer IsNot Nothing Then signer.UpdatedAt = at

@@ -138,8 +138,12 @@ Namespace Exact.Repository
                 End If
             Next
             If Errors.Count > 0 Then Return False
+            Dim wasNew = isNew
             Dim written = WriteColumns()
-            If Not RunProcess(mode) Then Return False
+            If Not RunProcess(mode) Then
+                UndoWrite(wasNew)
+                Return False
+            End If
             If Rules.Count > 0 Then
                 PullProps()
                 If written.Any(Function(w) Not Exact.Repository.Prop.SameValue(w.Value, props(w.Key).Value)) Then WriteColumns()
@@ -165,6 +169,18 @@ Namespace Exact.Repository
             End If
             Return written.ToDictionary(Function(c) c.Name, Function(c) props(c.Name).Value)
         End Function
+
+        ''' <summary>A save that the rules' processing refuses leaves the record as it was, as the host's transaction would.</summary>
+        Private Sub UndoWrite(wasNew As Boolean)
+            If wasNew Then
+                env.Connection.ExecUnsecure("delete from " & Table & " where " & KeyName & " = @P1", props(KeyName).Value)
+                isNew = True
+                Return
+            End If
+            Dim kept = columns.Where(Function(c) Not c.Key).ToList()
+            env.Connection.ExecUnsecure("update " & Table & " set " & String.Join(", ", kept.Select(Function(c, i) c.Name & " = @P" & (i + 1))) & " where " & KeyName & " = @P" & (kept.Count + 1),
+                                        kept.Select(Function(c) props(c.Name).Original).Concat({props(KeyName).Value}).ToArray())
+        End Sub
 
         Public Function Delete() As Boolean
             RunDelete()

@@ -50,17 +50,17 @@ namespace SelmeRo.Jobs.Tests
 
         public void Dispose() => Console.SetOut(console);
 
-        int Save(object id, params object[] fields)
+        string Save(object id, params object[] fields)
         {
             var bc = new BusinessComponent(env, "Request");
             if (id == null) bc.AddNew(); else bc.Edit(id);
             for (var i = 0; i < fields.Length; i += 2) bc.get_Prop((string)fields[i]).Value = fields[i + 1];
             Assert.True(bc.Update(), string.Join("; ", bc.Errors));
-            return Convert.ToInt32(bc.get_Prop("ID").Value);
+            return Convert.ToString(bc.get_Prop("ID").Value);
         }
 
         /// <summary>A dossier with a document and one signer per e-mail address, set ready to send.</summary>
-        int ReadyDossier(string title, params string[] emails)
+        string ReadyDossier(string title, params string[] emails)
         {
             var doc = Guid.NewGuid().ToString();
             env.Connection.ExecUnsecure("insert into BacoDiscussions (ID, Type, Status, Subject) values (@P1, 0, 30, 'contract.pdf')", doc);

@@ -23,14 +23,14 @@ Public Class SelmeRoData
         ConnectionId = CInt(Env.Connection.QueryUnsecure("select max(ID) from SelmeRoConnections", Nothing, Exact.Data.EDLQueryOptions.SingleValue))
     End Sub
 
-    Public Function Save(id As Object, ParamArray fields As Object()) As Integer
+    Public Function Save(id As Object, ParamArray fields As Object()) As String
         Dim bc As New BusinessComponent(Env, "Request")
         If id Is Nothing Then bc.AddNew() Else bc.Edit(id)
         For i = 0 To fields.Length - 1 Step 2
             bc.Prop(CStr(fields(i))).Value = fields(i + 1)
         Next
         If Not bc.Update() Then Throw New Exception(String.Join("; ", bc.Errors))
-        Return CInt(bc.Prop("ID").Value)
+        Return CStr(bc.Prop("ID").Value)
     End Function
 
     ''' <summary>A host document (status 30) holding one file.</summary>
@@ -41,7 +41,7 @@ Public Class SelmeRoData
         Return id
     End Function
 
-    Public Function NewDossier(title As String, ParamArray signers As String()) As Integer
+    Public Function NewDossier(title As String, ParamArray signers As String()) As String
         Dim doc = NewDocument("contract.pdf", Text.Encoding.ASCII.GetBytes("%PDF-1.4 " & title))
         Dim id = Save(Nothing, "Type", Dossier, "Description", title, "DocumentID", doc, "FreeIntField_01", 0, "FreeIntField_02", 2, "FreeTextField_02", "1", "FreeIntField_05", ConnectionId, "FreeBoolField_01", False)
         For Each email In signers
@@ -51,7 +51,7 @@ Public Class SelmeRoData
     End Function
 
     ''' <summary>A signer by free text (name and e-mail); iDIN when the name says so.</summary>
-    Public Function NewSigner(dossierID As Integer, email As String, ParamArray fields As Object()) As Integer
+    Public Function NewSigner(dossierID As String, email As String, ParamArray fields As Object()) As String
         Dim all As New List(Of Object) From {"Type", Signer, "RelatedRequestID", dossierID, "FreeTextField_02", email.Split("@"c)(0), "FreeTextField_03", email,
             "FreeIntField_01", 0, "FreeIntField_02", If(email.StartsWith("idin"), 2, 0), "FreeIntField_03", 4, "FreeTextField_10", "1", "FreeTextField_11", "0", "FreeTextField_12", "0", "FreeTextField_13", "0", "FreeBoolField_01", False}
         all.AddRange(fields)

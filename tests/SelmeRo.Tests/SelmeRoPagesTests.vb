@@ -32,7 +32,7 @@ Public Class SelmeRoPagesTests
         Return d
     End Function
 
-    Private Function HID(id As Integer) As Integer
+    Private Function HID(id As String) As Integer
         Return CInt(data.Value("select HID from Absences where ID = @P1", id))
     End Function
 
@@ -97,7 +97,7 @@ Public Class SelmeRoPagesTests
         Dim refresh = PageCode.Open(Of SelmeRoDossierUpdate)(data.Env)
         CType(PageCode.Get(refresh, "UpdateHID"), Exact.Web.UI.Controls.InputField).Value = HID(id)
         PageCode.Call(refresh, "UpdateDossier")
-        Assert.Equal({$"Dossier {HID(id)} is bijgewerkt!", "Status: completed", "Ondertekenaar: ann (ann@example.com). Status: completed"}, PageCode.Messages(refresh))
+        Assert.Equal({$"Dossier {HID(id)} is bijgewerkt!", "Status: completed", "Ondertekenaar: ann (ann@example.com). Status: mail_signed_doc_to_signer_sent"}, PageCode.Messages(refresh))
         Assert.Equal(4, data.Value("select Status from Absences where ID = @P1", id))
 
         Dim other = data.NewDossier("Loan", "bob@example.com")

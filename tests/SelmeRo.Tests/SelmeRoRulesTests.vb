@@ -6,7 +6,7 @@ Imports Xunit
 Public Class SelmeRoRulesTests
     Private ReadOnly data As New SelmeRoData()
 
-    Private Function SentDossier(ParamArray signers As String()) As Integer
+    Private Function SentDossier(ParamArray signers As String()) As String
         Dim id = data.NewDossier("Lease", signers)
         data.Save(id, "FreeBoolField_01", True)
         Dim dossiers = New Queries.GetDossiersToCreate(data.Env).GetDossiersToCreate(CStr(id), 0, True)
@@ -16,7 +16,7 @@ Public Class SelmeRoRulesTests
         Return id
     End Function
 
-    Private Function ServiceRequest(id As Integer) As ESign.SignRequest
+    Private Function ServiceRequest(id As String) As ESign.SignRequest
         Dim serviceID = CInt(data.Value("select FreeTextField_15 from Absences where ID = @P1", id))
         Return SelmeRoData.ESign.Server.SignRequests.SingleOrDefault(Function(r) r.Id = serviceID)
     End Function
@@ -39,14 +39,14 @@ Public Class SelmeRoRulesTests
     <Fact>
     Public Sub DeletingADossierDeletesItAtTheServiceAndItsRequestsInOneTransaction()
         Dim id = SentDossier("ann@example.com", "bob@example.com")
-        Dim signerIDs = {id + 1, id + 2}
+        Dim signerIDs = CType(data.Env.Connection.QueryUnsecure("select ID from Absences where RelatedRequestID = @P1 order by HID", id, Exact.Data.EDLQueryOptions.FirstColumn), Object())
         Dim sent = ServiceRequest(id)
         Dim bc As New BusinessComponent(data.Env, "Request")
         bc.Edit(signerIDs(0))
         Assert.Equal("Verwijderen van dit verzoek moet via het dossier verzoek gebeuren.", Assert.Throws(Of Exception)(Sub() bc.Delete()).Message)
         Dim count = Function() data.Value("select count(*) from Absences where ID in (@P1, @P2, @P3)", id, signerIDs(0), signerIDs(1))
 
-        data.Env.Connection.ExecUnsecure("create trigger KeepDossier before delete on Absences when old.ID = " & id & " begin select raise(abort, 'kept'); end")
+        data.Env.Connection.ExecUnsecure("create trigger KeepDossier before delete on Absences when old.ID = '" & id & "' begin select raise(abort, 'kept'); end")
         bc.Edit(id)
         Assert.ThrowsAny(Of Exception)(Sub() bc.Delete())
         Assert.DoesNotContain(sent, SelmeRoData.ESign.Server.SignRequests)
