@@ -2,8 +2,8 @@
 ' same name (a host entity over its host table), its columns being its props, with the props that
 ' the parts' registration files add ("prop <Entity> <Name> <column or (SQL expression)>", where
 ' @Name stands for the value of a prop).
-' New records get a new GUID key and SysCreated/SysModified; a save refuses an empty mandatory
-' (NOT NULL, no default) column.
+' New records get a new GUID key, SysCreated/SysModified and the user as SysCreator; a save
+' refuses an empty mandatory (NOT NULL, no default) column.
 Imports Exact.Core
 Imports Exact.Data
 
@@ -129,6 +129,7 @@ Namespace Exact.Repository
             Dim now = DateTime.Now
             If HasProp("SysModified") Then props("SysModified").Value = now
             If isNew AndAlso HasProp("SysCreated") Then props("SysCreated").Value = now
+            If isNew AndAlso HasProp("SysCreator") AndAlso props("SysCreator").Value Is Nothing Then props("SysCreator").Value = env.ResourceID
             Dim mode = If(isNew, EREditMode.emAddNew, If(Copying, EREditMode.emCopy, EREditMode.Modified))
             EvaluateRegisteredProps(False)
             If Not RunRules(mode) Then Return False
