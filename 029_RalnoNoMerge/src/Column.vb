@@ -61,19 +61,19 @@ Public Class Column
         End Set
     End Property
 
-    Private Sub InitFormattingOption(formattingOption As String)
+    Private Sub InitFormattingOption(code As String)
 
         ' Reset first, so a Nothing or empty code yields None instead of keeping the previous
         ' option.
         _FormattingOption = FormattingOptions.None
 
-        If formattingOption Is Nothing = False Then
+        If code Is Nothing = False Then
 
-            If formattingOption.Length > 0 Then
+            If code.Length > 0 Then
 
                 ' Valid codes are single characters "0" to "9" and "A" to "E". Anything else
                 ' throws below.
-                Select Case formattingOption
+                Select Case code
 
                     Case "0"
                         FormattingOption = FormattingOptions.UpperCase
@@ -123,7 +123,7 @@ Public Class Column
                         FormattingOption = FormattingOptions.FirstCharacterUpperCase
 
                     Case Else
-                        Throw New Exception("Unknown Formatting option: " & formattingOption)
+                        Throw New Exception("Unknown Formatting option: " & code)
 
                 End Select
 

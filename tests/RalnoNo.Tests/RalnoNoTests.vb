@@ -143,6 +143,28 @@ Public Class RalnoNoTests
     End Sub
 
     <Fact>
+    Public Sub CopyingADefinitionCopiesItsChildren()
+        Dim def = ReleasedDefinition(env, "Customer letter", TemplateDocument(env))
+        Dim id = def.Prop("ID").Value
+        Dim column As New BusinessComponent(env, "RalnoNoDefColumns")
+        column.Edit(env.Connection.QueryUnsecure("select ID from RalnoNoDefColumns where DefID = @P1 and Alias = 'Name'", id))
+        column.Prop("FormattingOptions").Value = "0"
+        Assert.True(column.Update(), String.Join("|", column.Errors))
+        ' As the definition page copies: a new ID in braces, saved in copy mode.
+        Dim copyID = Guid.NewGuid().ToString("B")
+        def.Prop("CopyToID").Value = copyID
+        def.Copying = True
+        Assert.True(def.Update(), String.Join("|", def.Errors))
+        Assert.Equal("Customer letter (Copy)", env.Connection.QueryUnsecure("select Title from RalnoNoDefs where ID = @P1", copyID))
+        For Each table In {"RalnoNoDefColumns", "RalnoNoDefLists", "RalnoNoDefFormats", "RalnoNoDefActions", "RalnoNoDefEmployeeFields"}
+            Assert.Equal(env.Connection.QueryUnsecure("select count(*) from " & table & " where DefID = @P1", id), env.Connection.QueryUnsecure("select count(*) from " & table & " where DefID = @P1", copyID))
+        Next
+        Assert.Equal("0", env.Connection.QueryUnsecure("select FormattingOptions from RalnoNoDefColumns where DefID = @P1 and Alias = 'Name'", copyID))
+        ' The copy's list is linked on the copy's own columns.
+        Assert.Equal(1L, env.Connection.QueryUnsecure("select count(*) from RalnoNoDefListSelection s join RalnoNoDefLists l on l.ID = s.ListID join RalnoNoDefColumns c on c.ID = s.DefColumnID and c.DefID = l.DefID join RalnoNoDefListColumns lc on lc.ID = s.ListColumnID and lc.ListID = l.ID where l.DefID = @P1", copyID))
+    End Sub
+
+    <Fact>
     Public Sub AQueryThatIsNotASingleValidSelectIsRefusedWithTheValidatorsMessage()
         Dim def As New BusinessComponent(env, "RalnoNoDefs")
         def.AddNew()
