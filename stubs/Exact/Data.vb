@@ -166,6 +166,7 @@ Namespace Exact.Data
     ''' <summary>Rewrites the T-SQL forms that the parts' SQL uses and SQLite lacks.</summary>
     Partial Public NotInheritable Class TSql
         Private Shared ReadOnly Rules As (Pattern As Regex, Replacement As String)() = {
+            (New Regex("(?<!\bas\s+)\buniqueidentifier\b", RegexOptions.IgnoreCase), "uniqueidentifier collate guid"),
             (New Regex("\bwith\s*\(\s*nolock\s*\)|\(\s*nolock\s*\)", RegexOptions.IgnoreCase), ""),
             (New Regex("(?<![\w'])N'", RegexOptions.IgnoreCase), "'"),
             (New Regex("\bn?varchar\s*\(\s*max\s*\)", RegexOptions.IgnoreCase), "text"),
@@ -414,11 +415,11 @@ Namespace Exact.Data
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
             If DescribeStatement(sql, special) Then Return special
+            If ProcedureCall(sql, parameters, options, special) Then Return special
             ' A positional parameter that the caller leaves out is NULL.
             For Each m As Match In Regex.Matches(sql, "@P\d+")
                 If Not parameters.ContainsKey(m.Value) Then parameters(m.Value) = Nothing
             Next
-            If ProcedureCall(sql, parameters, options, special) Then Return special
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(sql)
                 If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner
@@ -441,7 +442,7 @@ Namespace Exact.Data
         End Function
 
         ''' <summary>
-        ''' Shapes a result as the callers read it: one value (SingleValue, or a plain query of one
+        ''' Shapes a result as the callers read it (NULL as Nothing, a GUID as its text): one value (SingleValue, or a plain query of one
         ''' row and one column), one row as a 1-D array, the first column as a 1-D array, a DataSet,
         ''' or rows as a 2-D array. An empty result is Nothing; a NULL is Nothing, a GUID its text and
         ''' a bit 1 or 0, as the callers compare them.
@@ -628,8 +629,10 @@ Namespace Exact.Data
             wheres.Add(condition)
         End Sub
 
+        ''' <summary>A condition on parameter n; one on the table's key column ID is a key look-up (see ShapeOf).</summary>
         Public Sub AppendWhereParameter(column As String, parameterNumber As Integer)
             wheres.Add(column & " = @P" & parameterNumber)
+            If column.Equals("ID", StringComparison.OrdinalIgnoreCase) Then keyLookup = True
         End Sub
 
         Public Sub AppendWhereParameter(column As String, op As Operators, parameterNumber As Integer)

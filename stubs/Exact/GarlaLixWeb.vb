@@ -93,10 +93,6 @@ Namespace Exact.Web.UI.Controls
         ''' <summary>Shows the list's new button.</summary>
         Public Property ShowButton As Boolean
 
-        Public Sub RowCellTerm(termID As Object, text As Object, reserved As Integer, attributes As String)
-            RowCellTerm(termID, text, attributes)
-        End Sub
-
     End Class
 
 End Namespace

@@ -256,23 +256,35 @@ Namespace Exact.Web.UI.Controls
 
     Partial Public Class ComboBox
         Private mListValues As String
+        Private listLoaded As Boolean
 
-        ''' <summary>The items as a query of value, caption and (optionally) caption term.</summary>
+        ''' <summary>The items as a query of value, caption and (optionally) caption term: read at once on a page, else when the control is rendered on one.</summary>
         Public Property ListValues As String
             Get
                 Return mListValues
             End Get
             Set(sql As String)
                 mListValues = sql
-                ListItems.Clear()
-                If Page Is Nothing Then Return
-                Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(sql, Nothing, Exact.Data.EDLQueryOptions.Rows)
-                If rows Is Nothing Then Return
-                For i = 0 To UBound(rows)
-                    ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1)), If(UBound(rows, 2) > 1 AndAlso rows(i, 2) IsNot Nothing, CInt(rows(i, 2)), 0)))
-                Next
+                listLoaded = False
+                If Page IsNot Nothing Then LoadListValues()
             End Set
         End Property
+
+        Private Sub LoadListValues()
+            listLoaded = True
+            ListItems.Clear()
+            If String.IsNullOrEmpty(mListValues) Then Return
+            Dim rows = CType(Page, Exact.Web.UI.Page.Base).Environment.Connection.QueryUnsecure(mListValues, Nothing, Exact.Data.EDLQueryOptions.Rows)
+            If rows Is Nothing Then Return
+            For i = 0 To UBound(rows)
+                ListItems.Add(New ListItem(rows(i, 0), CStr(rows(i, 1)), If(UBound(rows, 2) > 1 AndAlso rows(i, 2) IsNot Nothing, CInt(rows(i, 2)), 0)))
+            Next
+        End Sub
+
+        Protected Overrides Sub OnPreRender(e As EventArgs)
+            MyBase.OnPreRender(e)
+            If Not listLoaded AndAlso Not String.IsNullOrEmpty(mListValues) Then LoadListValues()
+        End Sub
     End Class
 
     Partial Public MustInherit Class ListControlBase

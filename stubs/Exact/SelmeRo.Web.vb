@@ -107,11 +107,6 @@ Namespace Exact.Web.UI.Controls
 
     Partial Public Class ListView
         Public Property ScrollBar As ListScrollbar
-        ''' <summary>A term and a suffix term: ":x" follows as ": x".</summary>
-        Public Sub RowCellTerm(termID As Integer, text As String, suffixID As Integer, suffix As String)
-            RowCellTerm(termID, text & If(String.IsNullOrEmpty(suffix), "", If(suffix.StartsWith(":"), ": " & suffix.Substring(1), " " & suffix)), "")
-        End Sub
-
         ''' <summary>A link to the host's card of the record: a request's page, or else the document's.</summary>
         Public Sub RowCellStandardRef(text As Object, ref As Exact.Web.Standard.StandardRef, id As Object, Optional attributes As String = "", Optional target As String = "")
             Dim url = If(ref = Exact.Web.Standard.StandardRef.MoneyOrder, "BCDocument.aspx?ID=", "WflRequest.aspx?BCAction=1&ID=")

@@ -328,15 +328,6 @@ Namespace Exact.Web.UI.Controls
         End Sub
     End Class
 
-    ''' <summary>A combo box made in code gets the choices of its query once it is on its page; an empty one shows its ValidationDefault.</summary>
-    Partial Public Class ComboBox
-        Protected Overrides Sub OnPreRender(e As EventArgs)
-            MyBase.OnPreRender(e)
-            If Value Is Nothing Then Value = ValidationDefault
-            If ListItems.Count = 0 Then AddItems(mListValues)
-        End Sub
-    End Class
-
     Public Interface IListViewColumn
         Property ID As String
         Property Caption As String
@@ -493,6 +484,7 @@ Namespace Exact.Web.UI.Controls.WebParts
 
         Public Enum WebPartType
             Widget
+            Wide
         End Enum
 
         Protected env As Environment

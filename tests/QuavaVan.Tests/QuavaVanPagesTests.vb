@@ -56,7 +56,7 @@ Public Class QuavaVanPagesTests
     Public Sub AnN8nRulePostsTheSavedRequestToItsWebhookWithTheConnectionsHeader()
         Dim hook = Global.N8n.WebhookServer.Start(0, "X-Key", "secret")
         Try
-            web.Get("QuavaVanSettings.aspx")
+            web.Get("QuavaVanSettings.ascx")
             web.Post(Fields("Action", "1"))
             web.Post(Fields("Action", "2", "Disable", "1", "N8nEnabled", "1", "N8nTimeout", "10", "N8nName1", "Local", "N8nUrl1", "http://127.0.0.1:" & hook.Port & "/", "N8nHeaderName1", "X-Key", "N8nHeaderValue1", "secret"))
             Assert.Empty(web.Messages().Where(Function(m) Not m.Contains("licen") AndAlso Not m.Contains("contact")))
@@ -128,7 +128,7 @@ Public Class QuavaVanPagesTests
         IO.File.WriteAllText(store, "<TaskServer><User Name=""bpa"" Password=""pw"" /><Folder Name=""Requests""><Task ID=""7"" Name=""Archive request"" Disabled=""false""><Variable Name=""Request"" Value="""" Flags=""1"" /><Variable Name=""Result"" Value="""" Flags=""2"" /></Task></Folder></TaskServer>")
         Dim server = IO.Path.GetFileNameWithoutExtension(store)
         Try
-            web.Get("QuavaVanSettings.aspx")
+            web.Get("QuavaVanSettings.ascx")
             Assert.Contains("CREATE ASSEMBLY QuavaVanRegExFunctions", web.Html)
             web.Post(Fields("Action", "1"))
             web.Post(Fields("Action", "2", "Disable", "1", "OrbisEnabled", "1", "OrbisServer", server, "OrbisUser", "bpa", "OrbisPass", "wrong"))

@@ -298,6 +298,9 @@ Namespace Exact.Web.UI.Controls
             If AutoPostBack Then a &= " onchange=""SysSubmit()"""
             If StartFocus Then a &= " autofocus"
             If Not Valid Then a &= " class=""invalid"" title=""" & Enc(ValidationError) & """"
+            For Each key As String In Attributes.Keys
+                a &= " " & key & "=""" & Enc(Attributes(key)) & """"
+            Next
             Return a
         End Function
     End Class
@@ -540,7 +543,7 @@ Namespace Exact.Web.UI.Controls
             html.Append("</tr>")
         End Sub
 
-        Public Sub RowCell(value As Object, Optional attributes As String = "", Optional encode As Boolean = True)
+        Public Sub RowCell(value As Object, Optional attributes As String = "", Optional encode As Boolean = False)
             html.Append("<td " & attributes & ">" & If(encode, Enc(value), If(value Is Nothing, "", value.ToString())) & "</td>")
         End Sub
 

@@ -23,9 +23,11 @@
   <ex:InputField ID="RequestID" runat="server" Hidden="true" />
   <ex:InputField ID="Type" runat="server" Hidden="true" />
   <ex:InputField ID="Status" runat="server" Hidden="true" />
-  <ex:CardSection ID="csFields" runat="server" />
+  <div class="ScrollableContent">
+    <ex:CardSection ID="csFields" runat="server" />
+    <ex:CardField ID="cfXmlData" runat="server" Caption="Table (XML)"><ex:MemoField ID="XmlData" runat="server" /></ex:CardField>
+  </div>
   <table class="WorkflowBlock"><tr><td>Workflow</td></tr></table>
-  <ex:CardField ID="cfXmlData" runat="server" Caption="Table (XML)"><ex:MemoField ID="XmlData" runat="server" /></ex:CardField>
 </ex:CardControl>
 </form>
 </body>
