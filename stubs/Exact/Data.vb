@@ -629,10 +629,9 @@ Namespace Exact.Data
             wheres.Add(condition)
         End Sub
 
-        ''' <summary>A condition on parameter n; one on the table's key column ID is a key look-up (see ShapeOf).</summary>
+        ''' <summary>A condition on parameter n; one on the table's key column ID may be a key look-up (see ShapeOf).</summary>
         Public Sub AppendWhereParameter(column As String, parameterNumber As Integer)
             wheres.Add(column & " = @P" & parameterNumber)
-            If column.Equals("ID", StringComparison.OrdinalIgnoreCase) Then keyLookup = True
         End Sub
 
         Public Sub AppendWhereParameter(column As String, op As Operators, parameterNumber As Integer)

@@ -16,7 +16,7 @@ Namespace Exact.Core
         pltStart
         pltEnd
         pltInfo
-        pltError = [Error]
+        pltError
     End Enum
 
     Partial Public Class Environment

@@ -188,11 +188,13 @@ Namespace Exact.Data
 
         ''' <summary>
         ''' Without options a builder's rows come as a 2-D array; a look-up by a key parameter
-        ''' (AppendWhereParameter without a number) gives its one record, or that record's one value.
+        ''' (AppendWhereParameter without a number, or on the key column ID for other columns than
+        ''' the key) gives its one record, or that record's one value.
         ''' </summary>
         Friend Function ShapeOf(options As EDLQueryOptions) As EDLQueryOptions
             If options <> EDLQueryOptions.None Then Return options
-            Return If(keyLookup, EDLQueryOptions.Record, EDLQueryOptions.Rows)
+            Dim idLookup = wheres.Any(Function(w) Regex.IsMatch(w, "^ID = @P\d+$", RegexOptions.IgnoreCase)) AndAlso Not Regex.IsMatch([Select], "(^|[\s,.])ID($|[\s,])", RegexOptions.IgnoreCase)
+            Return If(keyLookup OrElse idLookup, EDLQueryOptions.Record, EDLQueryOptions.Rows)
         End Function
 
         Public ReadOnly Property SQL As String

@@ -13,10 +13,18 @@ Namespace Exact.Core
 
         ''' <summary>A registered class, "Namespace.Class, Assembly": from the loaded assemblies, else from the web root's bin.</summary>
         Private Shared Function Load(className As String) As Type
-            Dim t = Type.GetType(className, False, True)
+            Dim t = If(System.Web.HttpRuntime.AppDomainAppId IsNot Nothing, System.Web.Compilation.BuildManager.GetType(className, False, True), Type.GetType(className, False, True))
             If t IsNot Nothing Then Return t
             Dim parts = className.Split(","c)
-            Dim asm = Reflection.Assembly.LoadFrom(Path.Combine(HostDatabase.WebRoot, "bin", parts(1).Trim() & ".dll"))
+            Dim name = parts(1).Trim()
+            Dim asm = AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(Function(a) a.GetName().Name.Equals(name, StringComparison.OrdinalIgnoreCase))
+            If asm Is Nothing Then
+                Try
+                    asm = Reflection.Assembly.Load(name)
+                Catch ex As IO.FileNotFoundException
+                    asm = Reflection.Assembly.LoadFrom(Path.Combine(HostDatabase.WebRoot, "bin", name & ".dll"))
+                End Try
+            End If
             Return asm.GetType(parts(0).Trim(), True, True)
         End Function
 

@@ -44,6 +44,6 @@ Public Class SelmeRoFlowTests
         Dim files = data.Env.Connection.QueryUnsecure("select AttachmentFileName from Attachments where Entity = @P1 order by 1", id, Exact.Data.EDLQueryOptions.FirstColumn)
         Assert.Equal({"Dossier.zip", "Proof.pdf", "contract.pdf"}, CType(files, Object()).Cast(Of String).ToArray())
         Assert.Equal("Iris Example", data.Value("select Name from SelmeRoiDin where RequestID = @P1", idin))
-        Assert.Equal(True, data.Value("select IsCompleted from SelmeRoLog where StiplyID = @P1", serviceID))
+        Assert.True(CBool(data.Value("select IsCompleted from SelmeRoLog where StiplyID = @P1", serviceID)))
     End Sub
 End Class

@@ -55,7 +55,7 @@ Public Class SelmeRoPagesTests
         Assert.Contains("id=""lvActSigners""", web.Html)
         Assert.Contains("<option value=""" & data.ConnectionId & """ selected>Main</option>", web.Html)
         Assert.DoesNotContain("id=""btnApprove""", web.Html)
-        Dim newSigner = System.Web.HttpUtility.HtmlDecode(Regex.Match(web.Html, "id=""btnActSignNewSigner""[^>]*location.href=&#39;([^&]*(?:&amp;[^&]*)*?)&#39;").Groups(1).Value)
+        Dim newSigner = System.Web.HttpUtility.HtmlDecode(Regex.Match(web.Html, "id=""(?:\w+_)?btnActSignNewSigner""[^>]*location.href=&#39;([^&]*(?:&amp;[^&]*)*?)&#39;").Groups(1).Value)
         Assert.Contains("RelatedRequestID=", newSigner)
 
         web.Get(newSigner)
@@ -68,7 +68,7 @@ Public Class SelmeRoPagesTests
         Assert.Contains("id=""btnActSignReadyToSend""", web.Html)
         web.Post(Form(web, "BCAction", "Save", "FreeBoolField_01", "1"))
         Assert.Empty(web.Messages())
-        Assert.Equal(True, data.Value("select FreeBoolField_01 from Absences where ID = @P1", dossierID))
+        Assert.True(CBool(data.Value("select FreeBoolField_01 from Absences where ID = @P1", dossierID)))
 
         Dim send = PageCode.Open(Of SelmeRoDossierSend)(data.Env)
         CType(PageCode.Get(send, "SendHID"), Exact.Web.UI.Controls.InputField).Value = HID(dossierID)
