@@ -86,7 +86,7 @@ Public Class RalnoNoDefinition
             [ReadOnly] = True
         End Try
 
-        customization = New CardCustomization(conn, env, Card, CardCustomization.Application.CardHeader, bc.StartAction, True, Me, bc, CardCustomization.AdvancedPropertyColumn.ID Or CardCustomization.AdvancedPropertyColumn.Status, Nothing)
+        customization = New CardCustomization(conn, env, Card, Nothing, CardCustomization.Application.Definition, bc.StartAction, True, Me, bc, CardCustomization.AdvancedPropertyColumn.NotSet, Nothing)
 
         ' A new record that arrives with Edit is switched to Authorize so the business component
         ' saves it.
@@ -222,18 +222,19 @@ Public Class RalnoNoDefinition
             Dim data As Object = conn.Query(csBuilder, cacheid.Value, Exact.Data.EDLQueryOptions.SingleRow)
 
             If Not data Is Nothing Then
-                If Not data(0) Is Nothing Then
-                    ' The cache holds clauses without their keywords, so each keyword is put back.
+                If Not String.IsNullOrWhiteSpace(CStr(data(0))) Then
+                    ' The cache holds clauses without their keywords, so each keyword is put back;
+                    ' an empty clause (a search without conditions) is left out.
                     ' For example, a From value of "Employees" becomes "FROM Employees".
                     SQLQuerySelect.Value = "SELECT " & data(0)
                 End If
-                If Not data(1) Is Nothing Then
+                If Not String.IsNullOrWhiteSpace(CStr(data(1))) Then
                     SQLQueryFrom.Value = "FROM " & data(1)
                 End If
-                If Not data(2) Is Nothing Then
+                If Not String.IsNullOrWhiteSpace(CStr(data(2))) Then
                     SQLQueryWhere.Value = "WHERE " & data(2)
                 End If
-                If Not data(3) Is Nothing Then
+                If Not String.IsNullOrWhiteSpace(CStr(data(3))) Then
                     SQLQueryOrderBy.Value = "ORDER BY " & data(3)
                 End If
 
@@ -293,17 +294,17 @@ Public Class RalnoNoDefinition
                 ' Each parser finding becomes its own error line. Finding types not listed here
                 ' add no message.
                 Select Case sqlEx.Type
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.DuplicateAlias
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasAlreadyInUse
                         bc.Errors.Add(String.Format(term.String(421017, "- Column {0}: alias {1} already in use."), sqlEx.ColumnNr, sqlEx.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.OriginalColumnNameDuplicate
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasColumnNameCouldNotBeDetermined
                         bc.Errors.Add(String.Format(term.String(421064, "- Column {0}: Original column name (for use in WHERE-clause) could not be determinded."), sqlEx.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.MissingAlias
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasMissing
                         bc.Errors.Add(String.Format(term.String(421016, "- Column {0}: alias is missing"), sqlEx.ColumnNr))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.NotStartWithLetter
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasMustStartWithALetter
                         bc.Errors.Add(String.Format(term.String(421069, "- Column {0}: Alias must start with a letter."), sqlEx.AliasName))
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.NameTooLong
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasTooLong
                         bc.Errors.Add(String.Format(term.String(421021, "- Column {0}: too long, maximum length is 128 characters."), sqlEx.AliasName)) 'Default name size in SQL
-                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.InvalidName
+                    Case SQLParserHelpers.ValidateSQLQueryException.TypeEnum.AliasWithEnterNotSupported
                         bc.Errors.Add(String.Format(term.String(421070, "- Column {0}: - Column {0}: Alias with an 'enter' is not supported."), sqlEx.ColumnNr))
                 End Select
             Next

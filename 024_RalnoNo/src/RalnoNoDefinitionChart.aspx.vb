@@ -235,7 +235,7 @@ Public Class RalnoNoDefinitionChart
     QBList.Select = "Alias as KeyValue, Alias as DisplayValue"
     QBList.From = "RalnoNoDefListColumns"
     QBList.AppendWhere("ListID", ListID.Value)
-    QBList.AppendWhere("DataType", Exact.Data.Operators.Like, "Byte[]")
+    QBList.AppendWhere("DataType", Exact.Data.Operators.NotLike, "Byte[]")
     QBList.OrderBy = "Alias"
 
     Dim SaveValue = LabelColumn.Value

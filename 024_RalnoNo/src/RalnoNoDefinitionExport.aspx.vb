@@ -243,7 +243,7 @@ Partial Public Class RalnoNoDefinitionExport
             ' A definition that fails to load is dropped. If all of them fail, the "No definitions
             ' selected" message is shown.
             Try
-                Dim def As Merge.Definition = DefinitionHelpers.GetDefinition(d, conn, getChildRecords:=True, isEasyWM:=Not src.StandardDocStructure)
+                Dim def As Merge.Definition = DefinitionHelpers.GetDefinition(d, conn, True, True, Not src.StandardDocStructure)
                 If Not def Is Nothing Then
                     lst.Add(def)
                 End If

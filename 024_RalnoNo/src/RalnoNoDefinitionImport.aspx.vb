@@ -64,10 +64,10 @@ Public Class RalnoNoDefinitionImport
 
     Private Sub Page_Init(sender As Object, e As EventArgs) Handles Me.Init
         MultiBrowserSupport = True
-        AppUserLicenseType = Common.UserLicenseType.User
+        AppUserLicenseType = Exact.Common.UserLicenseType.User
         ' The page requires the workflow administrator level; Page_Load also checks definition
         ' edit rights.
-        AppSecurityLevel = Common.SecurityLevelType.WorkflowAdministrator
+        AppSecurityLevel = Exact.Common.SecurityLevelType.WorkflowAdministrator
     End Sub
 
     Protected Sub Page_Load(sender As Object, e As EventArgs) Handles Me.Load
@@ -263,6 +263,8 @@ Public Class RalnoNoDefinitionImport
         If (Definitions Is Nothing OrElse Definitions.Count = 0) Then Return True
 
         Dim importedDefinitions As List(Of Object) = New List(Of Object)()
+        ' Messages already shown (such as the licence's) are no import errors.
+        Dim initialErrorsCount As Integer = errmsg.Errors.Count
         For Each Def As Definition In Definitions
             If Not (DoImportID(Def.ID)) Then Continue For
             Dim Trans As Exact.Data.EDLTransaction = conn.CreateTransaction(System.Data.IsolationLevel.ReadUncommitted)
@@ -302,7 +304,7 @@ Public Class RalnoNoDefinitionImport
             End Try
         Next
 
-        If errmsg.Errors.Count > 0 Then
+        If errmsg.Errors.Count > initialErrorsCount Then
             errmsg.Mode = BCErrorMessages.BCErrorMessagesMode.Error
             Return False
         End If

@@ -75,10 +75,10 @@ Public Class RalnoNoDefinitionList
         End Try
 
         ' Card customizations
-        customization = New CardCustomization(conn, env, Card, CardCustomization.Application.None, _
+        customization = New CardCustomization(conn, env, Card, Nothing, CardCustomization.Application.Definition, _
                                                bc.StartAction, True, _
                                                Me, bc, _
-                                               CardCustomization.AdvancedPropertyColumn.All)
+                                               CardCustomization.ADVANCEDPROPERTYCOLUMN_ALL_CARD)
 
         'Show watermark text in UI for empty fields in New/Edit mode instead of actual value in the DB
         If CanEdit Then

@@ -275,7 +275,7 @@ Public Class RalnoNoDefinitionOutputFormat
             ' Rows are sorted by group, so a header item is added each time the group ID changes.
             ' For example, rows (G1,A), (G1,B), (G2,C) give header G1, A, B, header G2, C.
             For i As Integer = 0 To UBound(resArr, 1)
-                If preGroup <> resArr(i, 0) Then
+                If preGroup <> CStr(resArr(i, 0)) Then
                     DocumentType.ListItems.Add(CreateListItem(resArr(i, 0), 0, CStr(resArr(i, 1)), Nothing, Nothing, ListItemStyles.ListHeader))
                     preGroup = CStr(resArr(i, 0))
                 End If

@@ -96,7 +96,7 @@ Partial Public Class RalnoNoGenerate
 
         ' Missing, inactive or archived definitions go back to the menu, and nothing else on the
         ' page runs.
-        If DefinitionID.Value Is Nothing OrElse Definition Is Nothing OrElse Definition.Status = Definition.DefinitionStatus.Inactive OrElse Definition.Status = Definition.DefinitionStatus.Archived Then
+        If DefinitionID.Value Is Nothing OrElse Definition Is Nothing OrElse Definition.Status = Definition.DefinitionStatus.Development OrElse Definition.Status = Definition.DefinitionStatus.Archived Then
             RedirectClient("RalnoNoMenu.aspx", True)
             Exit Sub 'QUIT!
         End If
@@ -236,7 +236,7 @@ Partial Public Class RalnoNoGenerate
 
 		' Definitions that are not active never offer Generate. Preview stays available on every
 		' step except Input.
-		If Definition.Status <> Definition.DefinitionStatus.Active Then
+		If Definition.Status <> Definition.DefinitionStatus.Released Then
 			btnGenerate.Visible = False
 			btnPreview.Visible = Action <> Actions.Input
 		End If
@@ -302,7 +302,7 @@ Partial Public Class RalnoNoGenerate
 
                 ' Editing in Word is offered only when Word is the selected format and a target
                 ' Document exists.
-                If Definition.Outputformats IsNot Nothing AndAlso Definition.Outputformats.Any(Function(x) x.Format = DocumentFormat.Word) AndAlso Definition.Selectedoutputformat IsNot Nothing AndAlso Definition.Selectedoutputformat.Format = DocumentFormat.Word Then
+                If Definition.Outputformats IsNot Nothing AndAlso Definition.Outputformats.Any(Function(x) x.Format = Enums.DocumentFormat.Docx) AndAlso Definition.Selectedoutputformat IsNot Nothing AndAlso Definition.Selectedoutputformat.Format = Enums.DocumentFormat.Docx Then
                     cfEditWord.Visible = True
                 Else
                     cfEditWord.Visible = False
@@ -336,8 +336,8 @@ Partial Public Class RalnoNoGenerate
         Qb.Select = "Caption, CaptionTermID"
         Qb.From = "RalnoNoIntegrationPages"
         Qb.AppendWhereParameter("ID", 1)
-		' Execute The Query
-		Dim Value = conn.Query(Qb, iid.Value)
+		' Execute The Query; its one row is read as a record (caption, term ID).
+		Dim Value = conn.Query(Qb, iid.Value, EDLQueryOptions.Record)
 
 		'Wrong Agresso ASPX page
 		If Value Is Nothing Then
@@ -422,7 +422,7 @@ Partial Public Class RalnoNoGenerate
             Dim cf As New CardField() With {.ID = CreateClientControlName(sf.ID, False), .Caption = sf.Caption, .CaptionID = sf.CaptionID}
 
             Select Case sf.Topic
-                Case SelectionField.Topics.ReferenceEmployee, SelectionField.Topics.ReferenceCreditor, SelectionField.Topics.ReferenceCustomer
+                Case SelectionField.Topics.Employee, SelectionField.Topics.Creditor, SelectionField.Topics.Debtor
                     'Browse - ReferenceNumber
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -435,13 +435,13 @@ Partial Public Class RalnoNoGenerate
                     If sf.SelectionCriteria IsNot Nothing AndAlso sf.SelectionCriteria.Length > 0 Then
                         BrowseField.BrowserWhereClause = sf.SelectionCriteria
                     End If
-                    If sf.Topic = SelectionField.Topics.ReferenceCreditor Then
+                    If sf.Topic = SelectionField.Topics.Creditor Then
                         'Creditor
                         If BrowseField.BrowserWhereClause IsNot Nothing AndAlso BrowseField.BrowserWhereClause.Length > 0 Then
                             BrowseField.BrowserWhereClause += " and "
                         End If
                         BrowseField.BrowserWhereClause += "debnr is not null and debnr <> '000000'"
-                    ElseIf sf.Topic = SelectionField.Topics.ReferenceEmployee Then
+                    ElseIf sf.Topic = SelectionField.Topics.Employee Then
                         'Employee
                         If BrowseField.BrowserWhereClause IsNot Nothing AndAlso BrowseField.BrowserWhereClause.Length > 0 Then
                             BrowseField.BrowserWhereClause += " and "
@@ -455,7 +455,7 @@ Partial Public Class RalnoNoGenerate
                     BrowseField.ID &= ControlSuffix
                     cf.Controls.Add(BrowseField)
 
-                Case SelectionField.Topics.ItemAssortment
+                Case SelectionField.Topics.Assortment
                     'Combo - ItemAssortment
                     Dim ComboBox As New ComboBox()
                     With ComboBox
@@ -471,7 +471,7 @@ Partial Public Class RalnoNoGenerate
                     ComboBox.ID &= ControlSuffix
                     cf.Controls.Add(ComboBox)
 
-                Case SelectionField.Topics.ReferenceContact
+                Case SelectionField.Topics.ContactPerson
                     'Browse - ReferenceContact
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -511,7 +511,7 @@ Partial Public Class RalnoNoGenerate
                     BrowseField.ID &= ControlSuffix
                     cf.Controls.Add(BrowseField)
 
-                Case SelectionField.Topics.ReferenceProject
+                Case SelectionField.Topics.Project
                     'Browse - ReferenceProject
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -531,7 +531,7 @@ Partial Public Class RalnoNoGenerate
                     BrowseField.ID &= ControlSuffix
                     cf.Controls.Add(BrowseField)
 
-                Case SelectionField.Topics.ReferenceAccount
+                Case SelectionField.Topics.Account
                     'Browse - ReferenceAccount
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -551,7 +551,7 @@ Partial Public Class RalnoNoGenerate
                     BrowseField.ID &= ControlSuffix
                     cf.Controls.Add(BrowseField)
 
-                Case SelectionField.Topics.ReferenceOperation, SelectionField.Topics.ReferenceProjectActivity
+                Case SelectionField.Topics.Request, SelectionField.Topics.ParentProject
                     'Browse - ReferenceOperation / ReferenceProjectActivity
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -564,7 +564,7 @@ Partial Public Class RalnoNoGenerate
                     If sf.SelectionCriteria IsNot Nothing AndAlso sf.SelectionCriteria.Length > 0 Then
                         BrowseField.BrowserWhereClause = sf.SelectionCriteria
                     End If
-                    If sf.Topic = SelectionField.Topics.ReferenceProjectActivity Then
+                    If sf.Topic = SelectionField.Topics.ParentProject Then
                         If BrowseField.BrowserWhereClause IsNot Nothing AndAlso BrowseField.BrowserWhereClause.Length > 0 Then
                             BrowseField.BrowserWhereClause += " and "
                         End If
@@ -577,7 +577,7 @@ Partial Public Class RalnoNoGenerate
                     BrowseField.ID &= ControlSuffix
                     cf.Controls.Add(BrowseField)
 
-                Case SelectionField.Topics.ReferenceItem
+                Case SelectionField.Topics.Item
                     'Browse - ReferenceItem
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -597,7 +597,7 @@ Partial Public Class RalnoNoGenerate
                     BrowseField.ID &= ControlSuffix
                     cf.Controls.Add(BrowseField)
 
-                Case SelectionField.Topics.ReferenceOpportunity
+                Case SelectionField.Topics.SalesForecast
                     'Browse - ReferenceOpportunity / ReferenceOpportunity
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -648,7 +648,7 @@ Partial Public Class RalnoNoGenerate
                     DateRange.ID &= ControlSuffix
                     cf.Controls.Add(DateRange)
 
-                Case SelectionField.Topics.Quantity
+                Case SelectionField.Topics.Double
                     'InputField - Quantity
                     Dim InputField As New InputField()
                     With InputField
@@ -665,7 +665,7 @@ Partial Public Class RalnoNoGenerate
                     InputField.ID &= ControlSuffix
                     cf.Controls.Add(InputField)
 
-                Case SelectionField.Topics.Code, SelectionField.Topics.Text
+                Case SelectionField.Topics.Integer, SelectionField.Topics.Text
                     'InputField - Text / Code
                     If sf.SelectionValues Is Nothing OrElse sf.SelectionValues.Count = 0 Then
                         Dim InputField As New InputField()
@@ -674,7 +674,7 @@ Partial Public Class RalnoNoGenerate
                             .Value = GetValueForSelectionField(.ID)
                             .AllowEmpty = False
 
-                            If sf.Topic = SelectionField.Topics.Code Then
+                            If sf.Topic = SelectionField.Topics.Integer Then
                                 .ValidationAs = ValidationAs.Numbers
                             Else
                                 .InputSize = "30"
@@ -723,7 +723,7 @@ Partial Public Class RalnoNoGenerate
                     CheckBox.ID &= ControlSuffix
                     cf.Controls.Add(CheckBox)
 
-                Case SelectionField.Topics.ReferenceQuotation
+                Case SelectionField.Topics.Quotation
                     'Browse - ReferenceQuotation
                     Dim BrowseField As New BrowseField()
                     With BrowseField
@@ -838,7 +838,7 @@ Partial Public Class RalnoNoGenerate
         ' OutputFormats and Outputformats are the same member, because VB names are
         ' case-insensitive.
         If Definition.OutputFormats.Count = 0 Then
-            Definition.OutputFormats.Add(New OutputFormat() With {.Format = DocumentFormat.Word, .IsDefault = True})
+            Definition.OutputFormats.Add(New OutputFormat() With {.Format = Enums.DocumentFormat.Docx, .IsDefault = True})
         End If
         Dim cf As New CardField()
         cf.ID = "cfOutput"
@@ -1019,7 +1019,7 @@ Partial Public Class RalnoNoGenerate
                 subQuery.AppendWhereParameter("[ID]", 1)
 
                 'Use HyperLinkClicked Parameter to find the correct row
-                Dim tbl = conn.Query(subQuery, mc.Value)
+                Dim tbl = conn.Query(subQuery, mc.Value, EDLQueryOptions.Record)
                 If tbl Is Nothing Then
                     Throw New Exception("RalnoNoSearchMergeCache is missing!")
                 End If
@@ -1093,7 +1093,7 @@ Partial Public Class RalnoNoGenerate
 			Dim bvc = TryCast(csSelectionFields.FindControl(CreateClientControlName(sf.ID, True)), BaseValidatedControl)
 			' Fields whose control is not found or has no value add no condition.
 			If bvc IsNot Nothing AndAlso bvc.Value IsNot Nothing Then
-				If sf.Topic = SelectionField.Topics.Code Then
+				If sf.Topic = SelectionField.Topics.Integer Then
                     Dim r As Integer
                     ' Code values that do not parse as Int32 add no condition at all; they produce
                     ' no error.
@@ -1104,7 +1104,7 @@ Partial Public Class RalnoNoGenerate
 					Dim dr = DirectCast(bvc, DateRange)
 					If dr IsNot Nothing Then
 						If dr.DateFrom.Value IsNot Nothing Then
-                            def.AddSelectionField(sf.ColumnName, dr.DateFrom.Value, MergeConfiguration.SelectionField.Operators.GreaterOrEqual)
+                            def.AddSelectionField(sf.ColumnName, dr.DateFrom.Value, MergeConfiguration.SelectionField.Operators.GreaterThenOrEqual)
 						End If
 						If dr.DateTo.Value IsNot Nothing Then
                             ' The upper bound is made exclusive by adding one day. For example, a
@@ -1172,7 +1172,7 @@ Partial Public Class RalnoNoGenerate
 			If Result.Result = MergeResults.Results.NoDefinition Then
 				errMsg.Errors.Add(term.ConstructTerm(20005, "Missing", 421008, ":WordMerge Definition"))
 				Action = Actions.Input
-			ElseIf Result.Result = MergeResults.Results.NoData Then
+			ElseIf Result.Result = MergeResults.Results.NoDataFound Then
 				infoMsg.Mode = BCErrorMessages.BCErrorMessagesMode.Information
 				infoMsg.Errors.Add(term.String(421055, "No data found to generate a document."))
 				HideGenerateSection.Value = 0
@@ -1182,7 +1182,7 @@ Partial Public Class RalnoNoGenerate
                     errMsg.Errors.Add(e)
                 Next
                 Action = Actions.Input
-            ElseIf Result.Result = MergeResults.Results.Nothing AndAlso Not Definition.SkipResult Then
+            ElseIf Result.Result = MergeResults.Results.Generated AndAlso Not Definition.SkipResult Then
                 ' The success list is shown only for a real Generate, with a stored target
                 ' Document and at least one created document.
                 If Definition.Status = 2 AndAlso

@@ -125,6 +125,8 @@ Public Class RalnoNoSettings
     End Sub
 
     Private Function ValidateSettings() As Boolean
+        ' Messages already shown (such as the licence's) are no validation errors.
+        Dim initialErrorsCount As Integer = ErrorMsg.Errors.Count
         If AllowEditSettings Then
             ' Check the role maintenance as a mandatory property
             If RoleMaintenance.Value Is Nothing Then
@@ -148,7 +150,7 @@ Public Class RalnoNoSettings
                 ErrorMsg.Errors.Add(DocumentTypes.ValidationError)
             End If
 
-            Return (ErrorMsg.Errors.Count = 0)
+            Return (ErrorMsg.Errors.Count = initialErrorsCount)
         End If
 
         ' Non-admins always fail validation, so the Save branch never writes for them.

@@ -220,10 +220,10 @@ Partial Public Class RalnoNoSynergyIntegration
                                 .AddNew()
                                 ' This reads the integration ID after bc.Apply has stored the page
                                 ' record, so a new record already has its ID here.
-                                .Props("IntegrationID").value = Me.bc.Prop("ID").Value
-                                .Props("DefID").value = DefID.Value
-                                .Props("DefColumnName").value = DefColumnName.Value
-                                .Props("DefColumnType").value = DefColumnType.Value
+                                .Prop("IntegrationID").value = Me.bc.Prop("ID").Value
+                                .Prop("DefID").value = DefID.Value
+                                .Prop("DefColumnName").value = DefColumnName.Value
+                                .Prop("DefColumnType").value = DefColumnType.Value
                                 .Update()
                             End With
                         Else
@@ -231,8 +231,8 @@ Partial Public Class RalnoNoSynergyIntegration
                             Dim ID = DataHelper.SingleValue("RalnoNoIntegrationPageDefs", "IntegrationID", Me.bc.Prop("ID").Value, "ID")
                             With bc
                                 .Edit(ID)
-                                .Props("DefColumnName").value = DefColumnName.Value
-                                .Props("DefColumnType").value = DefColumnType.Value
+                                .Prop("DefColumnName").value = DefColumnName.Value
+                                .Prop("DefColumnType").value = DefColumnType.Value
                                 .Update()
                             End With
                         End If

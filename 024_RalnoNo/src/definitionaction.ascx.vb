@@ -305,15 +305,15 @@ Partial Class RalnoNoDefinitionAction
                 Dim ParamType As ActionParam.ParamTypes
                 Dim TmpParamType As Object = Request.Form.Item(PREFIX_PAP_COMBO & PAP.Name)
                 If TmpParamType Is Nothing OrElse String.IsNullOrEmpty(CStr(TmpParamType)) OrElse String.IsNullOrWhiteSpace(CStr(TmpParamType)) Then
-                    ParamType = ActionParam.ParamTypes.Unknow
+                    ParamType = ActionParam.ParamTypes.NotSet
                 ElseIf Not [Enum].TryParse(Of ActionParam.ParamTypes)(CStr(TmpParamType), ParamType) Then
-                    ParamType = ActionParam.ParamTypes.Unknow
+                    ParamType = ActionParam.ParamTypes.NotSet
                 End If
                 If ParamType = ActionParam.ParamTypes.FieldCode Then
                     'A field code for the source document is always used
                     ParamValue = Request.Form.Item(PREFIX_PAP_FIELDCODE & PAP.Name)
-                ElseIf ParamType = ActionParam.ParamTypes.FixedValue Then
-                    If PAP.DataType = PossibleActionParam.DataTypes.CurrentTime Then
+                ElseIf ParamType = ActionParam.ParamTypes.ConstantValue Then
+                    If PAP.DataType = PossibleActionParam.DataTypes.DateTime Then
                         ' A current-time fixed value comes from two controls: the date field and
                         ' the field with the same ID plus "Time". They are joined as date text, a
                         ' space, then time text, and parsed together below. If only one of them is
@@ -343,23 +343,23 @@ Partial Class RalnoNoDefinitionAction
                 If ParamValue = "" Then
                     ParamValue = Nothing
                 End If
-                If ParamType = ActionParam.ParamTypes.FixedValue Then
+                If ParamType = ActionParam.ParamTypes.ConstantValue Then
                     Select Case PAP.DataType
-                        Case PossibleActionParam.DataTypes.Datetime, PossibleActionParam.DataTypes.CurrentTime
+                        Case PossibleActionParam.DataTypes.Date, PossibleActionParam.DataTypes.DateTime
                             ParamValue = env.ParseDateTime(ParamValue)
-                        Case PossibleActionParam.DataTypes.Number
+                        Case PossibleActionParam.DataTypes.Double
                             ParamValue = env.ParseNumber(CStr(ParamValue))
                         Case PossibleActionParam.DataTypes.GUID
                             ParamValue = Tools.ValidateGuid(CStr(ParamValue))
-                        Case PossibleActionParam.DataTypes.Int
+                        Case PossibleActionParam.DataTypes.Integer
                             ParamValue = Tools.ValidateInt(CStr(ParamValue), Nothing)
-                        Case PossibleActionParam.DataTypes.Bool, PossibleActionParam.DataTypes.Optional_Bool
+                        Case PossibleActionParam.DataTypes.YesNo, PossibleActionParam.DataTypes.NoYes
                             ParamValue = Tools.ValidateBoolean(CStr(ParamValue))
                     End Select
                 End If
                 If ParamType = ActionParam.ParamTypes.Environment Then
                     Select Case PAP.DataType
-                        Case PossibleActionParam.DataTypes.Datetime, PossibleActionParam.DataTypes.CurrentTime
+                        Case PossibleActionParam.DataTypes.Date, PossibleActionParam.DataTypes.DateTime
                             If Not ParamValue Is Nothing AndAlso Not ParamValue = "0" Then
                                 ParamValue = Nothing
                             End If
@@ -369,7 +369,7 @@ Partial Class RalnoNoDefinitionAction
                             If Not ParamValue Is Nothing AndAlso Not ParamValue = "1" Then
                                 ParamValue = Nothing
                             End If
-                        Case PossibleActionParam.DataTypes.Int
+                        Case PossibleActionParam.DataTypes.Integer
                             If Not ParamValue Is Nothing AndAlso Not ParamValue = "2" Then
                                 ParamValue = Nothing
                             End If
@@ -381,7 +381,7 @@ Partial Class RalnoNoDefinitionAction
                             If Not ParamValue Is Nothing AndAlso Not ParamValue = "3" AndAlso Not ParamValue = "4" Then
                                 ParamValue = Nothing
                             End If
-                        Case PossibleActionParam.DataTypes.Document
+                        Case PossibleActionParam.DataTypes.Documents
                             If Not ParamValue Is Nothing AndAlso Not ParamValue = "1" Then
                                 ParamValue = Nothing
                             End If
@@ -414,7 +414,7 @@ Partial Class RalnoNoDefinitionAction
                 ' An error is raised when a mandatory parameter has no value. It is also raised
                 ' when an optional parameter has a source type chosen but no value. An optional
                 ' parameter left at Unknow with no value passes.
-                If (PAP.Mandatory AndAlso ParamValue Is Nothing) OrElse (Not PAP.Mandatory AndAlso ParamValue Is Nothing AndAlso Not ParamType = ActionParam.ParamTypes.Unknow) Then
+                If (PAP.Mandatory AndAlso ParamValue Is Nothing) OrElse (Not PAP.Mandatory AndAlso ParamValue Is Nothing AndAlso Not ParamType = ActionParam.ParamTypes.NotSet) Then
                     If bc.Action = BCDataSourceAction.InsertNew OrElse bc.Action = BCDataSourceAction.Insert OrElse bc.Action = BCDataSourceAction.SaveNew OrElse bc.Action = BCDataSourceAction.Refresh Then
                         bc.Errors.Add(term.ConstructTerm(1795, "Mandatory", PAP.CaptionTermID, ":" & PAP.Caption))
                     End If
@@ -460,7 +460,7 @@ Partial Class RalnoNoDefinitionAction
                     AParam = New ActionParam()
                     AParam.Value = Nothing
                     AParam.Name = PAP.Name
-                    AParam.ParamType = ActionParam.ParamTypes.Unknow
+                    AParam.ParamType = ActionParam.ParamTypes.NotSet
                 End If
                 DrawPossiblActionParamField(PAP, AParam)
             Next
@@ -472,14 +472,14 @@ Partial Class RalnoNoDefinitionAction
     ''' </summary>
     Private Function GetComboValueTypeValue(ByVal Name As String) As ActionParam.ParamTypes
         If ActionParams Is Nothing Then
-            Return ActionParam.ParamTypes.Unknow
+            Return ActionParam.ParamTypes.NotSet
         End If
         For Each AParam As ActionParam In ActionParams
             If String.Compare(AParam.Name, Name, True) = 0 Then
                 Return AParam.ParamType
             End If
         Next
-        Return ActionParam.ParamTypes.Unknow
+        Return ActionParam.ParamTypes.NotSet
     End Function
 
     Private Sub DrawPossiblActionParamField(ByVal pap As PossibleActionParam, ByVal currentParam As ActionParam)
@@ -507,41 +507,41 @@ Partial Class RalnoNoDefinitionAction
             ' Documents cannot come from a field code. GUIDs and documents have no fixed value.
             ' Number and Bool types have no environment source. The same limits apply in the form
             ' reading and the environment checks in InitParams.
-            If Not pap.DataType = PossibleActionParam.DataTypes.Document Then
+            If Not pap.DataType = PossibleActionParam.DataTypes.Documents Then
                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(CStr(CInt(ActionParam.ParamTypes.FieldCode)), "Field code", 421020))
             End If
-            If Not pap.DataType = PossibleActionParam.DataTypes.GUID AndAlso Not pap.DataType = PossibleActionParam.DataTypes.Document Then
-                .ListItems.Add(New Exact.Web.UI.Controls.ListItem(CStr(CInt(ActionParam.ParamTypes.FixedValue)), "Fixed value", 40413))
+            If Not pap.DataType = PossibleActionParam.DataTypes.GUID AndAlso Not pap.DataType = PossibleActionParam.DataTypes.Documents Then
+                .ListItems.Add(New Exact.Web.UI.Controls.ListItem(CStr(CInt(ActionParam.ParamTypes.ConstantValue)), "Fixed value", 40413))
             End If
-            If Not pap.DataType = PossibleActionParam.DataTypes.Number AndAlso Not pap.DataType = PossibleActionParam.DataTypes.Bool AndAlso Not pap.DataType = PossibleActionParam.DataTypes.Optional_Bool Then
+            If Not pap.DataType = PossibleActionParam.DataTypes.Double AndAlso Not pap.DataType = PossibleActionParam.DataTypes.YesNo AndAlso Not pap.DataType = PossibleActionParam.DataTypes.NoYes Then
                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(CStr(CInt(ActionParam.ParamTypes.Environment)), "Environment variable", 421122))
             End If
         End With
 
         cf.Controls.Add(cb)
         Select Case pap.DataType
-            Case PossibleActionParam.DataTypes.Datetime
+            Case PossibleActionParam.DataTypes.Date
                 ' The stored value is only shown in the fixed value control when the stored type
                 ' is FixedValue. Otherwise that control starts empty.
-                cf.Controls.Add(Me.GetInputField_Date(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
-            Case PossibleActionParam.DataTypes.CurrentTime
-                cf.Controls.Add(Me.GetInputField_Date(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
-                cf.Controls.Add(Me.GetInputField_Time(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
-            Case PossibleActionParam.DataTypes.Number
-                cf.Controls.Add(Me.GetInputField_Double(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
-            Case PossibleActionParam.DataTypes.Int
-                cf.Controls.Add(Me.GetInputField_Int(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
-            Case PossibleActionParam.DataTypes.Bool, PossibleActionParam.DataTypes.Optional_Bool
-                cf.Controls.Add(Me.GetInputField_Checkbox(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
+                cf.Controls.Add(Me.GetInputField_Date(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
+            Case PossibleActionParam.DataTypes.DateTime
+                cf.Controls.Add(Me.GetInputField_Date(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
+                cf.Controls.Add(Me.GetInputField_Time(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
+            Case PossibleActionParam.DataTypes.Double
+                cf.Controls.Add(Me.GetInputField_Double(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
+            Case PossibleActionParam.DataTypes.Integer
+                cf.Controls.Add(Me.GetInputField_Int(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
+            Case PossibleActionParam.DataTypes.YesNo, PossibleActionParam.DataTypes.NoYes
+                cf.Controls.Add(Me.GetInputField_Checkbox(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
             Case PossibleActionParam.DataTypes.[String]
-                cf.Controls.Add(Me.GetInputField_String(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.FixedValue, currentParam.Value, Nothing)))
+                cf.Controls.Add(Me.GetInputField_String(pap, IIf(currentParam.ParamType = ActionParam.ParamTypes.ConstantValue, currentParam.Value, Nothing)))
                 'Add insert button if not readonly
                 If Not Me.ReadOnly Then cf.Controls.Add(Me.GetInputField_Insert(pap))
-            Case PossibleActionParam.DataTypes.Document, PossibleActionParam.DataTypes.GUID
+            Case PossibleActionParam.DataTypes.Documents, PossibleActionParam.DataTypes.GUID
                 'Do nothing
         End Select
 
-        If Not pap.DataType = PossibleActionParam.DataTypes.Document Then
+        If Not pap.DataType = PossibleActionParam.DataTypes.Documents Then
             Dim cb2 As New Exact.Web.UI.Controls.ComboBox
             With cb2
                 .ID = "fcPAP" & pap.Name
@@ -553,11 +553,11 @@ Partial Class RalnoNoDefinitionAction
                     ' Field codes offered are the definition's columns whose DataType text matches
                     ' the parameter type, for example "Double" for Number and "Guid" for GUID.
                     For ci As Integer = 0 To UBound(RalnoNoDefColumns)
-                        If pap.DataType = PossibleActionParam.DataTypes.Datetime OrElse pap.DataType = PossibleActionParam.DataTypes.CurrentTime Then
+                        If pap.DataType = PossibleActionParam.DataTypes.Date OrElse pap.DataType = PossibleActionParam.DataTypes.DateTime Then
                             If RalnoNoDefColumns(ci, 1) = "DateTime" Then
                                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(RalnoNoDefColumns(ci, 0).ToString(), RalnoNoDefColumns(ci, 0).ToString()))
                             End If
-                        ElseIf pap.DataType = PossibleActionParam.DataTypes.Number Then
+                        ElseIf pap.DataType = PossibleActionParam.DataTypes.Double Then
                             If RalnoNoDefColumns(ci, 1) = "Double" Then
                                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(RalnoNoDefColumns(ci, 0).ToString(), RalnoNoDefColumns(ci, 0).ToString()))
                             End If
@@ -565,11 +565,11 @@ Partial Class RalnoNoDefinitionAction
                             If RalnoNoDefColumns(ci, 1) = "Guid" Then
                                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(RalnoNoDefColumns(ci, 0).ToString(), RalnoNoDefColumns(ci, 0).ToString()))
                             End If
-                        ElseIf pap.DataType = PossibleActionParam.DataTypes.Int Then
+                        ElseIf pap.DataType = PossibleActionParam.DataTypes.Integer Then
                             If RalnoNoDefColumns(ci, 1) = "Integer" Then
                                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(RalnoNoDefColumns(ci, 0).ToString(), RalnoNoDefColumns(ci, 0).ToString()))
                             End If
-                        ElseIf pap.DataType = PossibleActionParam.DataTypes.Bool OrElse pap.DataType = PossibleActionParam.DataTypes.Optional_Bool Then
+                        ElseIf pap.DataType = PossibleActionParam.DataTypes.YesNo OrElse pap.DataType = PossibleActionParam.DataTypes.NoYes Then
                             If RalnoNoDefColumns(ci, 1) = "Boolean" Then
                                 .ListItems.Add(New Exact.Web.UI.Controls.ListItem(RalnoNoDefColumns(ci, 0).ToString(), RalnoNoDefColumns(ci, 0).ToString()))
                             End If
@@ -584,7 +584,7 @@ Partial Class RalnoNoDefinitionAction
             cf.Controls.Add(cb2)
         End If
 
-        If Not pap.DataType = PossibleActionParam.DataTypes.Number AndAlso Not pap.DataType = PossibleActionParam.DataTypes.Optional_Bool AndAlso Not pap.DataType = PossibleActionParam.DataTypes.Bool Then
+        If Not pap.DataType = PossibleActionParam.DataTypes.Double AndAlso Not pap.DataType = PossibleActionParam.DataTypes.NoYes AndAlso Not pap.DataType = PossibleActionParam.DataTypes.YesNo Then
             Dim cb3 As New Exact.Web.UI.Controls.ComboBox
             ' Number, Bool and Optional_Bool get no environment combo, in line with the list items
             ' above.
@@ -594,15 +594,15 @@ Partial Class RalnoNoDefinitionAction
                     .Value = currentParam.Value
                 End If
                 .AllowEmpty = True
-                If pap.DataType = PossibleActionParam.DataTypes.Datetime OrElse pap.DataType = PossibleActionParam.DataTypes.CurrentTime Then
+                If pap.DataType = PossibleActionParam.DataTypes.Date OrElse pap.DataType = PossibleActionParam.DataTypes.DateTime Then
                     ' These values are the codes that InitParams accepts per data type. The code
                     ' "1" is shared by GUID and Document.
                     .ListItems.Add(New Exact.Web.UI.Controls.ListItem("0", "Current date", 25820))
                 ElseIf pap.DataType = PossibleActionParam.DataTypes.GUID Then
                     .ListItems.Add(New Exact.Web.UI.Controls.ListItem("1", "Generated document (ID)", 421121))
-                ElseIf pap.DataType = PossibleActionParam.DataTypes.Document Then
+                ElseIf pap.DataType = PossibleActionParam.DataTypes.Documents Then
                     .ListItems.Add(New Exact.Web.UI.Controls.ListItem("1", "Generated document (file)", 421188))
-                ElseIf pap.DataType = PossibleActionParam.DataTypes.Int Then
+                ElseIf pap.DataType = PossibleActionParam.DataTypes.Integer Then
                     .ListItems.Add(New Exact.Web.UI.Controls.ListItem("2", "Current user (ID)", 37659))
                 ElseIf pap.DataType = PossibleActionParam.DataTypes.[String] Then
                     .ListItems.Add(New Exact.Web.UI.Controls.ListItem("3", "Current user (Name)", 37660))
@@ -635,7 +635,7 @@ Partial Class RalnoNoDefinitionAction
         pappar.ID = "fvPAP" & pap.Name
         pappar.Value = Value
         ' CStr of the Boolean gives "True" for Bool and "False" for Optional_Bool.
-        pappar.ValidationDefault = CStr(pap.DataType = PossibleActionParam.DataTypes.Bool)
+        pappar.ValidationDefault = CStr(pap.DataType = PossibleActionParam.DataTypes.YesNo)
 
         Return pappar
     End Function

@@ -68,7 +68,7 @@ Public Class IntegrationHandler
                 ' If the integration for this page cannot be built, the page is left as it is.
                 Exit Sub
             End Try
-            If Integration.Page <> Integration.PagesEnum.None _
+            If Integration.Page <> Integration.PagesEnum.Unknown _
             AndAlso Integration.PageID IsNot Nothing _
             AndAlso Not String.IsNullOrEmpty(Integration.EntityValueHiddenInput) Then
                 If FindCurrentEntity() Then

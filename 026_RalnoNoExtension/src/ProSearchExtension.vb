@@ -65,7 +65,7 @@ Public Class ProSearchExtension
 		ChildProj = TryCast(page.FindControl("ChildProj"), InputField)
 		' The child search is prepared only when FilterChildren or ChildProj holds a true value. A
 		' control that is not found counts as false.
-		If If(cvChildCheckbox IsNot Nothing AndAlso CBool(cvChildCheckbox.Value), False) OrElse If(ChildProj IsNot Nothing AndAlso CBool(ChildProj.Value), False) Then
+		If (cvChildCheckbox IsNot Nothing AndAlso CBool(cvChildCheckbox.Value)) OrElse (ChildProj IsNot Nothing AndAlso CBool(ChildProj.Value)) Then
 			' PrepareChildren runs before OnQuery so the child filter is in place when the query
 			' is rerun. TableCount is passed where OnQuery takes SearchResultsList. Each
 			' DirectCast throws if a control exists with a different type, while a control that is

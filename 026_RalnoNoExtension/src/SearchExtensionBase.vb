@@ -271,7 +271,7 @@ Public MustInherit Class SearchExtensionBase
         ' Contacts searches must expose the cn alias. The join is appended only when the FROM
         ' text, in lower case, does not already contain "cicntp cn " with its trailing space, so
         ' it is never added twice.
-        If Integration.Page = Integration.PagesEnum.Contacts AndAlso Not qbSearch.From.ToLower.Contains("cicntp cn ") Then
+        If Integration.Page = Integration.PagesEnum.CRMSearch AndAlso Not qbSearch.From.ToLower.Contains("cicntp cn ") Then
             qbSearch.AppendFrom(JoinType.InnerJoin, "cicntp cn", "cn.cnt_id = c.cnt_id")
         End If
 
