@@ -16,13 +16,6 @@ Public Class BribeNoPagesTests
         web = New HostSession()
     End Sub
 
-    Friend Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
 
     ''' <summary>A section saved on the section card (enabled, SQL criteria, unless these are given as Nothing); its ID.</summary>
     Friend Shared Function NewSection(web As HostSession, pageID As String, ParamArray more As String()) As String

@@ -6,14 +6,6 @@ Friend Module Web
     Friend Const RequestPage As String = "{6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a02}"
     Friend Const EmployeePage As String = "{6f0b3c52-1d4e-4c1a-9a43-1b5e0d7c2a01}"
 
-    Friend Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
-
     ''' <summary>Saves a new rule with the card: an active message on saving a request, unless the pairs say otherwise.</summary>
     Friend Sub NewRule(web As HostSession, ParamArray pairs As String())
         Dim form = Fields("BCAction", "Save", "PageID", RequestPage, "Action", "M", "MessageTiming", "S", "MessageType", "E", "MessageFormat", "T", "Connection", "Synergy", "SortOrder", "0", "Active", "1")

@@ -6,13 +6,6 @@ Imports Xunit
 Public Class SelmeRoPagesTests
     Private ReadOnly data As New SelmeRoData()
 
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
 
     ''' <summary>The fields that a browser posts from the last page (inputs, ticked boxes, chosen options), with the given ones.</summary>
     Private Shared Function Form(web As HostSession, ParamArray pairs As String()) As Dictionary(Of String, String)

@@ -18,13 +18,6 @@ Public Class SelvoRioPagesTests
         web.Post(Fields("Action", "2", "RequestType", "9300"))
     End Sub
 
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim d As New Dictionary(Of String, String)
-        For i = 0 To pairs.Length - 1 Step 2
-            d(pairs(i)) = pairs(i + 1)
-        Next
-        Return d
-    End Function
 
     ''' <summary>A list definition saved on the host's request card; its ID.</summary>
     Private Function NewList(description As String, sql As String, ParamArray more As String()) As String

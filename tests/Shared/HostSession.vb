@@ -99,3 +99,14 @@ Public Class HostSession
         Return Regex.Matches(Html, "class=""BCErrorMessages[^""]*"">(.*?)</div></div>").Cast(Of Match).SelectMany(Function(m) Regex.Matches(m.Groups(1).Value & "</div>", "<div>(.*?)</div>").Cast(Of Match).Select(Function(x) HttpUtility.HtmlDecode(x.Groups(1).Value))).ToList()
     End Function
 End Class
+
+''' <summary>A form's fields from name, value pairs, as the tests post them.</summary>
+Public Module Forms
+    Public Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim d As New Dictionary(Of String, String)
+        For i = 0 To pairs.Length - 1 Step 2
+            d(pairs(i)) = pairs(i + 1)
+        Next
+        Return d
+    End Function
+End Module
