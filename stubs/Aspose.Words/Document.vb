@@ -1,8 +1,10 @@
 ' Replacement for the paid document library that RalnoNo.Merge calls (namespace Aspose.Words): only
 ' the members that the merge calls, written from its callers, doing the work on .docx packages
 ' through DocumentFormat.OpenXml. A Document holds one package in memory; its nodes stand for the
-' package's elements.
+' package's elements; a PDF or HTML file that it saved is read back as the text of its paragraphs.
 Imports System.IO
+Imports System.Text
+Imports System.Text.RegularExpressions
 Imports DocumentFormat.OpenXml.Packaging
 Imports W = DocumentFormat.OpenXml.Wordprocessing
 
@@ -85,11 +87,30 @@ Namespace Aspose.Words
         Public Sub New(source As Stream)
             MyBase.New(Nothing, Nothing)
             source.CopyTo(stream)
+            Dim head = Encoding.ASCII.GetString(stream.ToArray(), 0, CInt(Math.Min(16, stream.Length)))
+            If head.StartsWith("%PDF") OrElse head.StartsWith("<!DOCTYPE html", StringComparison.OrdinalIgnoreCase) Then
+                ' A PDF or an HTML file, as this library saves them, is read as the text of its paragraphs.
+                Dim paragraphs = TextLines(stream.ToArray(), head.StartsWith("%PDF")).Select(Function(t) New W.Paragraph(New W.Run(New W.Text(t) With {.Space = SpaceProcessingModeValues.Preserve})))
+                stream.SetLength(0)
+                Using created = WordprocessingDocument.Create(stream, WordprocessingDocumentType.Document)
+                    created.AddMainDocumentPart().Document = New W.Document(New W.Body(paragraphs.Cast(Of OpenXmlElement)()))
+                End Using
+            End If
             stream.Position = 0
             Package = WordprocessingDocument.Open(stream, True)
             Element = Package.MainDocumentPart.Document.Body
             Fields.Normalize(Package.MainDocumentPart.Document)
         End Sub
+
+        ''' <summary>The lines of a PDF's text ("(...) Tj"), or the paragraphs and headings of an HTML file.</summary>
+        Private Shared Function TextLines(data As Byte(), pdf As Boolean) As IEnumerable(Of String)
+            If pdf Then
+                Dim shown = Regex.Matches(Encoding.GetEncoding(1252).GetString(data), "\(((?:\\.|[^\\)])*)\) Tj")
+                Return shown.Cast(Of Match)().Select(Function(m) Regex.Replace(m.Groups(1).Value, "\\(.)", "$1")).ToList()
+            End If
+            Dim blocks = Regex.Matches(Encoding.UTF8.GetString(data), "<(p|h1|h2)>(.*?)</\1>", RegexOptions.Singleline)
+            Return blocks.Cast(Of Match)().Select(Function(m) System.Net.WebUtility.HtmlDecode(Regex.Replace(m.Groups(2).Value, "<[^>]+>", ""))).ToList()
+        End Function
 
         Friend ReadOnly Property Main As MainDocumentPart
             Get

@@ -40,6 +40,30 @@ Namespace Exact.Common
         All
         Light
         Enduser
+        Normal
+        Helix
+        HRM
+        WMEnterprise
+        Users
+        UserOrRO
+        UserLicense
+        User
+        Technical
+        Supplementary
+        Registered
+        Professional
+        Pro
+        OTHERS_RELEASE
+        LimitedUser
+        Extended
+        Easyweb
+        EasyMenuClient
+        CandidateWithHRModule
+        Candidate
+        CRM
+        AppDataEntry
+        Anonymous
+        AllUsers
     End Enum
 
     Public Enum DateTimeFormat
@@ -63,6 +87,7 @@ Namespace Exact.Common
         ddMMMyyyy
         ddMMMyyyy_HHmm
         HHmm
+        DateOnly = 0
     End Enum
 
     Partial Public Class Language

@@ -37,6 +37,10 @@ Namespace Exact.Core
         ESpace
         PerCompany
         Solution
+        User_Global
+        Dossier
+        Corporate = 0
+        Resource = 2
     End Enum
 
     Partial Public Class LicenseInfo
@@ -213,7 +217,11 @@ Namespace Exact.Core
         Public Property Ref As String
 
         Public Sub Add(name As String, value As Object)
-            params.Add(New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", If(TypeOf value Is [Enum], Convert.ToInt64(value).ToString(), value.ToString()))))
+            If TypeOf value Is [Enum] Then value = Convert.ToInt64(value)
+            ' A name added again takes the new value in its place (a link built in a loop).
+            Dim item = New KeyValuePair(Of String, String)(name, If(value Is Nothing, "", value.ToString()))
+            Dim at = params.FindIndex(Function(p) String.Equals(p.Key, name, StringComparison.OrdinalIgnoreCase))
+            If at >= 0 Then params(at) = item Else params.Add(item)
         End Sub
 
         Public Overrides Function ToString() As String
@@ -248,6 +256,16 @@ Namespace Exact.Core
             Dim result As Integer
             Integer.TryParse(If(value, "").Trim().Replace(".", ""), result)
             Return result
+        End Function
+
+        Public Function ValidateInt(value As String, defaultValue As Object) As Object
+            Dim i As Integer
+            If Integer.TryParse(value, i) Then Return i
+            Return defaultValue
+        End Function
+
+        Public Function ValidateBoolean(value As String) As Boolean
+            Return value = "1" OrElse String.Equals(value, "true", StringComparison.OrdinalIgnoreCase) OrElse String.Equals(value, "on", StringComparison.OrdinalIgnoreCase)
         End Function
 
         Public Function ValidateInt32(value As String) As Integer

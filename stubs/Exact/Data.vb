@@ -57,6 +57,13 @@ Namespace Exact.Data
         [Default] = 64
         ' Terms of all languages: its callers read one column as a list.
         UseGlobalTerms = 2048 Or 1024
+        NoData = 32
+        Cursor = 32
+        ' The distinct values of the first column, as a list.
+        Distinct = 2048 Or 16384
+        LimitRowsNoCheck = 4
+        ParamProhibited = 8
+        NoPaging = 2048
     End Enum
 
     Public Enum JoinType
@@ -69,6 +76,9 @@ Namespace Exact.Data
         Left_Join = Left
         jtLeftOuter = Left
         LEFTOUTER = Left
+        JoinInner = 1
+        [Default] = 1
+        Standard = 1
     End Enum
 
     Public Enum Operators
@@ -100,6 +110,12 @@ Namespace Exact.Data
         Empty = 12
         IsNotEmpty = 13
         GreaterOrEqual = 14
+        NotInList = 11
+        eIsNotEqualTo = 3
+        Unequal = 3
+        NotEqualTo = 3
+        LessThanEqualTo = 15
+        GreaterThanEqualTo = 14
     End Enum
 
     ''' <summary>The web root of the host (out/web) and its database file App_Data/host.db.</summary>
@@ -333,7 +349,7 @@ Namespace Exact.Data
                 Return Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture)
             End If
             If TypeOf value Is Date Then Return "'" & CDate(value).ToString("yyyy-MM-dd HH:mm:ss") & "'"
-            Return "'" & value.ToString().Replace("'", "''") & "'"
+            Return "'" & TSql.GuidText(value).ToString().Replace("'", "''") & "'"
         End Function
 
         ''' <summary>A query of the top row (Top = 1) reads as that row.</summary>
@@ -469,6 +485,7 @@ Namespace Exact.Data
             If (options And EDLQueryOptions.ExistsCheck) <> 0 Then Return True
             If (options And EDLQueryOptions.SingleValue) <> 0 Then Return rows(0)(0)
             If (options And EDLQueryOptions.Row) <> 0 Then Return rows(0)
+            If (options And EDLQueryOptions.Distinct) = EDLQueryOptions.Distinct Then Return rows.Select(Function(r) r(0)).Distinct().ToArray()
             If (options And EDLQueryOptions.Record) <> 0 AndAlso rows.Count = 1 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
             If (options And EDLQueryOptions.FirstColumn) <> 0 Then Return rows.Select(Function(r) r(0)).ToArray()
             Dim columns = rows(0).Length
@@ -514,6 +531,7 @@ Namespace Exact.Data
         Private ReadOnly named As New Dictionary(Of String, Object)
 
         Public Sub New(conn As EDLConnection)
+            connection = conn
         End Sub
 
         Public Property Distinct As Boolean
@@ -539,7 +557,7 @@ Namespace Exact.Data
 
         Public Property Where As String
             Get
-                Return String.Join(" and ", wheres.Select(Function(w) "(" & w & ")"))
+                Return Inline(String.Join(" and ", wheres.Select(Function(w) "(" & w & ")")))
             End Get
             Set(value As String)
                 wheres.Clear() : If Not String.IsNullOrEmpty(value) Then wheres.Add(value)
@@ -643,8 +661,11 @@ Namespace Exact.Data
         End Sub
 
         Public Function ToSql() As String Implements ISqlBuilder.ToSql
-            Dim sql = "select " & If(Distinct, "distinct ", "") & If(selects.Count = 0, "*", [Select]) & " from " & String.Join(" ", froms).Replace(" , ", ", ")
-            If wheres.Count > 0 Then sql &= " where " & Where
+            ' A select of constants only (no table) has no from clause.
+            Dim fromText = String.Join(" ", froms).Replace(" , ", ", ")
+            Dim sql = "select " & If(Distinct, "distinct ", "") & If(selects.Count = 0, "*", [Select]) & If(fromText.Trim().Length = 0, "", " from " & fromText)
+            If wheres.Count > 0 Then sql &= " where " & String.Join(" and ", wheres.Select(Function(w) "(" & w & ")"))
+            If Not String.IsNullOrEmpty(GroupBy) Then sql &= " group by " & GroupBy
             If orders.Count > 0 Then sql &= " order by " & OrderedBy()
             If Top > 0 Then sql &= " limit " & Top
             Return sql
@@ -688,7 +709,7 @@ Namespace Exact.Data
         End Sub
 
         Public Function ToSql() As String Implements ISqlBuilder.ToSql
-            Return "insert into " & Table & " (" & String.Join(", ", columns.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", columns.Select(Function(c) "@P" & c.Number)) & ")"
+            Return "insert into " & Table & " (" & String.Join(", ", columns.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", columns.Select(Function(c) If(c.Number > 0, "@P" & c.Number, "@F" & -c.Number))) & ")"
         End Function
     End Class
 

@@ -133,6 +133,8 @@ Namespace Exact.Data
         End Sub
 
         Public Function ToSql() As String Implements ISqlBuilder.ToSql
+            ' With nothing to set, there is nothing to update.
+            If sets.Count = 0 Then Return "select 0 where 1 = 0"
             Return "update " & Table & " set " & String.Join(", ", sets) & If(String.IsNullOrEmpty(where.Where), "", " where " & where.Where)
         End Function
     End Class

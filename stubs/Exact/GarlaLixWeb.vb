@@ -36,12 +36,12 @@ Namespace Exact.Web.UI.Controls
         Public Property AutoPostBack As Boolean
     End Class
 
-    ''' <summary>A caption as plain text.</summary>
+    ''' <summary>A caption (or a value) as plain text.</summary>
     Partial Public Class Literal
         Inherits ExactControl
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
-            writer.Write("<span id=""" & ClientID & """ class=""Literal"">" & Enc(FullCaption()) & "</span>")
+            writer.Write("<span id=""" & ClientID & """ class=""Literal"">" & Enc(If(Value, FullCaption())) & "</span>")
         End Sub
     End Class
 
@@ -90,8 +90,8 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ListView
-        ''' <summary>Shows the list's new button.</summary>
-        Public Property ShowButton As Boolean
+        ''' <summary>Shows the list's buttons.</summary>
+        Public Property ShowButton As Boolean = True
 
     End Class
 

@@ -71,10 +71,7 @@ Namespace Exact.Repository
                     If d IsNot Nothing Then Props(n).Value = d
                 Next
             Next
-            For Each lookup In Registrations.Names("lookup", Entity)
-                Dim parts = lookup.Split({" "c}, 3, StringSplitOptions.RemoveEmptyEntries)
-                Props(parts(0)).Value = env.Connection.QueryUnsecure(parts(2), Props(parts(1)).Value, EDLQueryOptions.SingleValue)
-            Next
+            FillLookups()
             For Each p In Props.Values
                 p.Reset()
             Next
@@ -190,6 +187,11 @@ Namespace Exact.Web.UI.Page
     Public Enum DirtyCheck
         None
         Standard
+        Disabled = None
+        OFF = None
+        NoSave = None
+        dc_None = None
+        DoNotIncludeControls = None
     End Enum
 
     Partial Public Class Base
@@ -297,13 +299,14 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class ListView
-        Public Sub RowStartHeader()
+        Public Sub RowStartHeader(Optional index As Integer = 0)
             html.Append("<tr class=""Header"">")
         End Sub
 
         ''' <summary>A row that carries a key (data-key), as a picker's rows do.</summary>
         Public Sub RowStart(index As Integer, Optional attributes As String = "", Optional key As String = Nothing)
             html.Append("<tr data-key=""" & Enc(key) & """ " & attributes & ">")
+            rowCount += 1
         End Sub
 
         Public Sub RowCellSpace(Optional count As Integer = 1, Optional attributes As String = "")
@@ -331,9 +334,6 @@ Namespace Exact.Web.UI.Controls
             If value IsNot Nothing OrElse combo Is Nothing OrElse combo.AllowEmpty Then Return value
             Return combo.ListItems.Where(Function(i) i.ListItemStyle <> ListItemStyles.Group).Select(Function(i) i.Value).FirstOrDefault()
         End Function
-
-        ''' <summary>Errors that the page adds before the save; a save with errors is refused and shows them.</summary>
-        Public ReadOnly Property Errors As New List(Of String)
     End Class
 
 End Namespace

@@ -64,16 +64,18 @@ Namespace Exact.Repository
             Return Delete()
         End Function
 
-        ''' <summary>Runs the rules' validation of the props marked dirty; False with Errors filled when they refuse.</summary>
+        ''' <summary>Runs the rules' validation of the props, as a save does; False with Errors filled when they refuse.</summary>
         Public Function Validate() As Boolean
             Errors.Clear()
             PushProps()
             For Each erc In Rules.OfType(Of IErcValidate)()
-                For Each p In props.Values.Where(Function(x) x.Dirty)
+                For Each p In props.Values
                     If Not erc.Validate(p.Name) Then Errors.Add(If(erc.ValidationError(p.Name), p.Name))
                 Next
             Next
-            Return Errors.Count = 0
+            ' A refusal is thrown, as the callers (a validate button, the merge's document check) catch it.
+            If Errors.Count > 0 Then Throw New Exact.Common.FunctionalException(String.Join(vbCrLf, Errors))
+            Return True
         End Function
     End Class
 
@@ -199,7 +201,7 @@ Namespace Exact.Data
 
         Public ReadOnly Property SQL As String
             Get
-                Return ToSql()
+                Return Inline(ToSql())
             End Get
         End Property
 
@@ -211,7 +213,7 @@ Namespace Exact.Data
 
         Public Sub AppendWhereParameter(column As String)
             AppendWhereParameter(column, EDLDataType.String)
-            keyLookup = True
+            keyLookup = IsKeyColumn(column)
         End Sub
 
         Public Sub AppendWhere(column As String, op As Operators)
@@ -267,6 +269,7 @@ Namespace Exact.Data
                 Case Operators.IsNotEmpty : conditions.Add("(" & column & " is not null and " & column & " <> '')")
                 Case Operators.NotEqual : conditions.Add(column & " <> " & conn.Literal(value))
                 Case Operators.Like : conditions.Add(column & " like " & conn.Literal(value))
+                Case Operators.NotLike : conditions.Add(column & " not like " & conn.Literal(value))
                 Case Else : conditions.Add(column & " = " & conn.Literal(value))
             End Select
         End Sub

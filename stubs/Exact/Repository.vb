@@ -22,12 +22,15 @@ Namespace Exact.Repository
         Wait_Indefinite
         WriteNoWait
         LockDiscard
+        Restrict
+        Lock
     End Enum
 
     Public Enum EREditOptions
         None
         Normal
         EditOnly
+        EnsureNewVersion
     End Enum
 
     Partial Public Class Prop
@@ -161,7 +164,8 @@ Namespace Exact.Repository
 
         ''' <summary>Inserts or updates the entity's row; gives the values written by column.</summary>
         Private Function WriteColumns() As Dictionary(Of String, Object)
-            Dim written = columns.Where(Function(c) Not (isNew AndAlso props(c.Name).Value Is Nothing)).ToList()
+            ' A null is not written where the column's default applies: on a new row, and in a not-null column with a default.
+            Dim written = columns.Where(Function(c) Not ((isNew OrElse c.NotNull AndAlso c.HasDefault) AndAlso props(c.Name).Value Is Nothing)).ToList()
             Dim values = written.Select(Function(c) props(c.Name).Value).ToList()
             If isNew Then
                 env.Connection.ExecUnsecure("insert into " & Table & " (" & String.Join(", ", written.Select(Function(c) c.Name)) & ") values (" & String.Join(", ", written.Select(Function(c, i) "@P" & (i + 1))) & ")", values.ToArray())

@@ -14,6 +14,7 @@ Namespace Exact.Common
         WebAppSelmeRo
         w121_Action_to_sign_integration__AD_2_4
         Integration
+        LoA_Controls_access_for_all_employees
     End Enum
 
     Public Enum AlreTorAppTypes
@@ -70,6 +71,7 @@ Namespace Exact.Web.UI.Controls
     Public Enum ListScrollbar
         None
         Auto
+        Disabled
     End Enum
 
     Partial Public MustInherit Class BaseValidatedControl
@@ -102,7 +104,7 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public Class SearchButtons
-        Inherits ContainerControl
+        Inherits ButtonBar
     End Class
 
     Partial Public Class ListView

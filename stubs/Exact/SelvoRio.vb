@@ -86,6 +86,7 @@ Namespace Exact.Common
     Public Enum BCAction
         [New] = 0
         Modify = 1
+        Edit = 1
     End Enum
 
 End Namespace
@@ -208,6 +209,8 @@ Namespace Exact.Web.UI.Controls
         [Date] = 7
         [Boolean] = 10
         Valid = 11
+        Guid = 11
+        Numbers = 2
     End Enum
 
     Public Enum Sorting
@@ -297,8 +300,6 @@ Namespace Exact.Web.UI.Controls
     End Class
 
     Partial Public MustInherit Class ListControlBase
-        Public Property Layout As Orientation
-
         ''' <summary>The rows (value, caption) of a query as choices, read once the control is on its page.</summary>
         Protected Sub AddItems(sql As String)
             If String.IsNullOrEmpty(sql) Then Return

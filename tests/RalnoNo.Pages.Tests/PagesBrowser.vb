@@ -85,7 +85,9 @@ Public Class PagesBrowser
     Private Function Merged(pairs As String()) As List(Of KeyValuePair(Of String, String))
         Dim given As New List(Of KeyValuePair(Of String, String))
         For i = 0 To pairs.Length - 1 Step 2
-            given.Add(New KeyValuePair(Of String, String)(pairs(i), pairs(i + 1)))
+            ' A list's check box is named by its column's ID, as its list names it (List$cCheck).
+            Dim full = Regex.Match(Html, "name=""([^""]*\$" & Regex.Escape(pairs(i)) & ")""")
+            given.Add(New KeyValuePair(Of String, String)(If(Html.Contains("name=""" & pairs(i) & """") OrElse Not full.Success, pairs(i), full.Groups(1).Value), pairs(i + 1)))
         Next
         Dim names = New HashSet(Of String)(given.Select(Function(kv) kv.Key))
         Return FormFields().Where(Function(kv) Not names.Contains(kv.Key)).Concat(given).ToList()

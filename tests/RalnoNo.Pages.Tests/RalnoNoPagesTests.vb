@@ -156,7 +156,7 @@ Public Class RalnoNoPagesTests
         Assert.Empty(web.Messages())
 
         web.Get("RalnoNoDefinitionEnvVars.aspx?DefID=" & defID)
-        Dim vars = Regex.Matches(web.Html, "name=""cCheck"" value=""([^""]+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).Take(2).ToList()
+        Dim vars = Regex.Matches(web.Html, "name=""(?:\w+\$)?cCheck"" value=""([^""]+)""").Cast(Of Match).Select(Function(m) m.Groups(1).Value).Take(2).ToList()
         web.Post("cCheck", vars(0), "cCheck", vars(1))
 
         ' A list with its columns and a selection on the definition's column, and a chart with a series.
@@ -169,14 +169,19 @@ Public Class RalnoNoPagesTests
         Dim defColumn = Regex.Match(web.Html, "<option value=""([0-9a-f-]{36})"">res_id").Groups(1).Value
         Dim listColumn = Regex.Match(web.Html, "<option value=""([0-9a-f-]{36})"">ID").Groups(1).Value
         web.Post("BCAction", "Save", "DefColumnID", defColumn, "ListColumnID", listColumn)
+        Assert.Empty(web.Messages())
+        web.Get("RalnoNoDefinitionList.aspx?BCAction=1&ID=" & listID)
         Assert.Contains("res_id", web.Table("ListSelection"))
         web.Get("RalnoNoDefinitionChart.aspx?BCAction=2&DefID=" & defID)
         web.Post("ListID", listID)
         web.Post("BCAction", "Add", "ChartName", "RolesChart", "ListID", listID, "ChartType", "C", "LabelColumn", "Description", "ChartWidth", "400", "ChartHeight", "300")
         Assert.Empty(web.Messages())
-        web.Get("RalnoNoDefinitionChart.aspx?BCAction=1&ID=" & web.ID)
+        Dim chart = "RalnoNoDefinitionChart.aspx?BCAction=1&ID=" & web.ID
+        web.Get(chart)
         web.Get(web.Links("RalnoNoDefinitionChartSeries.aspx")(0))
         web.Post("BCAction", "Save", "ColumnAlias", "ID", "SeriesCaption", "Roles", "DisplayOrder", "1", "Color", "#FF0000")
+        Assert.Empty(web.Messages())
+        web.Get(chart)
         Assert.Contains("Roles", web.Table("ListSeries"))
 
         web.Get(card)
@@ -240,6 +245,24 @@ Public Class RalnoNoPagesTests
         Assert.Single(created)
         web.Get(created(0))
         Assert.Contains("letter.pdf", web.Html)
+    End Sub
+
+    <Fact>
+    Public Sub AReleasedDefinitionDownloadsItsDocumentAsPdf()
+        SetDocumentTypes()
+        Dim defID = ReleasedDefinition("Pdf letter", "SELECT res_id, fullname", "FROM humres", "fullname")
+        Dim card = web.Url
+        SetStatus("D")
+        web.Get("RalnoNoDefinitionOutputFormat.aspx?BCAction=2&DefID=" & defID)
+        web.Post("BCAction", "Edit", "Format", "1")
+        web.Get(card)
+        SetStatus("T")
+        SetStatus("R")
+        ' A released run converts the merged document into the format (again after the combined run).
+        web.Get("RalnoNoGenerate.aspx?DefinitionID=" & defID)
+        Generate("rblOutput", "1")
+        Assert.Contains("Pdf letter.pdf", web.Header("Content-Disposition"))
+        Assert.Contains("(Dear Administrator) Tj", web.Html)
     End Sub
 
     <Fact>

@@ -19,24 +19,74 @@ Namespace Exact.Web.UI.Controls
         Header = Group
         Disabled = Group
         Bold = Group
+        ListHeader = Group
+        Item = 2
+        Italic = 2
     End Enum
 
     Public Enum BCDataSourceAction
+        ' 0 starts a new record, 1 opens one and 2 starts a new child record (the BCAction of a link);
+        ' posted, or set by the page, an action's kind (save, save and new, delete) is in BCDataSource.KindOf.
         [New] = 0
         SetActive = 1
-        Browse = 2
+        Browse = 1
         Save = 3
         SaveNew = 4
         Delete = 5
+        NoData = 0
+        dsa_none = 0
+        ActionNone = 0
+        None = 0
+        Start = 2
+        NewRecord = 2
+        DoNothing = 2
+        Undefined = 2
         Add = 0
-        View = 1
         DataInsert = 0
-        InsertNew = 0
-        None = [New]
-        Edit = SetActive
-        Insert = Save
-        Update = Save
+        Change = 1
+        bca_Update = 1
+        Open = 1
+        Read = 1
+        ActionEdit = 1
+        View = 1
+        Edit = 1
+        AddNoReset = 6
         Copy = 7
+        ActionCopy = 7
+        SaveAsNoReset = 8
+        SaveAs = 10
+        Authorize = 11
+        Update = Save
+        bdcEdit = Save
+        Insert = 14
+        bdcNew = 14
+        InsertNew = 15
+        WizardComplete = 16
+        WizardInsert = 17
+        ApplyDirtyData = 18
+        InsertData = 19
+        RefreshData = 20
+        DeleteData = 21
+        ReturnData = 22
+        ReallyDelete = 23
+        Refresh = 24
+        SaveOpen = 25
+        SaveCancel = 26
+        Cancel = 27
+        Clear = 29
+        RestoreClear = 30
+        UndoDelete = 31
+        [Select] = 32
+        PrintPreview = 33
+        Print = 34
+        FilterSelect = 35
+        NewCopy = 36
+        Placeholder = 37
+        ActionSave = 38
+        AssignUpdate = 39
+        AssignInsert = 40
+        bca_Insert = 41
+        bca_InsertFirstActionVersion = 42
     End Enum
 
     Public Enum ListViewMode
@@ -65,8 +115,10 @@ Namespace Exact.Web.UI.Controls
     Partial Public MustInherit Class ExactControl
         Inherits WebControl
 
+        ''' <summary>The host's controls keep no view state: they show what the page sets on each request.</summary>
         Public Sub New()
             MyBase.New(HtmlTextWriterTag.Div)
+            EnableViewState = False
         End Sub
 
         Public Property Caption As String
@@ -84,6 +136,8 @@ Namespace Exact.Web.UI.Controls
 
         Protected Shared Function Enc(value As Object) As String
             If value Is Nothing OrElse TypeOf value Is DBNull Then Return ""
+            ' An enum value is written as its number, as CStr writes it.
+            If TypeOf value Is [Enum] Then Return CStr(value)
             Return HttpUtility.HtmlEncode(value.ToString())
         End Function
 
@@ -151,6 +205,7 @@ Namespace Exact.Web.UI.Controls
     Partial Public Class HeaderButton
         Inherits ExactControl
 
+        ''' <summary>A link when it has a URL or a click script; otherwise nothing is shown.</summary>
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             Dim js = If(String.IsNullOrEmpty(navigateURL), OnClick, "location.href='" & HttpUtility.JavaScriptStringEncode(navigateURL) & "'")
             If Not String.IsNullOrEmpty(js) Then writer.Write("<button type=""button"" id=""" & ClientID & """ onclick=""" & HttpUtility.HtmlAttributeEncode(js) & """>" & Enc(If(Caption, ID)) & "</button> ")
@@ -203,7 +258,9 @@ Namespace Exact.Web.UI.Controls
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             Dim js As String
-            If Not String.IsNullOrEmpty(navigateURL) Then
+            If Not String.IsNullOrEmpty(OnClick) Then
+                js = OnClick
+            ElseIf Not String.IsNullOrEmpty(navigateURL) Then
                 js = "location.href='" & HttpUtility.JavaScriptStringEncode(navigateURL) & "'"
             ElseIf Not String.IsNullOrEmpty(Action) Then
                 js = "SysSet('BCAction','" & Action & "');SysSubmit()"
@@ -241,6 +298,10 @@ Namespace Exact.Web.UI.Controls
             SuccessInfo = Information
             InfoBox = Information
             Info = Information
+            Standard = [Error]
+            Exclamation = Warning
+            AlertBox = Alert
+            Messages = Information
         End Enum
 
         Partial Public Class ErrorList
@@ -248,7 +309,11 @@ Namespace Exact.Web.UI.Controls
 
             Public Overloads Sub Add(message As String, Optional isHtml As Boolean = False)
                 MyBase.Add(message)
+                If isHtml Then Html.Add(message)
             End Sub
+
+            ''' <summary>The messages given as HTML (shown as such).</summary>
+            Public ReadOnly Property Html As New HashSet(Of String)
         End Class
 
         Public ReadOnly Property Errors As New ErrorList
@@ -258,7 +323,7 @@ Namespace Exact.Web.UI.Controls
             If Errors.Count = 0 Then Return
             writer.Write("<div id=""" & ClientID & """ class=""BCErrorMessages " & Mode.ToString() & """>")
             For Each e In Errors
-                writer.Write("<div>" & Enc(e) & "</div>")
+                writer.Write("<div>" & If(Errors.Html.Contains(e), e, Enc(e)) & "</div>")
             Next
             writer.Write("</div>")
         End Sub
@@ -280,7 +345,8 @@ Namespace Exact.Web.UI.Controls
                 ' A field that the page makes and fills while it loads keeps its value when the form did not hold it yet.
                 If Value IsNot Nothing AndAlso Page.Request.Form(UniqueID) Is Nothing Then Return
                 LoadPosted()
-            ElseIf Page IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.Request.QueryString(ID)) Then
+            ElseIf Page IsNot Nothing AndAlso ID IsNot Nothing AndAlso Not String.IsNullOrEmpty(Page.Request.QueryString(ID)) Then
+                ' A field takes its first value from the query parameter of its name.
                 Value = Page.Request.QueryString(ID)
             ElseIf ValidationDefault IsNot Nothing Then
                 Value = ValidationDefault
@@ -570,7 +636,7 @@ Namespace Exact.Web.UI.Controls
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$sort"" value=""" & Enc(SortColumn) & """/>")
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$desc"" value=""" & If(SortDescending, "1", "") & """/>")
             writer.Write("<input type=""hidden"" name=""" & UniqueID & "$page"" value=""" & Paging.PageNumber & """/>")
-            For Each b In Controls.OfType(Of Button)()
+            For Each b In Controls.OfType(Of Button)().Where(Function(x) ShowButton)
                 b.RenderControl(writer)
             Next
             If Not String.IsNullOrEmpty(Caption) AndAlso Not HideCaption Then writer.Write("<div class=""ListViewCaption"">" & Enc(Caption) & "</div>")
@@ -619,29 +685,38 @@ Namespace Exact.Web.UI.Controls
         ''' <summary>The ID of the BCErrorMessages control that shows the save errors.</summary>
         Public Property ErrorMessages As String
 
+        ''' <summary>The action of the link that opened the card (BCAction, by number or name).</summary>
         Public ReadOnly Property StartAction As BCDataSourceAction
             Get
-                Return If(Page.Request.QueryString("BCAction") = "0", BCDataSourceAction.New, BCDataSourceAction.SetActive)
+                Dim a As BCDataSourceAction
+                If [Enum].TryParse(Page.Request.QueryString("BCAction"), True, a) Then Return a
+                Return If(String.IsNullOrEmpty(Page.Request.QueryString("ID")), BCDataSourceAction.New, BCDataSourceAction.SetActive)
             End Get
         End Property
 
-        Public ReadOnly Property Action As BCDataSourceAction
+        ''' <summary>The action of this request: the one the page sets, else the posted one, else the start action.</summary>
+        Public Property Action As BCDataSourceAction
             Get
+                If actionSet.HasValue Then Return actionSet.Value
                 Dim posted = If(Page.IsPostBack, Page.Request.Form("BCAction"), Nothing)
                 Dim a As BCDataSourceAction
-                If Not String.IsNullOrEmpty(posted) AndAlso [Enum].TryParse(posted, a) Then Return a
+                If Not String.IsNullOrEmpty(posted) AndAlso [Enum].TryParse(posted, True, a) Then Return a
                 Return StartAction
             End Get
+            Set(value As BCDataSourceAction)
+                actionSet = value
+            End Set
         End Property
 
         Public ReadOnly Property BusinessComponent As BusinessComponent
             Get
+                EnsureComponent()
                 Return component
             End Get
         End Property
 
         Public Function Prop(name As String) As Prop
-            If component Is Nothing Then component = New BusinessComponent(Env, Entity)
+            EnsureComponent()
             Return component.Prop(name)
         End Function
 
@@ -651,13 +726,14 @@ Namespace Exact.Web.UI.Controls
             End Get
         End Property
 
+        ''' <summary>The page's input controls bound to a prop (by DataField, else by ID), with the prop's name.</summary>
         Private Function Fields() As IEnumerable(Of BaseValidatedControl)
             Return component.PropNames.Select(Function(n) TryCast(FindField(Page, n), BaseValidatedControl)).Where(Function(c) c IsNot Nothing).ToList()
         End Function
 
         Private Shared Function FindField(root As Control, id As String) As Control
             For Each c As Control In root.Controls
-                If String.Equals(c.ID, id, StringComparison.OrdinalIgnoreCase) AndAlso TypeOf c Is BaseValidatedControl Then Return c
+                If TypeOf c Is BaseValidatedControl AndAlso String.Equals(If(CType(c, BaseValidatedControl).DataField, c.ID), id, StringComparison.OrdinalIgnoreCase) Then Return c
                 Dim found = FindField(c, id)
                 If found IsNot Nothing Then Return found
             Next
@@ -665,54 +741,51 @@ Namespace Exact.Web.UI.Controls
         End Function
 
         Public Sub Apply()
-            component = New BusinessComponent(Env, Entity)
-            Dim key = If(Page.IsPostBack, Page.Request.Form("BCKey"), Page.Request.QueryString("ID"))
-            If String.IsNullOrEmpty(key) OrElse (Not Page.IsPostBack AndAlso StartAction = BCDataSourceAction.New) Then
-                component.AddNew(Nothing, Nothing)
-                For Each name In Page.Request.QueryString.AllKeys.Where(Function(k) k IsNot Nothing AndAlso k <> "ID" AndAlso component.HasProp(k))
-                    component.Prop(name).Value = Page.Request.QueryString(name)
-                Next
-            ElseIf Not component.Edit(key, ERLockMode.Updating) Then
-                component.AddNew(Nothing, Nothing)
-            End If
+            EnsureComponent()
             If Not Page.IsPostBack Then
                 For Each f In Fields()
-                    f.Value = NewValue(f, component.Prop(f.ID).Value)
+                    f.Value = NewValue(f, component.Prop(If(f.DataField, f.ID)).Value)
                 Next
                 RaiseEvent AfterEdit(Me, EventArgs.Empty)
                 Return
             End If
             For Each f In Fields()
-                component.Prop(f.ID).Value = f.Value
+                ' A field counts when it is shown now or its value came with the post (it was shown
+                ' when the form was sent, although the page makes it visible only after Apply).
+                If f.Enabled AndAlso Not f.ReadOnly AndAlso (f.Visible OrElse Page.Request.Form(f.UniqueID) IsNot Nothing) Then
+                    component.Prop(If(f.DataField, f.ID)).Value = Typed(f.Value, component.Prop(If(f.DataField, f.ID)).BasicType)
+                End If
             Next
-            Select Case Action
+            component.FillLookups()
+            ' An action saves or deletes when it was posted or set by the page (not as the link's start action), on a page that is not read-only.
+            Dim given = actionSet.HasValue OrElse Not String.IsNullOrEmpty(Page.Request.Form("BCAction"))
+            Select Case If(given AndAlso Not PageReadOnly, KindOf(Action), BCDataSourceAction.New)
                 Case BCDataSourceAction.Save, BCDataSourceAction.SaveNew
                     Dim args As New UpdateEventArgs
                     RaiseEvent BeforeUpdate(Me, args)
                     If args.Cancel OrElse Errors.Count > 0 Then ShowErrors(Errors) : Return
                     Dim wasNew = component.IsNewRecord
+                    component.Copying = Not wasNew AndAlso component.HasProp("CopyToID") AndAlso component.Prop("CopyToID").Value IsNot Nothing
                     If Not component.Update() Then
                         ShowErrors(component.Errors)
                         Return
                     End If
+                    component.FillLookups()
                     RaiseEvent AfterUpdate(Me, EventArgs.Empty)
                     Dim others = String.Concat(Page.Request.QueryString.AllKeys.Where(Function(k) k IsNot Nothing AndAlso k <> "ID" AndAlso k <> "BCAction").Select(Function(k) "&" & k & "=" & HttpUtility.UrlEncode(Page.Request.QueryString(k))))
-                    If Action = BCDataSourceAction.SaveNew Then
+                    If KindOf(Action) = BCDataSourceAction.SaveNew Then
                         Page.Response.Redirect(Page.Request.Path & "?BCAction=0" & others, False)
                     ElseIf wasNew Then
                         Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()) & others, False)
                     End If
                 Case BCDataSourceAction.Delete
                     component.Delete()
-                    Page.Response.Redirect(If(ListPage, "~/"), False)
+                    If Not String.IsNullOrEmpty(ListPage) Then Page.Response.Redirect(ListPage, False)
             End Select
         End Sub
 
         Private Sub ShowErrors(errors As IEnumerable(Of String))
-            Dim target = TryCast(If(String.IsNullOrEmpty(ErrorMessages), Nothing, NamingContainer.FindControl(ErrorMessages)), BCErrorMessages)
-            For Each e In errors
-                If target IsNot Nothing Then target.Errors.Add(e) Else Page.Response.Write(Enc(e))
-            Next
+            Me.Errors.AddRange(errors)
         End Sub
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)

@@ -12,6 +12,7 @@ Namespace Exact.Web.UI.Page
         Public Enum BCActions
             bcaNew = 0
             bcaView = 1
+            Edit = 1
         End Enum
 
         Public Enum Checkmark
@@ -25,6 +26,7 @@ Namespace Exact.Web.UI.Page
             rcChecked
             Custom
             Checked
+            [True]
         End Enum
 
         Protected env As Environment

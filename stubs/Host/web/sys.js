@@ -32,6 +32,7 @@ function SysInputOnBlur(el) { }
 function SysInputOnFocus(el) { }
 function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit(); }
 function ResizeColumnLayout() { }
+function OpenModalWindow(url, width, height) { window.open(url, '_blank', 'width=' + Math.round(width) + ',height=' + Math.round(height)); }
 function SysAlert(type, text) { alert(text.replace(/\\r\\n/g, '\n')); }
 // The few jQuery calls that the add-ons make: $('#id').insertBefore($('selector')), once the page is read.
 function $(selector) {
