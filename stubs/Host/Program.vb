@@ -196,6 +196,14 @@ Public Class Worker
         Return headers.Where(Function(h) GetKnownRequestHeaderIndex(h.Key) < 0).Select(Function(h) {h.Key, h.Value}).ToArray()
     End Function
 
+    ''' <summary>The port that the request came to, as its Host header names it (a page's own URL carries it).</summary>
+    Public Overrides Function GetLocalPort() As Integer
+        Dim host As String = Nothing
+        Dim port As Integer
+        If headers.TryGetValue("Host", host) AndAlso Integer.TryParse(host.Substring(host.LastIndexOf(":"c) + 1), port) Then Return port
+        Return MyBase.GetLocalPort()
+    End Function
+
     Public Overrides Function GetPreloadedEntityBody() As Byte()
         Return body
     End Function
