@@ -557,12 +557,17 @@ Namespace Exact.Data
 
         Public Property Where As String
             Get
-                Return Inline(String.Join(" and ", wheres.Select(Function(w) "(" & w & ")")))
+                Return Inline(Conditions())
             End Get
             Set(value As String)
                 wheres.Clear() : If Not String.IsNullOrEmpty(value) Then wheres.Add(value)
             End Set
         End Property
+
+        ''' <summary>The where conditions joined, with their parameters still named.</summary>
+        Private Function Conditions() As String
+            Return String.Join(" and ", wheres.Select(Function(w) "(" & w & ")"))
+        End Function
 
         Public Property OrderBy As String
             Get
@@ -664,7 +669,7 @@ Namespace Exact.Data
             ' A select of constants only (no table) has no from clause.
             Dim fromText = String.Join(" ", froms).Replace(" , ", ", ")
             Dim sql = "select " & If(Distinct, "distinct ", "") & If(selects.Count = 0, "*", [Select]) & If(fromText.Trim().Length = 0, "", " from " & fromText)
-            If wheres.Count > 0 Then sql &= " where " & String.Join(" and ", wheres.Select(Function(w) "(" & w & ")"))
+            If wheres.Count > 0 Then sql &= " where " & Conditions()
             If Not String.IsNullOrEmpty(GroupBy) Then sql &= " group by " & GroupBy
             If orders.Count > 0 Then sql &= " order by " & OrderedBy()
             If Top > 0 Then sql &= " limit " & Top

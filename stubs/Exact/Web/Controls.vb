@@ -205,7 +205,7 @@ Namespace Exact.Web.UI.Controls
     Partial Public Class HeaderButton
         Inherits ExactControl
 
-        ''' <summary>A link when it has a URL or a click script; otherwise nothing is shown.</summary>
+        ''' <summary>A button when it has a URL or a click script; otherwise nothing is shown.</summary>
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             Dim js = If(String.IsNullOrEmpty(navigateURL), OnClick, "location.href='" & HttpUtility.JavaScriptStringEncode(navigateURL) & "'")
             If Not String.IsNullOrEmpty(js) Then writer.Write("<button type=""button"" id=""" & ClientID & """ onclick=""" & HttpUtility.HtmlAttributeEncode(js) & """>" & Enc(If(Caption, ID)) & "</button> ")
@@ -763,11 +763,11 @@ Namespace Exact.Web.UI.Controls
                 Case BCDataSourceAction.Save, BCDataSourceAction.SaveNew
                     Dim args As New UpdateEventArgs
                     RaiseEvent BeforeUpdate(Me, args)
-                    If args.Cancel OrElse Errors.Count > 0 Then ShowErrors(Errors) : Return
+                    If args.Cancel OrElse Errors.Count > 0 Then Return
                     Dim wasNew = component.IsNewRecord
                     component.Copying = Not wasNew AndAlso component.HasProp("CopyToID") AndAlso component.Prop("CopyToID").Value IsNot Nothing
                     If Not component.Update() Then
-                        ShowErrors(component.Errors)
+                        Errors.AddRange(component.Errors)
                         Return
                     End If
                     component.FillLookups()
@@ -782,10 +782,6 @@ Namespace Exact.Web.UI.Controls
                     component.Delete()
                     If Not String.IsNullOrEmpty(ListPage) Then Page.Response.Redirect(ListPage, False)
             End Select
-        End Sub
-
-        Private Sub ShowErrors(errors As IEnumerable(Of String))
-            Me.Errors.AddRange(errors)
         End Sub
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
