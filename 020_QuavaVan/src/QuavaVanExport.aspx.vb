@@ -1,6 +1,5 @@
 Imports QuavaVan.General
 Imports QuavaVan.General.Models
-Imports GarlaTor.General.Models
 Imports QuavaVan.General.Queries
 Imports Exact.Common
 Imports Exact.Core

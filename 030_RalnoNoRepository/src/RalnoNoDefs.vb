@@ -8,7 +8,7 @@ Imports RalnoNo.General.Enums
 Imports System.Data.OleDb
 Imports Exact.Data.Oracle
 Imports Exact.Data.SQLServer
-Imports RalnoNo.General.DataHelper
+Imports RalnoNo.Repository.DataHelper
 Imports System.Text
 Imports System.Text.RegularExpressions
 Imports Exact.Core
