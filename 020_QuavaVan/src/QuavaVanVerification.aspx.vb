@@ -327,7 +327,7 @@ Public Class QuavaVanVerification
                     ' still written back below.
                     If lookupSucceed Then
                         For Each t As Orbis.Models.Folder In orbisTasks
-                            ShowOrbisTasks(t, t.Name, selectedTaskID, ActionDataObject)
+                            ShowOrbisTasks(t, "", selectedTaskID, ActionDataObject)
                         Next
                     End If
 

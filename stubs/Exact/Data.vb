@@ -209,7 +209,7 @@ Namespace Exact.Data
         Public Shared Function ToSqlite(sql As String) As String
             Dim definition = ProcedureDefinition(sql)
             If definition IsNot Nothing Then Return definition
-            sql = MoreForms(sql)
+            sql = MoreForms(ClrForms(sql))
             For Each r In Rules
                 sql = r.Pattern.Replace(sql, r.Replacement)
             Next

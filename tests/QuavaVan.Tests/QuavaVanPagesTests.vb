@@ -125,7 +125,7 @@ Public Class QuavaVanPagesTests
     Public Sub TheOrbisServerIsKeptEncryptedTestedAndAnOrbisRuleQueuesItsTaskOnSave()
         Dim store = IO.Path.Combine(HostSession.WebRoot, "App_Data", "orbis", "test-" & Guid.NewGuid().ToString("N") & ".xml")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(store))
-        IO.File.WriteAllText(store, "<TaskServer><User Name=""bpa"" Password=""pw"" /><Folder Name=""Requests""><Task ID=""7"" Name=""Archive request"" Disabled=""false""><Variable Name=""Request"" Value="""" Flags=""1"" /><Variable Name=""Result"" Value="""" Flags=""2"" /></Task></Folder></TaskServer>")
+        IO.File.WriteAllText(store, "<TaskServer><User Name=""bpa"" Password=""pw"" /><Folder Name=""Requests""><Task ID=""7"" Name=""Archive request"" Disabled=""false""><Variable Name=""Request"" Value="""" Flags=""1"" /><Variable Name=""Result"" Value="""" Flags=""2"" /></Task><Folder Name=""Invoices"" /></Folder></TaskServer>")
         Dim server = IO.Path.GetFileNameWithoutExtension(store)
         Try
             web.Get("QuavaVanSettings.ascx")
@@ -142,6 +142,8 @@ Public Class QuavaVanPagesTests
             web.Get("QuavaVanVerification.aspx?BCAction=0")
             web.Post(rule)
             Assert.Contains(">Archive request<", web.Html)
+            Assert.Contains("<option disabled>Requests</option>", web.Html)
+            Assert.Contains("<option disabled>Requests / Invoices</option>", web.Html)
             Assert.Equal({"Param1"}, Values(web.Html, "<input type=""text"" id=""(Param\d)"""))
             rule("BCAction") = "Save"
             rule("Param1") = "@Description"

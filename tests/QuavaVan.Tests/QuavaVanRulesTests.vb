@@ -32,6 +32,19 @@ Public Class QuavaVanRulesTests
     End Sub
 
     <Fact>
+    Public Sub TheSettingsPagesScriptInstallsTheSqlFunctionsAgainAndARuleCallsThem()
+        ' Its check lines, as its comments expect them; a second run drops what the first made.
+        Assert.Equal({"1", "0", "123 456", "abc#xyz", "1", "0"}, RunSettingsScript(web))
+        Assert.Equal({"1", "0", "123 456", "abc#xyz", "1", "0"}, RunSettingsScript(web))
+        NewRule(web, "Description", "Mail", "Criteria", "dbo.fnAlreTorIsValidEmail(@Description) = 0", "Message", "Not an address: @Description")
+        SaveRequest(web, "ann..x@mail.com")
+        Assert.Equal({"Easy Verify Demo Mode - Not an address: ann..x@mail.com"}, web.Messages())
+        SaveRequest(web, "ann@mail.example.com")
+        Assert.Empty(web.Messages())
+        Assert.Equal({"ann@mail.example.com"}, Query("select Description from Absences").Cast(Of String))
+    End Sub
+
+    <Fact>
     Public Sub InDemoModeOnlyTheFirstRuleThatAppliesRuns()
         NewRule(web, "Description", "Shown first", "PageID", EmployeePage, "MessageTiming", "D", "SortOrder", "2", "Message", "Second")
         NewRule(web, "Description", "Not on display", "MessageTiming", "S", "SortOrder", "1", "Message", "Save only")

@@ -27,6 +27,36 @@ Friend Module Web
         web.Post(form)
     End Sub
 
+    ''' <summary>
+    ''' Runs the SQL script that the settings page shows through the SQL Server stand-in, batch by batch
+    ''' at its GO lines as a client tool does; the first column of each result set.
+    ''' </summary>
+    Friend Function RunSettingsScript(web As HostSession) As List(Of String)
+        web.Get("QuavaVanSettings.ascx")
+        Dim script = HttpUtility.HtmlDecode(Regex.Match(web.Html, "<textarea[^>]*>(.*?)</textarea>", RegexOptions.Singleline).Groups(1).Value)
+        Dim server = SqlServer.TdsServer.Start(0)
+        Dim results As New List(Of String)
+        Try
+            Using cn As New System.Data.SqlClient.SqlConnection("Server=127.0.0.1," & server.Port & ";Database=host;User Id=sa;Password=x;")
+                cn.Open()
+                For Each batch In Regex.Split(script, "^\s*GO\s*$", RegexOptions.Multiline Or RegexOptions.IgnoreCase).Where(Function(b) b.Trim() <> "")
+                    Using r = New System.Data.SqlClient.SqlCommand(batch, cn).ExecuteReader()
+                        Do
+                            Dim rows As New List(Of String)
+                            Do While r.Read()
+                                rows.Add(CStr(r(0)))
+                            Loop
+                            If r.FieldCount > 0 Then results.Add(String.Join(" ", rows))
+                        Loop While r.NextResult()
+                    End Using
+                Next
+            End Using
+        Finally
+            server.Stop()
+        End Try
+        Return results
+    End Function
+
     Friend Function Query(sql As String) As Object()
         Return CType(New Exact.Core.Environment().Connection.QueryUnsecure(sql, Nothing, Exact.Data.EDLQueryOptions.FirstColumn), Object())
     End Function

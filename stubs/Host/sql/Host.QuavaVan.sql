@@ -1,8 +1,11 @@
 -- Stand-in for the host tables and rows that QuavaVan (Easy Verify) reads: the stored procedures of
--- the database (SQL Server's catalog, with its sp_configure), the groups, components, props and
--- basic types of the business components, and the allowed codes of the rules' fields (DDTests).
+-- the database (SQL Server's catalog, with its sp_configure) and its CLR assemblies and functions,
+-- the groups, components, props and basic types of the business components, and the allowed codes
+-- of the rules' fields (DDTests).
 create table HostProcedures (Name nvarchar(128) not null primary key, Body nvarchar(max) not null);
 create table HostProcedureParameters (ProcedureName nvarchar(128) not null, Name nvarchar(128) not null, Position int not null, DataType nvarchar(128) not null, MaxLength int null, Mode nvarchar(10) not null);
+create table HostAssemblies (Name nvarchar(128) collate nocase not null primary key, Path nvarchar(max) not null);
+create table HostFunctions (Name nvarchar(128) collate nocase not null primary key, AssemblyName nvarchar(128) collate nocase not null, ClassName nvarchar(256) not null, Method nvarchar(128) not null, Columns nvarchar(max) null);
 GO
 create procedure sp_configure @configname nvarchar(35) as
 select @configname as name, 0 as minimum, 1 as maximum, 0 as config_value, 0 as run_value;
