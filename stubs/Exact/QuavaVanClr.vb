@@ -40,24 +40,25 @@ Namespace Exact.Data
                 If(m.Groups(2).Success, Quote(String.Join(",", SplitOutside(m.Groups(2).Value, ","c).Select(Function(c) c.Split(" "c)(0).Trim("["c, "]"c)))), "null") & ");")
         End Function
 
-        ''' <summary>dbo.name( of a function in HostFunctions: clr_function('path', 'class', 'method', ...; a table function as a subquery of its rows.</summary>
+        ''' <summary>dbo.name( of a function in HostFunctions (not one of the schemas'): clr_function('path', 'class', 'method', ...; a table function as a subquery of its rows.</summary>
         Private Shared Function ClrCalls(sql As String) As String
-            If Not FunctionCall.IsMatch(sql) OrElse Not IO.File.Exists(HostDatabase.FilePath) Then Return sql
-            Dim functions As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
+            Dim calls = FunctionCall.Matches(sql).Cast(Of Match).Where(Function(c) Not Functions().ContainsKey(c.Groups(1).Value)).ToList()
+            If calls.Count = 0 OrElse Not IO.File.Exists(HostDatabase.FilePath) Then Return sql
+            Dim known As New Dictionary(Of String, String())(StringComparer.OrdinalIgnoreCase)
             Using cn As New SqliteConnection(HostDatabase.ConnectionString(HostDatabase.FilePath))
                 cn.Open()
                 Using cmd = cn.CreateCommand()
                     cmd.CommandText = "select f.Name, a.Path, f.ClassName, f.Method, f.Columns from HostFunctions f join HostAssemblies a on a.Name = f.AssemblyName"
                     Using r = cmd.ExecuteReader()
                         Do While r.Read()
-                            functions(r.GetString(0)) = {r.GetString(1), r.GetString(2), r.GetString(3), If(r.IsDBNull(4), Nothing, r.GetString(4))}
+                            known(r.GetString(0)) = {r.GetString(1), r.GetString(2), r.GetString(3), If(r.IsDBNull(4), Nothing, r.GetString(4))}
                         Loop
                     End Using
                 End Using
             End Using
             ' From the last call to the first, so that a call inside another one's arguments is done first.
-            For Each m In FunctionCall.Matches(sql).Cast(Of Match).Reverse().Where(Function(c) functions.ContainsKey(c.Groups(1).Value))
-                Dim f = functions(m.Groups(1).Value)
+            For Each m In calls.AsEnumerable().Reverse().Where(Function(c) known.ContainsKey(c.Groups(1).Value))
+                Dim f = known(m.Groups(1).Value)
                 Dim head = "clr_function(" & Quote(f(0)) & ", " & Quote(f(1)) & ", " & Quote(f(2)) & If(Regex.IsMatch(sql.Substring(m.Index + m.Length), "^\s*\)"), "", ", ")
                 If f(3) Is Nothing Then
                     sql = sql.Substring(0, m.Index) & head & sql.Substring(m.Index + m.Length)
