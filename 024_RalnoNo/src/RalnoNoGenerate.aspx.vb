@@ -1207,7 +1207,7 @@ Partial Public Class RalnoNoGenerate
 							Qb.AppendFrom("Attachments att")
                             Qb.AppendWhere("att.Entity", oDocumentEntry.ID)
 
-                            Dim DocID = conn.Query(Qb)
+                            Dim DocID = conn.Query(Qb, Nothing, EDLQueryOptions.Record)
                             If DocID IsNot Nothing Then
                                 Dim sWhiteSpace = "&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;&nbsp;"
 

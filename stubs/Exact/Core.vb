@@ -136,10 +136,11 @@ Namespace Exact.Core
             Return IsAdmin
         End Function
 
-        Public Function ParseNumber(value As Object) As Double
+        ''' <summary>The number in a text; Nothing when there is none (an absent value or no number).</summary>
+        Public Function ParseNumber(value As Object) As Object
             Dim d As Double
             If value IsNot Nothing AndAlso Double.TryParse(value.ToString(), System.Globalization.NumberStyles.Any, System.Globalization.CultureInfo.InvariantCulture, d) Then Return d
-            Return 0
+            Return Nothing
         End Function
 
         Public Function FormatDateTime(value As Object, Optional format As Exact.Common.DateTimeFormat = Exact.Common.DateTimeFormat.Date) As String

@@ -427,7 +427,16 @@ Namespace Exact.Data
             End Using
         End Sub
 
+        ''' <summary>Runs a statement; a missing table is SQL Server's error 208 ("Invalid object name"), as the host reports it.</summary>
         Private Function Run(sql As String, parameters As Dictionary(Of String, Object), options As EDLQueryOptions, isQuery As Boolean) As Object
+            Try
+                Return RunSql(sql, parameters, options, isQuery)
+            Catch ex As SqliteException When ex.Message.Contains("no such table")
+                Throw New EDLException(208, ex.Message)
+            End Try
+        End Function
+
+        Private Function RunSql(sql As String, parameters As Dictionary(Of String, Object), options As EDLQueryOptions, isQuery As Boolean) As Object
             Dim special As Object = Nothing
             If TransactionStatement(sql, special) Then Return special
             If DescribeStatement(sql, special) Then Return special
@@ -479,12 +488,13 @@ Namespace Exact.Data
                     If TypeOf values(k) Is Boolean Then values(k) = If(CBool(values(k)), 1, 0)
                 Next
                 rows.Add(values)
-                If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.Row Or EDLQueryOptions.ExistsCheck)) <> 0 Then Exit Do
+                ' One row, but a one-column result of Row (32) is that column's list, as its callers read it.
+                If (options And (EDLQueryOptions.SingleValue Or EDLQueryOptions.ExistsCheck)) <> 0 OrElse ((options And EDLQueryOptions.Row) <> 0 AndAlso values.Length > 1) Then Exit Do
             Loop
             If rows.Count = 0 Then Return Nothing
             If (options And EDLQueryOptions.ExistsCheck) <> 0 Then Return True
             If (options And EDLQueryOptions.SingleValue) <> 0 Then Return rows(0)(0)
-            If (options And EDLQueryOptions.Row) <> 0 Then Return rows(0)
+            If (options And EDLQueryOptions.Row) <> 0 Then Return If(rows(0).Length = 1, rows.Select(Function(r) r(0)).ToArray(), rows(0))
             If (options And EDLQueryOptions.Distinct) = EDLQueryOptions.Distinct Then Return rows.Select(Function(r) r(0)).Distinct().ToArray()
             If (options And EDLQueryOptions.Record) <> 0 AndAlso rows.Count = 1 Then Return If(rows(0).Length = 1, rows(0)(0), rows(0))
             If (options And EDLQueryOptions.FirstColumn) <> 0 Then Return rows.Select(Function(r) r(0)).ToArray()

@@ -143,10 +143,11 @@ Public Class PagesBrowser
         Return Regex.Matches(decoded, "(?<=['""])" & Regex.Escape(pageName) & "[^'""]*").Cast(Of Match).Select(Function(m) m.Value).Distinct().ToList()
     End Function
 
-    ''' <summary>The ID in the current page's query string.</summary>
+    ''' <summary>The ID in the current page's query string, else the key of the record it shows (a popup that closes after its save).</summary>
     Public ReadOnly Property ID As String
         Get
-            Return Regex.Match(Url, "[?&]ID=([0-9a-fA-F-]{36})").Groups(1).Value
+            Dim m = Regex.Match(Url, "[?&]ID=([0-9a-fA-F-]{36})")
+            Return If(m.Success, m.Groups(1).Value, Field("BCKey"))
         End Get
     End Property
 

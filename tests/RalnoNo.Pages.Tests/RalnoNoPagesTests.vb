@@ -133,7 +133,7 @@ Public Class RalnoNoPagesTests
                        Assert.Empty(web.Messages())
                    End Sub
         web.Get(card)
-        save(web.Links("RalnoNoDefinitionColumn.aspx")(0), {"BCAction", "Edit", "FormattingOptions", "1"})
+        save(web.Links("RalnoNoDefinitionColumn.aspx")(0), {"BCAction", "Edit", "FormattingOptions", "0"})
         save("RalnoNoDefinitionSelection.aspx?BCAction=2&DefID=" & defID, {"BCAction", "Save", "Caption", "Employee number", "Topic", "F", "ColumnName", "res_id", "Enabled", "1"})
         save("RalnoNoDefinitionOutputFormat.aspx?BCAction=2&DefID=" & defID, {"BCAction", "Save", "Format", "1"})
         save("RalnoNoDefinitionRole.aspx?BCAction=2&DefID=" & defID, {"BCAction", "Save", "RoleID", "93"})
@@ -406,7 +406,7 @@ Public Class RalnoNoPagesTests
         web.Post("PageID", accountSearch)
         web.Post("BCAction", "Save", "Caption", "Memos", "Active", "1", "ButtonType", "G")
         Assert.Empty(web.Messages())
-        Dim integration = web.Url
+        Dim integration = "RalnoNoSynergyIntegration.aspx?BCAction=1&ID=" & web.ID
         For Each link In {({accounts, "c.cmp_wwn", "A"}), ({letters, "c.cmp_wwn", "A"})}
             web.Get(integration)
             web.Get(web.Links("RalnoNoSynergyIntegrationDef.aspx")(0))

@@ -26,6 +26,7 @@ Namespace Exact.Web.UI.Controls
 
     Public Enum BCDataSourceAction
         ' 0 starts a new record, 1 opens one and 2 starts a new child record (the BCAction of a link);
+        ' a record opened is Change; View and Edit (a save, as a popup's Save button posts it) are not.
         ' posted, or set by the page, an action's kind (save, save and new, delete) is in BCDataSource.KindOf.
         [New] = 0
         SetActive = 1
@@ -48,8 +49,8 @@ Namespace Exact.Web.UI.Controls
         Open = 1
         Read = 1
         ActionEdit = 1
-        View = 1
-        Edit = 1
+        View = 43
+        Edit = 44
         AddNoReset = 6
         Copy = 7
         ActionCopy = 7
@@ -165,7 +166,10 @@ Namespace Exact.Web.UI.Controls
         End Property
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
-            writer.Write("<div id=""" & ClientID & """ class=""" & Me.GetType().Name & """>")
+            ' The markup's own attributes (onclick, style, ...) are kept.
+            writer.Write("<div id=""" & ClientID & """ class=""" & Me.GetType().Name & """")
+            Attributes.Render(writer)
+            writer.Write(">")
             If Not String.IsNullOrEmpty(Caption) AndAlso ShowHeader Then writer.Write("<" & CaptionTag & ">" & Enc(FullCaption()) & "</" & CaptionTag & ">")
             RenderChildren(writer)
             writer.Write("</div>")
@@ -375,6 +379,16 @@ Namespace Exact.Web.UI.Controls
         Inherits BaseValidatedControl
 
         Public Property Hidden As Boolean
+
+        ''' <summary>An empty text is no value (Nothing), as the host's input field gives it.</summary>
+        Public Overrides Property Value As Object
+            Get
+                Return MyBase.Value
+            End Get
+            Set(value As Object)
+                MyBase.Value = If(TypeOf value Is String AndAlso CStr(value) = "", Nothing, value)
+            End Set
+        End Property
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
             writer.Write("<input type=""" & If(Hidden, "hidden", "text") & """" & InputAttributes() & " value=""" & Enc(Value) & """/>")
@@ -757,15 +771,17 @@ Namespace Exact.Web.UI.Controls
                 End If
             Next
             component.FillLookups()
-            ' An action saves or deletes when it was posted or set by the page (not as the link's start action), on a page that is not read-only.
+            ' An action saves or deletes when it was posted or set by the page (not as the link's start action), on a page that is not read-only;
+            ' a copy (the page sets CopyToID) is saved also from a read-only page, as it writes a new record.
             Dim given = actionSet.HasValue OrElse Not String.IsNullOrEmpty(Page.Request.Form("BCAction"))
-            Select Case If(given AndAlso Not PageReadOnly, KindOf(Action), BCDataSourceAction.New)
+            Dim copy = component.HasProp("CopyToID") AndAlso component.Prop("CopyToID").Value IsNot Nothing
+            Select Case If(given AndAlso (Not PageReadOnly OrElse copy), KindOf(Action), BCDataSourceAction.New)
                 Case BCDataSourceAction.Save, BCDataSourceAction.SaveNew
                     Dim args As New UpdateEventArgs
                     RaiseEvent BeforeUpdate(Me, args)
                     If args.Cancel OrElse Errors.Count > 0 Then Return
                     Dim wasNew = component.IsNewRecord
-                    component.Copying = Not wasNew AndAlso component.HasProp("CopyToID") AndAlso component.Prop("CopyToID").Value IsNot Nothing
+                    component.Copying = Not wasNew AndAlso copy
                     If Not component.Update() Then
                         Errors.AddRange(component.Errors)
                         Return
@@ -776,7 +792,12 @@ Namespace Exact.Web.UI.Controls
                     If KindOf(Action) = BCDataSourceAction.SaveNew Then
                         Page.Response.Redirect(Page.Request.Path & "?BCAction=0" & others, False)
                     ElseIf wasNew Then
-                        Page.Response.Redirect(Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()) & others, False)
+                        ' The saved record opens after the page's own code, unless that shows errors, closes the popup (DoClose) or goes elsewhere.
+                        Dim url = Page.Request.Path & "?BCAction=1&ID=" & HttpUtility.UrlEncode(component.Prop(component.KeyName).Value.ToString()) & others
+                        AddHandler Page.PreRenderComplete, Sub(s, e)
+                                                               Dim close = TryCast(Page.FindControl("DoClose"), BaseValidatedControl)
+                                                               If Errors.Count = 0 AndAlso Page.Response.StatusCode = 200 AndAlso (close Is Nothing OrElse CStr(close.Value) <> "1") Then Page.Response.Redirect(url, False)
+                                                           End Sub
                     End If
                 Case BCDataSourceAction.Delete
                     component.Delete()

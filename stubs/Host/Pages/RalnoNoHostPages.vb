@@ -127,7 +127,7 @@ Public Class DocDocumentEdit
             bc.Prop("createddate").Value = Now
         End If
         bc.Apply()
-        If IsPostBack AndAlso bc.Errors.Count = 0 AndAlso File.PostedFile IsNot Nothing AndAlso File.PostedFile.ContentLength > 0 Then
+        If IsPostBack AndAlso bc.Errors.Count = 0 AndAlso Not bc.BusinessComponent.IsNewRecord AndAlso File.PostedFile IsNot Nothing AndAlso File.PostedFile.ContentLength > 0 Then
             Dim data(File.PostedFile.ContentLength - 1) As Byte
             File.PostedFile.InputStream.Read(data, 0, data.Length)
             Dim docs As New Exact.Documents.Common.DocFunctionsInc(env)
