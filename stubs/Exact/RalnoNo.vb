@@ -381,15 +381,25 @@ Namespace Exact.Data
         ''' is an expression without an alias has no name.
         ''' </summary>
         Private Function DescribeStatement(sql As String, ByRef result As Object) As Boolean
+            Dim table = Describe(cn, If(transaction Is Nothing, Nothing, transaction.Inner), sql)
+            If table Is Nothing Then Return False
+            Dim ds As New DataSet
+            ds.Tables.Add(table)
+            result = ds
+            Return True
+        End Function
+
+        ''' <summary>The rows of a describe statement on a SQLite connection (also the SQL Server stand-in's); Nothing for other SQL.</summary>
+        Public Shared Function Describe(cn As Mono.Data.Sqlite.SqliteConnection, inner As Mono.Data.Sqlite.SqliteTransaction, sql As String) As DataTable
             Dim m = Regex.Match(sql, "^\s*exec(ute)?\s+sp_describe_first_result_set\s+@tsql\s*=\s*N?'((?:[^']|'')*)'", RegexOptions.IgnoreCase)
-            If Not m.Success Then Return False
+            If Not m.Success Then Return Nothing
             Dim table As New DataTable("Table")
             table.Columns.Add("name", GetType(String))
             table.Columns.Add("column_ordinal", GetType(Integer))
             table.Columns.Add("system_type_name", GetType(String))
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = TSql.ToSqlite(m.Groups(2).Value.Replace("''", "'"))
-                If transaction IsNot Nothing Then cmd.Transaction = transaction.Inner
+                cmd.Transaction = inner
                 Using reader = cmd.ExecuteReader()
                     Dim first = reader.Read()
                     For i = 0 To reader.FieldCount - 1
@@ -404,10 +414,7 @@ Namespace Exact.Data
                     Next
                 End Using
             End Using
-            Dim ds As New DataSet
-            ds.Tables.Add(table)
-            result = ds
-            Return True
+            Return table
         End Function
     End Class
 

@@ -132,6 +132,14 @@ Friend Class TdsSession
                 Return True
             End If
             If SetPattern.IsMatch(sql) Then Return True
+            ' sp_describe_first_result_set is described as the host connection describes it.
+            Dim described = Exact.Data.EDLConnection.Describe(cn, Nothing, sql)
+            If described IsNot Nothing Then
+                Dim rows = described.Rows.Cast(Of DataRow)().Select(Function(r) r.ItemArray).ToList()
+                reply.ResultSet({"name", "column_ordinal", "system_type_name"}, {ColumnKind.NVarChar, ColumnKind.Int, ColumnKind.NVarChar}, rows)
+                reply.Done(doneToken, TdsWriter.DoneMore Or TdsWriter.DoneCount, &HC1, rows.Count)
+                Return True
+            End If
             Using cmd = cn.CreateCommand()
                 cmd.CommandText = Exact.Data.TSql.ToSqlite(Regex.Replace(sql, "@@TRANCOUNT", CStr(tranCount), RegexOptions.IgnoreCase))
                 For Each p In parameters
