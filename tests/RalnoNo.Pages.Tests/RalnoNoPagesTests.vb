@@ -73,6 +73,8 @@ Public Class RalnoNoPagesTests
         Assert.Contains("The SQL Query contains no errors.", web.Messages())
         web.Post("DoValidate", "1", "SQLQueryFrom", "FROM humres; delete from humres")
         Assert.Contains("The SQL Query contains multiple statements, which is not supported.", web.Messages())
+        web.Post("DoCreateSelect", "1", "SQLQueryFrom", "FROM nosuchtable")
+        Assert.Equal({"Table or view not found."}, web.Messages())
 
         web.Get(web.Url)
         web.Post("DoCopy", "1", "BCAction", "Authorize")
@@ -131,6 +133,7 @@ Public Class RalnoNoPagesTests
                        web.Get(link)
                        web.Post(fields)
                        Assert.Empty(web.Messages())
+                       Assert.Equal("1", web.Field("DoClose"))
                    End Sub
         web.Get(card)
         save(web.Links("RalnoNoDefinitionColumn.aspx")(0), {"BCAction", "Edit", "FormattingOptions", "0"})
@@ -186,6 +189,14 @@ Public Class RalnoNoPagesTests
 
         web.Get(card)
         Assert.Contains("String - Upper case", web.Table("ListColumns"))
+        ' An existing column, selection or output format opens in its popup (the card's links), which stays open.
+        For Each popup In {"RalnoNoDefinitionColumn.aspx?BCAction=1", "RalnoNoDefinitionSelection.aspx?BCAction=1", "RalnoNoDefinitionOutputFormat.aspx?BCAction=1"}
+            web.Get(card)
+            web.Get(web.Links(popup)(0))
+            Assert.Equal("", web.Field("DoClose"))
+            Assert.NotEqual("", web.Field("BCKey"))
+        Next
+        web.Get(card)
         Assert.Contains("Employee number", web.Table("ListSelection"))
         Assert.Contains("PDF", web.Table("ListOutputFormats"))
         Assert.Contains("Document merge", web.Table("ListSecurityRoles"))
@@ -256,13 +267,19 @@ Public Class RalnoNoPagesTests
         web.Get("RalnoNoDefinitionOutputFormat.aspx?BCAction=2&DefID=" & defID)
         web.Post("BCAction", "Edit", "Format", "1")
         web.Get(card)
+        For Each link In web.Links("RalnoNoDefinitionColumn.aspx")
+            web.Get(link)
+            If web.Field("Alias") = "fullname" Then web.Post("BCAction", "Edit", "FormattingOptions", "0")
+        Next
+        web.Get(card)
+        Assert.Contains("fullname fullname String String - Upper case", web.Table("ListColumns"))
         SetStatus("T")
         SetStatus("R")
         ' A released run converts the merged document into the format (again after the combined run).
         web.Get("RalnoNoGenerate.aspx?DefinitionID=" & defID)
         Generate("rblOutput", "1")
         Assert.Contains("Pdf letter.pdf", web.Header("Content-Disposition"))
-        Assert.Contains("(Dear Administrator) Tj", web.Html)
+        Assert.Contains("(Dear ADMINISTRATOR) Tj", web.Html)
     End Sub
 
     <Fact>
@@ -321,6 +338,88 @@ Public Class RalnoNoPagesTests
     End Sub
 
     <Fact>
+    Public Sub AReleasedDefinitionCopiesIntoDevelopmentAndItsExportImportsWithBothRolesUnderAnotherConnection()
+        SetDocumentTypes()
+        Dim defID = ReleasedDefinition("Shared letter", "SELECT res_id, fullname", "FROM humres", "fullname")
+        Dim card = web.Url
+        SetStatus("D")
+        For Each pair In {({"Role", "RoleID", "93"}), ({"Role", "RoleID", "90"}), ({"Function", "FunctionID", "258"}), ({"Function", "FunctionID", "1001"})}
+            web.Get("RalnoNoDefinition" & pair(0) & ".aspx?BCAction=2&DefID=" & defID)
+            web.Post("BCAction", "Save", pair(1), pair(2))
+        Next
+        web.Get("RalnoNoDefinitionList.aspx?BCAction=2&DefID=" & defID)
+        web.Post("BCAction", "Save", "Name", "Roles", "Connection", "Synergy", "SQLQuerySelect", "SELECT ID, Description", "SQLQueryFrom", "FROM HrRoleDefs")
+        web.Get(card)
+        SetStatus("T")
+        SetStatus("R")
+        Dim lists = {"ListColumns", "ListLists", "ListOutputFormats", "ListActions", "ListSecurityRoles", "ListSecurityFunctions"}
+        Dim original = lists.Select(Function(l) web.Table(l)).ToList()
+        Assert.Equal("90 Manager 93 Document merge", original(4))
+        Assert.Equal("258 Document management: all document types 1001 Documents: create", original(5))
+
+        web.Post("DoCopy", "1", "BCAction", "Authorize")
+        Assert.Contains("Shared letter (Copy)", Regex.Match(web.Html, "<h1>.*?</h1>").Value)
+        Assert.Equal("D", Regex.Match(web.Html, "<option value=""(\w)"" selected").Groups(1).Value)
+        Assert.Equal(original, lists.Select(Function(l) web.Table(l)).ToList())
+
+        Dim copyID = web.ID
+        web.Get(web.Links("RalnoNoDefinitionExport.aspx")(0))
+        Dim xml = web.Body
+        web.Get("RalnoNoDefinition.aspx?BCAction=1&ID=" & copyID)
+        web.Post("BCAction", "Delete")
+        Dim sql = SqlServer.TdsServer.Start(0)
+        Try
+            web.Get("GarlaTorSettings.aspx")
+            web.Post("Action", "1")
+            web.Post("Action", "2", "ifConnName1", "Reporting", "ifConnString1", "Server=127.0.0.1," & sql.Port & ";Database=host;User Id=sa;Password=x;")
+            web.Get("RalnoNoDefinitionImport.aspx")
+            web.PostFile("FileAttachment", "export.xml", xml)
+            Dim fields As New List(Of String) From {"cCheck", copyID}
+            For Each m As Match In Regex.Matches(web.Html, "<select name=""(UseConn\w+)""")
+                fields.AddRange({m.Groups(1).Value, "Reporting"})
+            Next
+            Assert.Equal(6, fields.Count)
+            web.Post(fields.ToArray())
+            Assert.Contains("The definitions has been imported succesfully.", web.Messages())
+        Finally
+            sql.Stop()
+        End Try
+        web.Get("RalnoNoDefinition.aspx?BCAction=1&ID=" & copyID)
+        Assert.Equal(original, lists.Select(Function(l) web.Table(l).Replace("Reporting", "Synergy")).ToList())
+    End Sub
+
+    <Fact>
+    Public Sub OpenInWordListsTheCreatedDocumentWithItsWordDownloadAndAnUnsavedDocumentKeepsNoFile()
+        SetDocumentTypes()
+        Dim defID = ReleasedDefinition("Word letter", "SELECT res_id, fullname", "FROM humres", "fullname")
+        Dim card = web.Url
+        SetStatus("D")
+        web.Get("RalnoNoDefinitionOutputFormat.aspx?BCAction=2&DefID=" & defID)
+        web.Post("Format", "0")
+        web.Post("SaveDocument", "1", "DocumentType", "2")
+        web.Post("BCAction", "Save", "Format", "0", "SaveDocument", "1", "DocumentType", "2", "DocumentSubject", "Letter", "DocumentName", "letter")
+        web.Get(card)
+        SetStatus("T")
+        SetStatus("R")
+        web.Get("RalnoNoGenerate.aspx?DefinitionID=" & defID)
+        web.Post("UIAction", "1", "rblOutput", "1")
+        web.Post("UIAction", "3", "cbEditWord", "on")
+        Assert.Contains("The following document has been created:", web.Messages())
+        Assert.Single(web.Links("DocView.aspx"))
+        Dim word = web.Links("DocBinBlob.aspx")
+        Assert.Single(word)
+        web.Get(word(0))
+        Assert.Contains("letter.docx", web.Header("Content-Disposition"))
+        Assert.Equal("Dear Administrator", PagesBrowser.DocxText(web.Body))
+
+        Dim files = Function() CInt(New Exact.Core.Environment().Connection.QueryUnsecure("select count(*) from Attachments", Nothing, Exact.Data.EDLQueryOptions.SingleValue))
+        Dim before = files()
+        web.Get("DocDocumentEdit.aspx?BCAction=0&Type=2")
+        web.PostFile("File", "unsaved.docx", PagesBrowser.Letter("Unsaved", "fullname"), "Subject", "Unsaved")
+        Assert.Equal(before, files())
+    End Sub
+
+    <Fact>
     Public Sub ImportRefusesAFileWhoseSavedDocumentsHaveAnUnknownType()
         SetDocumentTypes()
         Dim defID = NewDefinition("Saved letters", "SELECT res_id, fullname", "FROM humres")
@@ -351,6 +450,7 @@ Public Class RalnoNoPagesTests
         Assert.StartsWith("Option Explicit", web.Html)
         web.Get("RalnoNoDefinitionInsertTag.aspx?DefinitionID=" & defID & "&Field=DocumentSubject")
         Assert.Contains("fullname", HttpUtility.HtmlDecode(web.Html))
+        Assert.Contains("class=""CardListView"" onclick=""RalnoNoInsertTag(event)""", web.Html)
         web.Get("RalnoNoDefinitionQueryToClipboard.aspx?sql=SELECT+res_id+FROM+humres")
         Assert.Contains(">SELECT res_id FROM humres</textarea>", web.Html)
 
@@ -443,6 +543,12 @@ Public Class RalnoNoPagesTests
         web.Post("BCAction", "Authorize", "DefinitionTitle", "From the account search")
         Assert.Empty(web.Messages())
         Assert.Contains("cn.fullname", web.Table("ListColumns"))
+
+        ' A new integration of one definition without its definition is saved and says what it lacks.
+        web.Get("RalnoNoSynergyIntegration.aspx?BCAction=2")
+        web.Post("PageID", accountSearch)
+        web.Post("BCAction", "Save", "Caption", "One letter", "Active", "1", "ButtonType", "D")
+        Assert.Equal({"Mandatory: WordMerge Definition"}, web.Messages())
     End Sub
 
     <Fact>

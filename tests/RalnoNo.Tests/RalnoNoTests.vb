@@ -73,7 +73,7 @@ Public Class RalnoNoTests
         Assert.Contains("Background letter: Generated", output)
         Assert.DoesNotContain("Foreground letter", output)
         Assert.Single(CType(StoredLetters(env), Object()))
-        Assert.Contains("Missing parameter: HID", RunJob("RalnoNo.Jobs.GenerateDefinition").Replace("Invalid parameter: HID", "Missing parameter: HID"))
+        Assert.Contains("Missing parameter: HID", RunJob("RalnoNo.Jobs.GenerateDefinition"))
     End Sub
 
     <Fact>
