@@ -190,7 +190,7 @@ Public Class RalnoNoPagesTests
         web.Get(card)
         Assert.Contains("String - Upper case", web.Table("ListColumns"))
         ' An existing column, selection or output format opens in its popup (the card's links), which stays open.
-        For Each popup In {"RalnoNoDefinitionColumn.aspx?BCAction=1", "RalnoNoDefinitionSelection.aspx?BCAction=1", "RalnoNoDefinitionOutputFormat.aspx?BCAction=1"}
+        For Each popup In {"RalnoNoDefinitionColumn.aspx", "RalnoNoDefinitionSelection.aspx", "RalnoNoDefinitionOutputFormat.aspx"}.Select(Function(p) p & "?BCAction=" & CInt(Exact.Web.UI.Controls.BCDataSourceAction.Change))
             web.Get(card)
             web.Get(web.Links(popup)(0))
             Assert.Equal("", web.Field("DoClose"))

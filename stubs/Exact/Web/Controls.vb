@@ -26,7 +26,8 @@ Namespace Exact.Web.UI.Controls
 
     Public Enum BCDataSourceAction
         ' 0 starts a new record, 1 opens one and 2 starts a new child record (the BCAction of a link);
-        ' a record opened is Change; View and Edit (a save, as a popup's Save button posts it) are not.
+        ' 1 is also Edit (QuavaVan's cards, the host pages' rules) and Authorize (RalnoNo's definition card), both saves when posted;
+        ' a popup opened with Change (or Open) is not Edit, so it closes only after its save; View is its own.
         ' posted, or set by the page, an action's kind (save, save and new, delete) is in BCDataSource.KindOf.
         [New] = 0
         SetActive = 1
@@ -44,19 +45,19 @@ Namespace Exact.Web.UI.Controls
         Undefined = 2
         Add = 0
         DataInsert = 0
-        Change = 1
+        Change = 43
         bca_Update = 1
-        Open = 1
+        Open = Change
         Read = 1
         ActionEdit = 1
-        View = 43
-        Edit = 44
+        View = 44
+        Edit = 1
         AddNoReset = 6
         Copy = 7
         ActionCopy = 7
         SaveAsNoReset = 8
         SaveAs = 10
-        Authorize = 11
+        Authorize = 1
         Update = Save
         bdcEdit = Save
         Insert = 14
