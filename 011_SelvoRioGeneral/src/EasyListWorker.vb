@@ -449,6 +449,7 @@ Public Class EasyListWorker
         End If
 
         useConn = easyMenu.GetConnectionStringByName(env, requestInfo.ConnectionStringName.TrimEnd())
+        If useConn Is Nothing Then Return False
         If useConn.ConnectionType = ConnectionString.ConnectionTypes.Synergy Then
             requestInfo.DataSource = RequestInformation.DataSources.Synergy
             Return True

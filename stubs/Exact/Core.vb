@@ -163,9 +163,10 @@ Namespace Exact.Core
         End Sub
     End Class
 
-    ''' <summary>Host terms: a call gives back the text that the caller passes as its default.</summary>
+    ''' <summary>Host terms: a call gives the host's standard term (table HostStandardTerms) in the term's language, else the caller's default.</summary>
     Partial Public Class Term
         Private ReadOnly env As Environment
+        Private standard As Dictionary(Of Integer, String)
 
         Public Sub New(env As Environment, language As String, systemLanguage As String, reserved As Boolean)
             Me.env = env
@@ -177,7 +178,15 @@ Namespace Exact.Core
         Public ReadOnly Property SystemLanguage As String
 
         Public Function [String](termID As Integer, text As String) As String
-            Return If(text, "")
+            If standard Is Nothing Then
+                standard = New Dictionary(Of Integer, String)
+                Dim rows = If(env Is Nothing, Nothing, env.Connection.QueryUnsecure("select ID, Description from HostStandardTerms where LanguageCode = @P1", {Language}, EDLQueryOptions.Rows))
+                For i = 0 To If(rows Is Nothing, -1, UBound(rows))
+                    standard(CInt(rows(i, 0))) = CStr(rows(i, 1))
+                Next
+            End If
+            Dim found As String = Nothing
+            Return If(standard.TryGetValue(termID, found), found, If(text, ""))
         End Function
 
         ''' <summary>Joins texts: one starting with ':' follows as ": x", one starting with '-' as " - x".</summary>
@@ -287,9 +296,9 @@ Namespace Exact.Core
             Return g.ToString("B").ToUpperInvariant()
         End Function
 
-        ''' <summary>A text for a single-quoted script string: quotes and line breaks escaped.</summary>
+        ''' <summary>A text for a single-quoted script string in an HTML script element: backslashes, quotes and line breaks escaped, and no "</" or "<!--" to end or mark the element.</summary>
         Public Function JavaScriptEncode(value As String) As String
-            Return If(value, "").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n")
+            Return If(value, "").Replace("\", "\\").Replace("'", "\'").Replace("""", "\""").Replace(vbCr, "\r").Replace(vbLf, "\n").Replace("</", "<\/").Replace("<!--", "<\!--")
         End Function
     End Module
 

@@ -116,12 +116,12 @@ Namespace Exact.Web.UI.Controls
         End Sub
 
         ''' <summary>
-        ''' An image that links to url. The parts call it with the link's attributes (onClick, title)
+        ''' An image of the host's images folder that links to url. The parts call it with the link's attributes (onClick, title)
         ''' in the third, fourth or fifth place; a value without '=' is the link's target.
         ''' </summary>
         Public Sub RowCellImageRef(image As String, url As String, Optional a3 As String = "", Optional a4 As String = "", Optional a5 As String = "")
             Dim extra = String.Join(" ", {a3, a4, a5}.Where(Function(a) Not String.IsNullOrEmpty(a)).Select(Function(a) If(a.Contains("="), a, "target=""" & a & """")))
-            html.Append("<td><a href=""" & Enc(url) & """ " & extra & "><img src=""" & Enc(image) & """ alt=""" & Enc(IO.Path.GetFileNameWithoutExtension(image)) & """/></a></td>")
+            html.Append("<td><a href=""" & Enc(url) & """ " & extra & "><img src=""images/" & Enc(image) & """ alt=""" & Enc(IO.Path.GetFileNameWithoutExtension(image)) & """/></a></td>")
         End Sub
     End Class
 

@@ -74,6 +74,9 @@ Namespace Exact.Web.UI.Page
 
         ''' <summary>The host runs the extensions of this page before and after its Init.</summary>
         Protected Overrides Sub OnInit(e As EventArgs)
+            ' The host's client library (jQuery, then sys.js) comes before any script that a page or extension registers.
+            ClientScript.RegisterClientScriptInclude(GetType(Base), "jquery", ResolveUrl("~/Scripts/jquery-1.10.2.min.js"))
+            ClientScript.RegisterClientScriptInclude(GetType(Base), "sys", ResolveUrl("~/sys.js"))
             PageExtensions.ForEach(Sub(x) x.BeforeInit())
             MyBase.OnInit(e)
             PageExtensions.ForEach(Sub(x) x.AfterInit())
@@ -88,7 +91,6 @@ Namespace Exact.Web.UI.Page
         Protected Overrides Sub OnPreRender(e As EventArgs)
             PageExtensions.ForEach(Sub(x) x.BeforePreRender())
             MyBase.OnPreRender(e)
-            ClientScript.RegisterClientScriptInclude(GetType(Base), "sys", ResolveUrl("~/sys.js"))
         End Sub
 
         Protected Overrides Sub OnUnload(e As EventArgs)

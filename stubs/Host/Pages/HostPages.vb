@@ -54,7 +54,7 @@ Public Class TopMenu
         Dim admin As New Application With {.Name = "AlreTorAdmin"}
         Dim guards = Registrations.Find("menu", admin.Name)
         If guards.Count > 0 AndAlso guards.All(Function(t) CType(Activator.CreateInstance(t, env), MenuSecurityExtension).IsAllowed(admin)) Then
-            phAdminMenu.Controls.Add(New HyperLink With {.NavigateUrl = "docs/AlreTorAdminSettings.aspx", .Text = "Easy admin"})
+            phAdminMenu.Controls.Add(New HyperLink With {.NavigateUrl = "AlreTorAdminSettings.aspx", .Text = "Easy admin"})
         End If
     End Sub
 End Class

@@ -38,12 +38,16 @@ Public Class WflRequest
                 input = New DateField
             ElseIf name = "DocID" OrElse name = "RelatedRequestID" Then
                 input = New BrowseField
+            ElseIf name = "RequestComments" Then
+                input = New MemoField
             Else
                 input = New InputField
             End If
             input.ID = name
             Dim field As New CardField With {.ID = "cf" & name, .Caption = CStr(fields(i, 1))}
             field.Controls.Add(input)
+            ' The comments are a multi-line memo with the host's full-screen button.
+            If name = "RequestComments" Then field.Controls.Add(New System.Web.UI.LiteralControl("<button type=""button"" onclick=""SysSetFullscreen('RequestComments')"">Full screen</button>"))
             csFields.Controls.Add(field)
             defaults(input) = If(Request.QueryString(name), CStr(fields(i, 2)))
         Next

@@ -17,6 +17,14 @@ insert into Taal (taalcode, oms_org, oms_native) values ('EN', 'English', null);
 insert into Taal (taalcode, oms_org, oms_native) values ('NL', 'Dutch', 'Nederlands');
 
 create table Terms (ID int not null, LanguageCode nvarchar(2) not null, Description nvarchar(255) null);
+-- The host's standard terms per language (Terms above holds the customer's overrides).
+create table HostStandardTerms (ID int not null, LanguageCode nvarchar(2) not null, Description nvarchar(255) not null, primary key (ID, LanguageCode));
+insert into HostStandardTerms (ID, LanguageCode, Description) values (1795, 'EN', 'Mandatory');
+insert into HostStandardTerms (ID, LanguageCode, Description) values (1795, 'NL', 'Verplicht');
+insert into HostStandardTerms (ID, LanguageCode, Description) values (26605, 'EN', 'Updated');
+insert into HostStandardTerms (ID, LanguageCode, Description) values (26605, 'NL', 'Bijgewerkt');
+insert into HostStandardTerms (ID, LanguageCode, Description) values (50001, 'EN', 'Menu');
+insert into HostStandardTerms (ID, LanguageCode, Description) values (50001, 'NL', 'Menu');
 create table RequestFieldLabels (TermID int not null, xmlvalue nvarchar(max) null, RequestType int null, FieldID int null, FieldIDGUID uniqueidentifier null);
 
 create table DDTests (TableName nvarchar(60) not null, FieldName nvarchar(60) not null, DatabaseChar nvarchar(10) not null, Description nvarchar(100) null, TermID int not null default 0, SeqNr int not null default 0);

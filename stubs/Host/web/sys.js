@@ -1,5 +1,6 @@
 // The host's client functions that the pages and extensions call (stand-in).
 function SysGetForm() { return document.forms[0]; }
+function SysGetElement(id) { return document.getElementById(id); }
 function SysSet(name, value) {
   var f = SysGetForm(), el = f.elements[name];
   if (!el) { el = document.createElement('input'); el.type = 'hidden'; el.name = name; el.id = name; f.appendChild(el); }
@@ -13,9 +14,10 @@ function SysListPage(list, page) { SysSet(list + '$page', page); SysSubmit(); }
 function SysListCheckAll(box, name) { var els = document.getElementsByName(name); for (var i = 0; i < els.length; i++) els[i].checked = box.checked; }
 // A modal popup: the page (url, with Modal=1) in an iframe over this one. The popup hands its answer
 // to window.returnValue of this page and closes itself; the callback reads SysDialog.returnValue.
-var SysDialog = { returnValue: null, callback: null };
+// The popup reads its arguments from SysDialog.args of the page that opened it.
+var SysDialog = { returnValue: null, callback: null, args: null };
 function SysShowModalPopup(url, args, width, height, callback) {
-  SysDialog.returnValue = null; window.returnValue = null; SysDialog.callback = callback;
+  SysDialog.args = args; SysDialog.returnValue = null; window.returnValue = null; SysDialog.callback = callback;
   var d = document.createElement('div'); d.id = 'SysModalPopup';
   d.style.cssText = 'position:fixed;left:0;top:0;right:0;bottom:0;background:rgba(0,0,0,.3)';
   d.innerHTML = '<iframe style="background:#fff;margin:2% auto;display:block;width:' + (width || '80%') + ';height:' + (height || '80%') + '" src="' + url + (url.indexOf('?') < 0 ? '?' : '&') + 'Modal=1"></iframe>';
@@ -34,14 +36,10 @@ function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit
 function ResizeColumnLayout() { }
 function OpenModalWindow(url, width, height) { window.open(url, '_blank', 'width=' + Math.round(width) + ',height=' + Math.round(height)); }
 function SysAlert(type, text) { alert(text.replace(/\\r\\n/g, '\n')); }
-// The few jQuery calls that the add-ons make: $('#id').insertBefore($('selector')), once the page is read.
-function $(selector) {
-  return { selector: selector, insertBefore: function (target) {
-    var move = function () {
-      var t = document.querySelector(target.selector);
-      if (t) Array.prototype.forEach.call(document.querySelectorAll(selector), function (e) { t.parentNode.insertBefore(e, t); });
-    };
-    if (document.readyState === 'loading') document.addEventListener('DOMContentLoaded', move); else move();
-    return this;
-  } };
+// The host's memo full-screen button: the memo popup edits the field's text and hands it back.
+function SysSetFullscreen(tag) {
+  var rc = SysGetElement(tag);
+  SysShowModalPopup('SelvoRioysPopupMemo.aspx?Mode=0', [rc.value], null, null, function () { if (SysDialog.returnValue != null) rc.value = SysDialog.returnValue; });
 }
+// The client library's browser detection, in its plainest form: no browser is Internet Explorer.
+var Sys = { Browser: { InternetExplorer: {}, agent: null, version: 0 } };
