@@ -37,10 +37,11 @@ Public Class BribeNoPagesTests
         Return Regex.Matches(body, "<tr>(.*?)</tr>").Cast(Of Match).Select(Function(m) String.Join("|", Regex.Matches(m.Groups(1).Value, "<td[^>]*>(.*?)</td>").Cast(Of Match).Select(Function(c) HttpUtility.HtmlDecode(Regex.Replace(c.Groups(1).Value, "<[^>]+>", "")).Trim()))).ToList()
     End Function
 
-    ''' <summary>The snippet that the wizard hands back to the page that opened it.</summary>
+    ''' <summary>The snippet that the wizard hands back to the page that opened it, read as a browser reads it: the script element ends at its first "</script", the string at its first unescaped quote.</summary>
     Friend Shared Function HandedBack(web As HostSession) As String
-        Dim js = Regex.Match(web.Html, "window\.parent\.returnValue = '(.*?)'; window\.parent\.SysCloseModalPopup\(\);", RegexOptions.Singleline).Groups(1).Value
-        Return Regex.Unescape(js)
+        Dim script = Regex.Match(web.Html, "<script[^>]*>((?:(?!</script).)*?window\.parent\.returnValue = .*?)</script", RegexOptions.Singleline Or RegexOptions.IgnoreCase).Groups(1).Value
+        Dim js = Regex.Match(script, "window\.parent\.returnValue = '((?:[^'\\\r\n]|\\.)*)'; window\.parent\.SysCloseModalPopup\(\);").Groups(1).Value
+        Return Regex.Replace(js, "\\(.)", Function(m) If(m.Groups(1).Value = "n", vbLf, If(m.Groups(1).Value = "r", vbCr, m.Groups(1).Value)))
     End Function
 
     ''' <summary>Posts the last page's view state and fields, with values repeated under one name as a browser posts ticked rows.</summary>
@@ -84,7 +85,7 @@ Public Class BribeNoPagesTests
         web.Post(Fields("PageID", EmployeePage, "IsSqlCriteria", "1", "MoveDirection", "U", "MoveID", ids("Gamma")))
         Assert.Equal({"Beta", "Gamma", "Alpha"}, shown())
         web.Post(Fields("PageID", EmployeePage, "IsSqlCriteria", "1", "ChangeActiveID", ids("Gamma")))
-        Assert.Contains("cross.svg", Regex.Match(web.Html, "<tr><td ><a [^>]*>Gamma</a>.*?</tr>").Value)
+        Assert.Contains("src=""images/cross.svg""", Regex.Match(web.Html, "<tr><td ><a [^>]*>Gamma</a>.*?</tr>").Value)
 
         web.Get(card)
         web.Post(Fields("BCAction", "Save", "DoTranslate", "1", "PageID", EmployeePage, "SectionType", "T", "Caption", "Details", "IsSqlCriteria", "1"))
@@ -123,7 +124,7 @@ Public Class BribeNoPagesTests
         PostWizard(2, "txtButtonTitle1", "Open", "txtButtonURL1", "HRMResourceCard.aspx?ID={{KeyValue}}", "txtButtonTitle2", "Hi", "txtButtonJavaScript2", "alert('hi')", "Generate", "1")
         Assert.Matches("^<div class=""exButtonBar"">\s*<div id=""btnBar\w+"">\s*<div style=""float:left;""><button [^>]*onclick=""SysButton\(event, 'HRMResourceCard.aspx\?ID=\{\{KeyValue\}\}'\);""[^>]*><span class=""buttonLabel"">Open</span></button></div>\s*<div style=""float:left;""><button [^>]*onclick=""alert\('hi'\)""", HandedBack(web))
         open(5)
-        PostWizard(5, "txtButtonTitle1", "Hi", "txtButtonJavaScript1", "alert('hi')", "Generate", "1")
+        PostWizard(5, "txtButtonTitle1", "Say 'hi'", "txtButtonJavaScript1", "alert('hi')", "Generate", "1")
         Assert.Contains("$inner.append('<div style=""float:left;""><button", HandedBack(web))
         Assert.Contains("onclick=""alert(\'hi\')""", HandedBack(web))
         open(3)
@@ -133,8 +134,10 @@ Public Class BribeNoPagesTests
         PostWizard(4, "txtMonitorID1", "cmiTest1", "txtMonitorURL1", "GarlaTorCategories.aspx", "txtMonitorTitle1", "Categories", "Generate", "1")
         Assert.Contains("$('#cmiTest1').find('a').attr('href', 'GarlaTorCategories.aspx');" & System.Environment.NewLine & "  $('#cmiTest1').find('span').html('Categories');", HandedBack(web))
         open(6)
-        PostWizard(6, "txtItemTitle1", "Open orders", "txtItemURL1", "TopMenu.aspx", "chkItemPopup1", "1", "Generate", "1")
-        Assert.Contains("{ id: 'cmiEasyOpenorders', label: 'Open orders', url: 'TopMenu.aspx', icoon: '', popup: true }", HandedBack(web))
+        Assert.Contains("<option value=""cross.svg"">cross.svg</option>", web.Html)
+        PostWizard(6, "txtItemTitle1", "Ann's orders", "txtItemURL1", "TopMenu.aspx", "chkItemPopup1", "1", "Generate", "1")
+        Assert.Contains("{ id: 'cmiEasyAnnsorders', label: 'Ann\'s orders', url: 'TopMenu.aspx', icoon: '', popup: true }", HandedBack(web))
+        Assert.EndsWith("</script>" & System.Environment.NewLine, HandedBack(web))
 
         Dim list = NewEasyList()
         open(1)

@@ -89,14 +89,17 @@ Public Class GarlaTorPagesTests
 
     <Fact>
     Public Sub TermsInitFillsTheTermTableAndSearchFindsATerm()
-        web.Get("GarlaTorTermsInit.aspx")
+        Assert.Contains("value=""EN"" checked", web.Get("GarlaTorTermsInit.aspx"))
         web.Post(Fields("Languages", "EN"))
         Assert.Equal({"Updated: Terms"}, web.Messages())
-        web.Get("GarlaTorTermsSearch.aspx")
-        Dim found = web.Post(Fields("Languages", "EN", "SearchTerm", "menu"))
-        Assert.Contains("<td >Easy menu</td><td >Custom solution</td>", found)
-        web.Get("GarlaTorTermsSearch.aspx")
-        Assert.Contains("<td >Project code</td><td >Request field</td>", web.Post(Fields("Languages", "EN", "SearchID", "60001")))
+        Dim search = Function(field As String, value As String)
+                         Assert.Contains("value=""EN"" checked", web.Get("GarlaTorTermsSearch.aspx"))
+                         Return web.Post(Fields("Languages", "EN", field, value))
+                     End Function
+        Assert.Contains("<td >Mandatory</td><td >Standard</td>", search("SearchID", "1795"))
+        Assert.Contains("<td >Easy menu</td><td >Customized</td>", search("SearchTerm", "menu"))
+        Assert.Contains("<td >Terms (customized)</td><td >Custom solution</td>", search("SearchID", "990"))
+        Assert.Contains("<td >Project code</td><td >Request field</td>", search("SearchID", "60001"))
     End Sub
 
     <Fact>
@@ -105,6 +108,10 @@ Public Class GarlaTorPagesTests
         Assert.Matches("id=""btnGarlaTorImpersonateEmployee""[^>]* disabled", web.Get("HRMResourceCard.aspx?ID=3"))
         Assert.DoesNotContain("btnGarlaTorImpersonateEmployee", web.Get("HRMResourceCard.aspx?ID=1"))
         Assert.Contains("href=""SysDelegation.aspx?Action=3&amp;_ID=2""", web.Get("HRMResourceSearch.aspx"))
+        ' The links' tooltip script runs on the host's jQuery, which the page loads before it.
+        Dim jquery = Regex.Match(web.Html, "<script src=""/([^""]*jquery[^""]*)""")
+        Assert.InRange(jquery.Index, 1, web.Html.IndexOf("$(""a[href^='SysDelegation.aspx']"").each("))
+        Assert.StartsWith("/*! jQuery v1.10.2", IO.File.ReadAllText(IO.Path.Combine(HostSession.WebRoot, jquery.Groups(1).Value)))
         Assert.DoesNotContain("_ID=3", web.Html)
         Assert.Contains("SysSet('_ID', '2'); AssumeResourceHandler('_ID');", web.Get("SysDelegation.aspx?Action=3&_ID=2"))
         Assert.DoesNotContain("AssumeResourceHandler('_ID');", web.Get("SysDelegation.aspx?Action=2&_ID=2"))

@@ -1,4 +1,5 @@
 Imports System.IO
+Imports System.Text.RegularExpressions
 Imports GarlaTor.General
 Imports GarlaTor.General.Models.License
 Imports Xunit
@@ -55,6 +56,13 @@ Public Class GarlaTorRulesTests
         Try
             Dim app As New Exact.Core.Application With {.Name = "AlreTorAdmin"}
             Assert.True(New ShowAdminMenu(New Exact.Core.Environment()).IsAllowed(app))
+            ' The top menu (in docs/) links the settings page that the check found; the host reads its registrations and schemas there too.
+            For Each f In {"registrations", "sql"}.SelectMany(Function(d) Directory.GetFiles(Path.Combine(HostSession.WebRoot, "App_Data", d)))
+                Directory.CreateDirectory(Path.GetDirectoryName(root & f.Substring(HostSession.WebRoot.Length)))
+                File.Copy(f, root & f.Substring(HostSession.WebRoot.Length))
+            Next
+            Dim link = Regex.Match(New HostSession().Get("TopMenu.aspx"), "href=""([^""]+)"">Easy admin<").Groups(1).Value
+            Assert.True(File.Exists(Path.Combine(root, "docs", link)), link)
             File.Delete(Path.Combine(root, files(5)))
             Assert.False(New ShowAdminMenu(New Exact.Core.Environment()).IsAllowed(app))
         Finally

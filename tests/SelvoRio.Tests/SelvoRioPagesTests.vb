@@ -153,13 +153,29 @@ Public Class SelvoRioPagesTests
 
     <Fact>
     Public Sub TheRequestCardOfAListGetsItsSqlEditorAndItsActionsAndTotalsButtons()
-        Dim id = NewList("People", PeopleSql, "FreeBoolField_01", "1")
+        Dim sql = PeopleSql.Replace(" from ", vbLf & "from ")
+        Dim id = NewList("People", sql, "FreeBoolField_01", "1")
         web.Get("WflRequest.aspx?BCAction=1&ID=" & HttpUtility.UrlEncode(id))
         Assert.Contains("font-family: Consolas", web.Html)
+        ' The SQL is a memo with the host's full-screen button, which the script sends to the memo popup; the page's scripts define all that it calls.
+        Assert.Contains("<textarea id=""RequestComments"" name=""RequestComments"">" & sql & "</textarea><button type=""button"" onclick=""SysSetFullscreen('RequestComments')"">", web.Html)
+        Dim scripts = String.Join(vbLf, Regex.Matches(web.Html, "<script src=""/?([^""?]+)").Cast(Of Match).Select(Function(m) File.ReadAllText(Path.Combine(HostSession.WebRoot, If(m.Value.Contains("""/"), "", "docs"), m.Groups(1).Value))))
+        For Each called In {"SysGetElement", "SysShowModalPopup", "getDesiredPopupSize"}
+            Assert.Matches("function " & called & "\(", scripts)
+        Next
+        Assert.Matches("var Sys = \{ Browser: \{ InternetExplorer", scripts)
         Assert.Contains("AlreTorList.js?v=9", web.Html)
         Assert.Matches("id=""btnAlreTorActions""[^>]*onclick=""OpenEasyPopUp\(&#39;AlreTorListActions.aspx\?EasyListID=" & Regex.Escape(id), web.Html)
         Assert.Contains("id=""btnAlreTorTotals""", web.Html)
         Assert.DoesNotContain("btnAlreTorActions", web.Get("WflRequest.aspx?BCAction=0&Type=9300"))
+        Assert.Contains("<textarea id=""Memo""", web.Get(Regex.Match(web.Html, "SysShowModalPopup\('(SelvoRioysPopupMemo\.aspx)\?").Groups(1).Value & "?Mode=0&Modal=1"))
+    End Sub
+
+    <Fact>
+    Public Sub AListOnAnUnknownConnectionSaysThatTheConnectionStringIsMissing()
+        web.Get("AlreTorList.aspx?ID=" & HttpUtility.UrlEncode(NewList("People", PeopleSql, "FreeTextField_03", "Nowhere")))
+        Assert.Equal(200, web.Status)
+        Assert.Contains("The following data is missing: Connection String", web.Messages())
     End Sub
 
     <Fact>
