@@ -1,4 +1,4 @@
-// The host's client functions that the pages and extensions call (stand-in).
+// The host's client functions that the pages and extensions call (stand-in); the host pages load jQuery before it.
 function SysGetForm() { return document.forms[0]; }
 function SysGetElement(id) { return document.getElementById(id); }
 function SysSet(name, value) {
