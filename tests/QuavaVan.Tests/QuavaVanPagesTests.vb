@@ -148,6 +148,8 @@ Public Class QuavaVanPagesTests
             rule("BCAction") = "Save"
             rule("Param1") = "@Description"
             web.Post(rule)
+            ' The saved rule opens with its stored parameters.
+            Assert.Equal({"@Description"}, Values(web.Html, "id=""Param1""[^>]*value=""([^""]*)"""))
             SaveRequest(web, "Trip to Delft")
             Assert.Contains("<Run Task=""7"" Type=""Queue""", IO.File.ReadAllText(store))
             Assert.Contains("<Variable Name=""Request"" Value=""Trip to Delft"" />", IO.File.ReadAllText(store))
