@@ -25,14 +25,6 @@ function AlreTorListBulkExecute(actionID, confirmText, checkboxName) {
   xhr.send(body);
 }
 
-function getDesiredPopupSize() { return { width: Math.round(window.innerWidth * 0.9) + 'px', height: Math.round(window.innerHeight * 0.9) + 'px' }; }
-
-function OpenEasyPopUp(url, refresh) {
-  var size = getDesiredPopupSize();
-  var w = window.open(url, '_blank', 'width=' + parseInt(size.width) + ',height=' + parseInt(size.height));
-  if (refresh && w) w.onunload = function () { SysSubmit(); };
-}
-
 function ShowEasyPopUp(link, reload) { OpenEasyPopUp(link.href, reload == 1); return false; }
 
 // The bulk actions list: toggle an action and move it up or down.

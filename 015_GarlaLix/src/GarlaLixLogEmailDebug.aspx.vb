@@ -58,7 +58,7 @@ Public Class GarlaLixLogEmailDebug
             Dim users As List(Of User) = queryUser.GetUsersForEmail(0)
             If Not users Is Nothing Then
                 For Each u As User In users
-                    FilterUser.ListItems.Add(New ListItem(u.Id.ToString(), u.FullName))
+                    FilterUser.ListItems.Add(New ListItem(u.EMail, u.FullName))
                 Next
             End If
         End If
@@ -86,8 +86,8 @@ Public Class GarlaLixLogEmailDebug
                 ' name and are told apart only by their position.
                 .Select = "d.ID, d.Email, d.Subject, d.SysCreated, d.IsInbox, d.Logmessage, d.FoundRequestID, d.FoundDocumentID, a.HID, bd.HID"
                 .From = "[GarlaLixDebugLogEmail] d (nolock)"
-                .AppendFrom(JoinType.Join, "Absences a (nolock)", "a.ID = d.FoundRequestID")
-                .AppendFrom(JoinType.Join, "BacoDiscussions bd (nolock)", "bd.ID = d.FoundDocumentID")
+                .AppendFrom(JoinType.Left, "Absences a (nolock)", "a.ID = d.FoundRequestID")
+                .AppendFrom(JoinType.Left, "BacoDiscussions bd (nolock)", "bd.ID = d.FoundDocumentID")
 
                 If Not FilterSysCreated.ValueFrom Is Nothing Then .AppendWhere("d.SysCreated", Operators.GreaterThanOrEqual, FilterSysCreated.ValueFrom)
                 If Not FilterSysCreated.ValueTo Is Nothing Then .AppendWhere("d.SysCreated", Operators.SmallerThanOrEqual, FilterSysCreated.ValueTo)

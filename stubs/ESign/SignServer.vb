@@ -1,6 +1,6 @@
 ' Replacement for the outside e-signing service that SelmeRo's client calls: an OAuth
-' client-credentials token and the v2/sign_requests calls, on 127.0.0.1. It keeps the sign
-' requests it is sent (per client) and answers from them. Signers sign on its own plain pages:
+' client-credentials token for the one client it knows (its id and secret given at its start) and the
+' v2/sign_requests calls, on 127.0.0.1. It keeps the sign requests it is sent and answers from them. Signers sign on its own plain pages:
 ' GET / lists the invitations (the signers' inbox), /sign/{key} shows one request to sign or
 ' reject. Past MaxRequests calls of one token within Window it answers 429 with Retry-After.
 Imports System.IO
@@ -15,12 +15,14 @@ Public Class SignServer
     Private ReadOnly tokens As New Dictionary(Of String, String)
     Private ReadOnly calls As New Dictionary(Of String, (Start As Date, Count As Integer))
     Private lastId As Integer
+    Private ReadOnly clientId As String, secret As String
 
     Public ReadOnly Property BaseUrl As String
     Public Property MaxRequests As Integer = 300
     Public Property Window As TimeSpan = TimeSpan.FromMinutes(1)
 
-    Public Sub New(port As Integer)
+    Public Sub New(port As Integer, clientId As String, secret As String)
+        Me.clientId = clientId : Me.secret = secret
         BaseUrl = "http://127.0.0.1:" & port & "/"
         listener.Prefixes.Add(BaseUrl)
     End Sub
@@ -107,7 +109,7 @@ Public Class SignServer
             SignPage(ctx, path.Substring(5), verb = "POST", form, field)
             Return
         ElseIf path = "oauth/token" AndAlso verb = "POST" Then
-            If field("grant_type") <> "client_credentials" OrElse String.IsNullOrEmpty(field("client_id")) OrElse String.IsNullOrEmpty(field("client_secret")) Then
+            If field("grant_type") <> "client_credentials" OrElse field("client_id") <> clientId OrElse field("client_secret") <> secret Then
                 Reply(ctx, 401, New JObject From {{"message", "Unauthenticated."}})
                 Return
             End If

@@ -66,19 +66,21 @@ Namespace Exact.Data
         NoPaging = 2048
     End Enum
 
+    ' The callers' numbers: 0 is an inner join (RalnoNo's definition helpers), 1 a left join (SelmeRo's log
+    ' viewer, which marks a row whose request is gone).
     Public Enum JoinType
-        Join
-        Inner
-        InnerJoin
-        Left
-        LeftOuterJoin
-        LeftJoin = Left
-        Left_Join = Left
-        jtLeftOuter = Left
-        LEFTOUTER = Left
-        JoinInner = 1
-        [Default] = 1
-        Standard = 1
+        Inner = 0
+        Join = 0
+        InnerJoin = 0
+        JoinInner = 0
+        [Default] = 0
+        Standard = 0
+        Left = 1
+        LeftOuterJoin = 1
+        LeftJoin = 1
+        Left_Join = 1
+        jtLeftOuter = 1
+        LEFTOUTER = 1
     End Enum
 
     Public Enum Operators
@@ -446,6 +448,8 @@ Namespace Exact.Data
                     Dim g As Guid
                     If TypeOf v Is String AndAlso CStr(v).Length >= 36 AndAlso Guid.TryParse(CStr(v), g) Then v = g.ToString()
                     If TypeOf v Is Boolean Then v = If(CBool(v), 1, 0)
+                    ' A DateTimeOffset goes into a datetime column as its clock time, as SQL Server converts it.
+                    If TypeOf v Is DateTimeOffset Then v = CType(v, DateTimeOffset).DateTime
                     cmd.Parameters.Add(New SqliteParameter(kv.Key, v))
                 Next
                 If Not isQuery AndAlso options = EDLQueryOptions.None Then
@@ -593,7 +597,7 @@ Namespace Exact.Data
         End Sub
 
         Public Sub AppendFrom(join As JoinType, table As String, onClause As String)
-            Dim word = If(join = JoinType.Left OrElse join = JoinType.LeftOuterJoin OrElse join = JoinType.LeftJoin, "left join", "inner join")
+            Dim word = If(join = JoinType.Left, "left join", "inner join")
             froms.Add(word & " " & table & " on " & onClause)
         End Sub
 

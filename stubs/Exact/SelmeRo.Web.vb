@@ -111,7 +111,7 @@ Namespace Exact.Web.UI.Controls
         Public Property ScrollBar As ListScrollbar
         ''' <summary>A link to the host's card of the record: a request's page, or else the document's.</summary>
         Public Sub RowCellStandardRef(text As Object, ref As Exact.Web.Standard.StandardRef, id As Object, Optional attributes As String = "", Optional target As String = "")
-            Dim url = If(ref = Exact.Web.Standard.StandardRef.MoneyOrder, "BCDocument.aspx?ID=", "WflRequest.aspx?BCAction=1&ID=")
+            Dim url = If(ref = Exact.Web.Standard.StandardRef.MoneyOrder, "DocView.aspx?DocumentID=", "WflRequest.aspx?BCAction=1&ID=")
             RowCellRef(text, url & HttpUtility.UrlEncode(CStr(id)), target, attributes)
         End Sub
 

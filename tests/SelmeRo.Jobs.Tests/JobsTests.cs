@@ -28,7 +28,7 @@ namespace SelmeRo.Jobs.Tests
             probe.Start();
             var port = ((IPEndPoint)probe.LocalEndpoint).Port;
             probe.Stop();
-            var server = new ESign.SignServer(port);
+            var server = new ESign.SignServer(port, "7", "secret");
             server.Start();
             return server;
         }

@@ -13,7 +13,7 @@ Public Class ESignFixture
         probe.Start()
         Dim port = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
-        Server = New ESign.SignServer(port)
+        Server = New ESign.SignServer(port, "7", "secret")
         Server.Start()
     End Sub
 

@@ -1388,7 +1388,7 @@ order by a.HID desc"
 					myParentDocumentID = ""
 					If email.IsRemoved Then
 						If CBool(logDebug) Then
-							StoreInLogDebugEmail(user.EMail, "", "", email, myConversationIndex, email.Subject, "mail is deleted")
+							StoreInLogDebugEmail(user.EMail, "", "", email, myConversationIndex, email.Subject, IsInbox, "mail is deleted")
 						End If
 						' Removed mails are not stored
 					Else
@@ -1407,7 +1407,7 @@ order by a.HID desc"
 									' A duplicate skips the whole mail, including creating a
 									' request.
 									If (Not myExistingDocumentID Is Nothing) Then
-										If CBool(logDebug) Then StoreInLogDebugEmail(user.EMail, "", myExistingDocumentID, email, myConversationIndex, email.Subject, "internetMessageId already exists")
+										If CBool(logDebug) Then StoreInLogDebugEmail(user.EMail, "", myExistingDocumentID, email, myConversationIndex, email.Subject, IsInbox, "internetMessageId already exists")
 										Continue For
 									End If
 								End If
@@ -1416,7 +1416,7 @@ order by a.HID desc"
 								If folderSetting.KeepRepliesTogether AndAlso Not String.IsNullOrWhiteSpace(email._InReplyTo) Then
 									Dim myReplyParentID As String = DocumentParentID(email._InReplyTo, email._References)
 									If Not myReplyParentID Is Nothing Then
-										If CBool(logDebug) Then StoreInLogDebugEmail(user.EMail, "", myReplyParentID, email, myConversationIndex, email.Subject, "create reply to document")
+										If CBool(logDebug) Then StoreInLogDebugEmail(user.EMail, "", myReplyParentID, email, myConversationIndex, email.Subject, IsInbox, "create reply to document")
 										myParentDocumentID = myReplyParentID
 									End If
 								End If
@@ -1602,7 +1602,7 @@ order by a.HID desc"
 								End Try
 							End If
 						End If
-						If CBool(logDebug) Then StoreInLogDebugEmail(user.EMail, myRequestID, myDocumentID, email, myConversationIndex, email.Subject)
+						If CBool(logDebug) Then StoreInLogDebugEmail(user.EMail, myRequestID, myDocumentID, email, myConversationIndex, email.Subject, IsInbox)
 					End If
 				End If
 			Next
@@ -1630,7 +1630,7 @@ order by a.HID desc"
 			ctx.Conn.Exec(logbuilder)
 		End Sub
 
-		Private Sub StoreInLogDebugEmail(email As String, requestID As String, documentID As String, item As Message.Message, ConversationIndex As String, Subject As String, Optional LogMessage As String = "")
+		Private Sub StoreInLogDebugEmail(email As String, requestID As String, documentID As String, item As Message.Message, ConversationIndex As String, Subject As String, IsInbox As Boolean, Optional LogMessage As String = "")
 			Dim json As String = JsonConvert.SerializeObject(item)
 
 			Dim logbuilder As New InsertBuilder(ctx.Conn)
@@ -1648,6 +1648,7 @@ order by a.HID desc"
 				If Not String.IsNullOrWhiteSpace(requestID) Then .AppendField("FoundRequestID", requestID)
 				If Not String.IsNullOrWhiteSpace(documentID) Then .AppendField("FoundDocumentID", documentID)
 				If Not String.IsNullOrWhiteSpace(LogMessage) Then .AppendField("LogMessage", LogMessage)
+				.AppendField("IsInbox", If(IsInbox, 1, 0))
 				.AppendField("SysCreated", DateTime.Now)
 			End With
 

@@ -33,6 +33,13 @@ function SysInputOnFocus(el) { }
 function AssumeResourceHandler(field) { SysSet('AssumeResource', '1'); SysSubmit(); }
 function ResizeColumnLayout() { }
 function OpenModalWindow(url, width, height) { window.open(url, '_blank', 'width=' + Math.round(width) + ',height=' + Math.round(height)); }
+// A popup of 90% of the window; with refresh the page is posted again when the popup closes.
+function getDesiredPopupSize() { return { width: Math.round(window.innerWidth * 0.9) + 'px', height: Math.round(window.innerHeight * 0.9) + 'px' }; }
+function OpenEasyPopUp(url, refresh) {
+  var size = getDesiredPopupSize();
+  var w = window.open(url, '_blank', 'width=' + parseInt(size.width) + ',height=' + parseInt(size.height));
+  if (refresh && w) w.onunload = function () { SysSubmit(); };
+}
 function SysAlert(type, text) { alert(text.replace(/\\r\\n/g, '\n')); }
 // The few jQuery calls that the add-ons make: $('#id').insertBefore($('selector')), once the page is read.
 function $(selector) {

@@ -12,6 +12,7 @@
 <ex:BCErrorMessages ID="errMsg" runat="server" />
 <ex:CardField ID="cfType" runat="server" Caption="Type"><ex:ComboBox ID="Type" runat="server" ListValues="select TypeID, Description from BacoDiscussionFixedTypes where Active = 1 order by Description" /></ex:CardField>
 <ex:CardField ID="cfSubject" runat="server" Caption="Subject"><ex:InputField ID="Subject" runat="server" /></ex:CardField>
+<ex:CardField ID="cfStatus" runat="server" Caption="Status"><ex:ComboBox ID="Status" runat="server"><ex:ListItem Value="30" Caption="Approved" /></ex:ComboBox></ex:CardField>
 <ex:CardField ID="cfFile" runat="server" Caption="File"><input type="file" id="File" runat="server" /></ex:CardField>
 </form>
 </body>
