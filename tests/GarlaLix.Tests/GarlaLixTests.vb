@@ -60,6 +60,41 @@ Public Class GarlaLixTests
     End Sub
 
     <Fact>
+    Public Sub EmailSynchMakesARequestThatOpensAndTheDebugLogListsTheMailsByUserAndDirection()
+        For Each s In {({"GarlaLixUsersFreeFieldEmail", "2"}), ({"GarlaLixEmailEmailDomain", "@example.com"}), ({"GarlaLixEmailLogDebug", "1"}), ({"GarlaLixEmailOutEnabled", "1"}), ({"GarlaLixEmailRootFolder", "Easy"}), ({"GarlaLixEmailRootFolderOut", "Easy"})}
+            env.Setting(Exact.Core.SettingType.General, s(0)) = s(1)
+        Next
+        env.Connection.ExecUnsecure("update humres set freefield17 = 1 where res_id = 2")
+        env.Connection.ExecUnsecure("insert into GarlaLixEmailSettings (Description, Folder, DocumentType, RequestType, CreateRequestMoment) values ('Mail', 'Requests', 11, 201, 'I')")
+        Call New Queries.ConnectionQuery(env, env.Connection).SaveConnectionInfoEmail(New Models.Settings.ConnectionInfo With {.TenantId = "contoso", .ClientId = "app1", .ClientSecret = "s3cret"})
+        Call New GarlaLix.Jobs.EmailSynch(env).OnStartProces(env)
+        Using client As New Net.WebClient()
+            Dim token = Newtonsoft.Json.Linq.JObject.Parse(client.UploadString(graph.BaseUrl & "/contoso/oauth2/v2.0/token", "client_id=app1&client_secret=s3cret&grant_type=client_credentials"))("access_token").ToString()
+            client.Headers.Add("Authorization", "Bearer " & token)
+            client.Headers.Add("Content-Type", "application/json")
+            Dim carl = "{""emailAddress"":{""name"":""Carl"",""address"":""carl@client.example""}}"
+            For Each box In {({"MailBoxes", "Heating broken"}), ({"MailBoxesOut", "Re: Heating broken"})}
+                Dim folder = Regex.Match(CStr(env.Connection.QueryUnsecure("select " & box(0) & " from GarlaLixHumres where LinkID = 2")), "<Id>(.*?)</Id>").Groups(1).Value
+                client.UploadString(graph.BaseUrl & "/v1.0/users/ann@example.com/mailFolders/" & folder & "/messages", "{""subject"":""" & box(1) & """,""body"":{""content"":""<p>Room 4</p>""},""sender"":" & carl & ",""from"":" & carl & ",""toRecipients"":[" & carl & "],""receivedDateTime"":""2026-03-02T09:30:00Z""}")
+            Next
+        End Using
+        Call New GarlaLix.Jobs.EmailSynch(env).OnStartProces(env)
+
+        Dim web As New HostSession()
+        web.Get("WflRequest.aspx?BCAction=1&ID=" & CStr(env.Connection.QueryUnsecure("select ID from Absences where Type = 201")))
+        Assert.Contains("value=""Heating broken""", web.Html)
+        Dim ann = Regex.Match(web.Get("GarlaLixLogEmailDebug.aspx"), "<option value=""([^""]*)"">Ann Example</option>").Groups(1).Value
+        For Each d In {({"I", "Incoming", "Heating broken"}), ({"O", "Outgoing", "Re: Heating broken"})}
+            web.Post(Fields("FilterUser", ann, "FilterDirection", d(0)))
+            Assert.Matches("<td >" & d(1) & "</td><td >" & d(2) & "</td><td ></td><td ><a href=""DocView.aspx\?DocumentID=", web.Html)
+            Assert.DoesNotContain(If(d(0) = "I", "Outgoing", "Incoming") & "</td>", web.Html)
+        Next
+        Dim scripts = Regex.Matches(web.Html, "<script src=""/?([^""?]+)").Cast(Of Match).Select(Function(m) IO.File.ReadAllText(IO.Path.Combine(HostSession.WebRoot, m.Groups(1).Value)))
+        Assert.Contains("OpenEasyPopUp('o365log_json.aspx?IsEmail=1", web.Html)
+        Assert.Contains(scripts, Function(js) js.Contains("function OpenEasyPopUp("))
+    End Sub
+
+    <Fact>
     Public Sub ScheduledRunsStopAtTheLicenceCheckAndAnUnlicensedSaveQueuesNothing()
         NewRequest("Unlicensed")
         Assert.Null(env.Connection.QueryUnsecure("select 1 from GarlaLixQueue"))

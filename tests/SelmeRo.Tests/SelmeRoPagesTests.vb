@@ -167,5 +167,34 @@ Public Class SelmeRoPagesTests
         web.Post(Fields("Result", "", "Description", "eas", "DescriptionOptions", "1"))
         Assert.Contains("<td >Lease</td>", web.Html)
         Assert.DoesNotContain("<td >Loan</td>", web.Html)
+
+        web.Get("WflRequest.aspx?BCAction=1&ID=" & CStr(data.Value("select ID from Absences where Description = 'Loan' and Type = 301")))
+        web.Post(Form(web, "BCAction", "Delete"))
+        Assert.Matches("The request cannot be found.*<td >Loan</td>", web.Get("SelmeRoDossierLogViewer.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub ADocumentApprovedOnTheHostsDocumentPageIsSentOverTheRightSecretOnly()
+        Dim web As New HostSession()
+        web.Get("DocDocumentEdit.aspx")
+        web.Post(Fields("BCAction", "Save", "Type", "2", "Subject", "Lease", "Status", "30"), "File", Text.Encoding.ASCII.GetBytes("%PDF-1.4 Lease"), "lease.pdf")
+        Dim doc = CStr(data.Value("select ID from BacoDiscussions where Subject = 'Lease'"))
+        ' A connection ID of its own: the client helper keeps each connection's client for the process.
+        data.Env.Connection.ExecUnsecure("insert into SelmeRoConnections (ID, Name, ClientId, Secret) values (15, 'Wrong', 7, 'wrong')")
+        Dim id = data.Save(Nothing, "Type", SelmeRoData.Dossier, "Description", "Lease", "DocumentID", doc, "FreeIntField_01", 0, "FreeIntField_02", 2, "FreeTextField_02", "1", "FreeIntField_05", 15, "FreeBoolField_01", False)
+        data.NewSigner(id, "ann@example.com")
+        data.Save(id, "FreeBoolField_01", True)
+
+        Dim send = PageCode.Open(Of SelmeRoDossierSend)(data.Env)
+        CType(PageCode.Get(send, "SendHID"), Exact.Web.UI.Controls.InputField).Value = HID(id)
+        PageCode.Call(send, "SendDossier")
+        Assert.Contains(PageCode.Messages(send), Function(m) m.Contains("Unauthenticated."))
+        Assert.Equal(0, data.Value("select Status from Absences where ID = @P1", id))
+
+        data.Save(id, "FreeIntField_05", data.ConnectionId)
+        CType(PageCode.Get(send, "SendHID"), Exact.Web.UI.Controls.InputField).Value = HID(id)
+        PageCode.Call(send, "SendDossier")
+        Assert.Contains("Dossier is verzonden!", PageCode.Messages(send))
+        Assert.Equal("lease.pdf", SelmeRoData.ESign.Server.SignRequests.Last().Documents.Single().FileName)
     End Sub
 End Class

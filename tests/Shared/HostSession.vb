@@ -48,7 +48,7 @@ Public Class HostSession
     End Function
 
     ''' <summary>Posts the hidden fields of the last page with the given fields, to that page.</summary>
-    Public Function Post(fields As IDictionary(Of String, String), Optional fileField As String = Nothing, Optional fileContent As Byte() = Nothing) As String
+    Public Function Post(fields As IDictionary(Of String, String), Optional fileField As String = Nothing, Optional fileContent As Byte() = Nothing, Optional fileName As String = "upload.bin") As String
         Dim data As New Dictionary(Of String, String)
         For Each m As Match In Regex.Matches(Html, "<input type=""hidden"" name=""([^""]+)""(?: id=""[^""]*"")? value=""([^""]*)""")
             data(m.Groups(1).Value) = HttpUtility.HtmlDecode(m.Groups(2).Value)
@@ -66,7 +66,7 @@ Public Class HostSession
         For Each kv In data
             write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & kv.Key & """" & vbCrLf & vbCrLf & kv.Value & vbCrLf)
         Next
-        write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""upload.bin""" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
+        write("--" & boundary & vbCrLf & "Content-Disposition: form-data; name=""" & fileField & """; filename=""" & fileName & """" & vbCrLf & "Content-Type: application/octet-stream" & vbCrLf & vbCrLf)
         ms.Write(fileContent, 0, fileContent.Length)
         write(vbCrLf & "--" & boundary & "--" & vbCrLf)
         Return Send("POST", lastPage, "multipart/form-data; boundary=" & boundary, ms.ToArray())
