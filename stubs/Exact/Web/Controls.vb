@@ -358,7 +358,7 @@ Namespace Exact.Web.UI.Controls
             End If
         End Sub
 
-''' <summary>A default that the page sets in its Load applies too, to a field still empty on the page's first show.</summary>
+        ''' <summary>A default that the page sets in its Load applies too, to a field still empty on the page's first show.</summary>
         Protected Overrides Sub OnPreRender(e As EventArgs)
             MyBase.OnPreRender(e)
             If Value Is Nothing AndAlso ValidationDefault IsNot Nothing AndAlso Page IsNot Nothing AndAlso Not Page.IsPostBack Then Value = ValidationDefault
