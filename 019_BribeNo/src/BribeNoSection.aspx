@@ -68,8 +68,8 @@
           <ex:InputField ID="CaptionID" runat="server" />
         </ex:CardField>
         <ex:CardField ID="cfTitleTranslated" runat="server" Caption="Translations">
-          <ex:Image ID="imgTerm" runat="server" ImageSource="images/translate.svg" ToolTip="Translate" OnClick="Translate()" />
-          <ex:Image ID="imgTranslated" runat="server" ImageSource="images/check.svg" ToolTip="Translated" Visible="false" />
+          <ex:Image ID="imgTerm" runat="server" ImageSource="translate.svg" ToolTip="Translate" OnClick="Translate()" />
+          <ex:Image ID="imgTranslated" runat="server" ImageSource="check.svg" ToolTip="Translated" Visible="false" />
         </ex:CardField>
         <ex:CardField ID="cfSectionType" runat="server" Caption="Type">
           <ex:ComboBox ID="SectionType" runat="server" onchange="SysSubmit()" />

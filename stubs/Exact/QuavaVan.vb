@@ -242,7 +242,7 @@ Namespace Exact.Web.UI.Controls
         End Property
     End Class
 
-    ''' <summary>An image that runs a client script when clicked.</summary>
+    ''' <summary>An image from the host's images that runs a client script when clicked.</summary>
     Partial Public Class Image
         Inherits ExactControl
 
@@ -252,7 +252,7 @@ Namespace Exact.Web.UI.Controls
         Public Property OnClick As String
 
         Protected Overrides Sub Render(writer As HtmlTextWriter)
-            writer.Write("<img id=""" & ClientID & """ src=""" & Enc(ImageSource) & """ alt=""" & Enc(ToolTip) & """ title=""" & Enc(ToolTip) & """ onclick=""" & Enc(OnClick) & """/>")
+            writer.Write("<img id=""" & ClientID & """ src=""images/" & Enc(ImageSource) & """ alt=""" & Enc(ToolTip) & """ title=""" & Enc(ToolTip) & """ onclick=""" & Enc(OnClick) & """/>")
         End Sub
     End Class
 

@@ -145,6 +145,10 @@ Public Class QuavaVanPagesTests
             Assert.Contains("<option disabled>Requests</option>", web.Html)
             Assert.Contains("<option disabled>Requests / Invoices</option>", web.Html)
             Assert.Equal({"Param1"}, Values(web.Html, "<input type=""text"" id=""(Param\d)"""))
+            ' Its insert icon comes from the host's images.
+            Dim icon As New HostSession()
+            icon.Get(Values(web.Html, "id=""imgParam1"" src=""([^""]*)""").Single())
+            Assert.Equal(200, icon.Status)
             rule("BCAction") = "Save"
             rule("Param1") = "@Description"
             web.Post(rule)

@@ -1,7 +1,7 @@
 Imports System.Xml.Serialization
 Imports SelmeRo.Models.Create
 Imports SelmeRo.Models.Enums
-Imports SelmeRo.Synergy.General.XmlData
+Imports SelmeRo.Synergy.General.XMLFields
 Imports Exact.Core
 Imports Exact.Data
 Imports Exact.Documents.Common
