@@ -70,7 +70,7 @@ namespace SelmeRo.Synergy.Jobs
 
         /// <summary>
         /// Deletes error requests whose FreeGuidField_01 holds the ID of the Absences row with this
-        /// HID, then removes every RequestTasks row for that request ID. Any exception is
+        /// HID, together with the RequestTasks rows of those error requests. Any exception is
         /// swallowed, so cleanup never blocks creating the dossier.
         /// </summary>
         private void DeleteErrorRequests(int HID)
@@ -84,13 +84,13 @@ namespace SelmeRo.Synergy.Jobs
                     if (reqID == null)
                         return;
 
-                    var sql = "delete from Absences where Type = @P1 and FreeGuidField_01 = @P2;";
+                    // RequestTasks rows are matched on the error requests' own IDs, so they are
+                    // removed before the error requests themselves.
+                    var sql = "delete from RequestTasks where RequestID in (select ID from Absences where Type = @P1 and FreeGuidField_01 = @P2);";
                     conn.ExecUnsecure(sql, new object[] { RequestType_Error, reqID }, EDLQueryOptions.Normal);
 
-                    // RequestTasks rows are matched on the request ID found above, not on the
-                    // error request's own ID.
-                    sql = "delete from RequestTasks where RequestID = @P1;";
-                    conn.ExecUnsecure(sql, RuntimeHelpers.GetObjectValue(reqID), EDLQueryOptions.Normal);
+                    sql = "delete from Absences where Type = @P1 and FreeGuidField_01 = @P2;";
+                    conn.ExecUnsecure(sql, new object[] { RequestType_Error, reqID }, EDLQueryOptions.Normal);
                 }
                 catch (Exception exc)
                 {
