@@ -67,7 +67,7 @@ namespace SelmeRo.Synergy.Jobs
 
             // The helper instance is held open for the whole run, so the per-job using blocks
             // inside HandleProcess work within this scope.
-            using (StiplyClientHelper.get_Instance(env))
+            using (StiplyClientHelper.get_Instance(mEnv))
             {
                 HandleProcess();
             }
