@@ -24,7 +24,7 @@ namespace SelmeRo.Synergy.Jobs
 
         private void SendDossiers()
         {
-            var environment = env;
+            var environment = mEnv;
             var dossiers = new General.Queries.GetDossiersToCreate(ref environment, false).GetDossiersToCreate("", 0, true);
 
             if (dossiers == null || dossiers.Count == 0)
@@ -32,10 +32,10 @@ namespace SelmeRo.Synergy.Jobs
 
             // The error request type is read only when there is work; -1 (the default) turns off
             // both deleting and creating error requests.
-            RequestType_Error = Conversions.ToInteger(env.get_Setting(SettingType.Public, "AlreTorSelmeRoReqTypeError", -1));
+            RequestType_Error = Conversions.ToInteger(mEnv.get_Setting(SettingType.Public, "AlreTorSelmeRoReqTypeError", -1));
             mLogger.LogInfo($"Number of dossiers to create: {dossiers.Count}");
 
-            using (var helper = StiplyClientHelper.get_Instance(env))
+            using (var helper = StiplyClientHelper.get_Instance(mEnv))
             {
                 foreach (var item in dossiers)
                 {
@@ -79,7 +79,7 @@ namespace SelmeRo.Synergy.Jobs
             {
                 try
                 {
-                    var reqID = RuntimeHelpers.GetObjectValue(conn.QueryUnsecure("select ID from Absences where HID = @P1", HID, EDLQueryOptions.QSO_Scalar));
+                    var reqID = RuntimeHelpers.GetObjectValue(mConn.QueryUnsecure("select ID from Absences where HID = @P1", HID, EDLQueryOptions.QSO_Scalar));
                     // No matching request means there is nothing to clean up.
                     if (reqID == null)
                         return;
@@ -87,10 +87,10 @@ namespace SelmeRo.Synergy.Jobs
                     // RequestTasks rows are matched on the error requests' own IDs, so they are
                     // removed before the error requests themselves.
                     var sql = "delete from RequestTasks where RequestID in (select ID from Absences where Type = @P1 and FreeGuidField_01 = @P2);";
-                    conn.ExecUnsecure(sql, new object[] { RequestType_Error, reqID }, EDLQueryOptions.Normal);
+                    mConn.ExecUnsecure(sql, new object[] { RequestType_Error, reqID }, EDLQueryOptions.Normal);
 
                     sql = "delete from Absences where Type = @P1 and FreeGuidField_01 = @P2;";
-                    conn.ExecUnsecure(sql, new object[] { RequestType_Error, reqID }, EDLQueryOptions.Normal);
+                    mConn.ExecUnsecure(sql, new object[] { RequestType_Error, reqID }, EDLQueryOptions.Normal);
                 }
                 catch (Exception exc)
                 {
@@ -109,13 +109,13 @@ namespace SelmeRo.Synergy.Jobs
             {
                 try
                 {
-                    var reqInfo = RuntimeHelpers.GetObjectValue(conn.QueryUnsecure("select ID, SysCreator from Absences where HID = @P1", dossier.ExternalKey, EDLQueryOptions.QSO_DataSet | EDLQueryOptions.QSO_ImportSchema));
+                    var reqInfo = RuntimeHelpers.GetObjectValue(mConn.QueryUnsecure("select ID, SysCreator from Absences where HID = @P1", dossier.ExternalKey, EDLQueryOptions.QSO_DataSet | EDLQueryOptions.QSO_ImportSchema));
                     if (reqInfo == null)
                         return;
 
-                    var brc = new Exact.Repository.BusinessComponent(env, "Request");
+                    var brc = new Exact.Repository.BusinessComponent(mEnv, "Request");
                     brc.AddNew("Type", RequestType_Error);
-                    brc.get_Prop("Description").Value = $"{term.String(4467, "Error")}: {dossier.Title}";
+                    brc.get_Prop("Description").Value = $"{mEnv.Term.String(4467, "Error")}: {dossier.Title}";
                     // Column 0 is ID and column 1 is SysCreator, in the order of the select above;
                     // the error request is assigned to the creator of the original request.
                     brc.get_Prop("FreeGuidField_01").Value = RuntimeHelpers.GetObjectValue(NewLateBinding.LateIndexGet(reqInfo, new object[] { 0 }, null));

@@ -19,9 +19,9 @@ namespace SelmeRo.Synergy.Jobs
 
         private void SendDossiers()
         {
-            // The query takes the environment by ref, so a local copy is passed instead of the
-            // inherited property.
-            var environment = env;
+            // The query takes the environment by ref, so a local copy is passed and the job's
+            // own environment stays as it is.
+            var environment = mEnv;
             var dossiers = new General.Queries.GetDossiersToUpdate(ref environment, false).GetDossiersToUpdate("", 0);
 
             // A null or empty result ends the job before the client helper is created or anything
@@ -31,7 +31,7 @@ namespace SelmeRo.Synergy.Jobs
 
             mLogger.LogInfo($"Number of dossiers to update: {dossiers.Count}");
 
-            using (var helper = StiplyClientHelper.get_Instance(env))
+            using (var helper = StiplyClientHelper.get_Instance(mEnv))
             {
                 foreach (var item in dossiers)
                 {
