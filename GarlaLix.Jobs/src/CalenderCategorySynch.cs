@@ -79,8 +79,7 @@ namespace GarlaLix.Jobs
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var ex2 = ex;
-                mLogging.LogError("Error updating categories", ref ex2);
+                mLogging.LogError("Error updating categories", ref ex);
                 ProjectData.ClearProjectError();
             }
         }

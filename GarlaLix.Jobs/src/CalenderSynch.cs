@@ -124,8 +124,7 @@ namespace GarlaLix.Jobs
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var ex2 = ex;
-                mLogging.LogError("Error retreiving auth token for calendar", ref ex2);
+                mLogging.LogError("Error retreiving auth token for calendar", ref ex);
                 ProjectData.ClearProjectError();
                 return;
             }
@@ -166,8 +165,7 @@ namespace GarlaLix.Jobs
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var ex2 = ex;
-                mLogging.LogError("Error sending items", ref ex2);
+                mLogging.LogError("Error sending items", ref ex);
                 ProjectData.ClearProjectError();
             }
         }
@@ -182,8 +180,7 @@ namespace GarlaLix.Jobs
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var ex2 = ex;
-                mLogging.LogError("Error reading agenda items", ref ex2);
+                mLogging.LogError("Error reading agenda items", ref ex);
                 ProjectData.ClearProjectError();
             }
         }

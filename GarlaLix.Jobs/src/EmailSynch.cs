@@ -78,8 +78,7 @@ namespace GarlaLix.Jobs
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var ex2 = ex;
-                mLogging.LogError("Error retreiving auth token for e-mail", ref ex2);
+                mLogging.LogError("Error retreiving auth token for e-mail", ref ex);
                 ProjectData.ClearProjectError();
                 return;
             }
@@ -125,8 +124,7 @@ namespace GarlaLix.Jobs
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                var ex2 = ex;
-                mLogging.LogError("Error reading e-mail items", ref ex2);
+                mLogging.LogError("Error reading e-mail items", ref ex);
                 ProjectData.ClearProjectError();
             }
         }

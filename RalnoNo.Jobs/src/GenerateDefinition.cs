@@ -41,8 +41,7 @@ namespace RalnoNo.Jobs
             {
                 // Any failure becomes a process-log entry; nothing propagates to the scheduler.
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                base.env.LogProcess("RalnoNo.Jobs.GenerateDefinition", ProcessLogTypes.Error, ex2.Message);
+                base.env.LogProcess("RalnoNo.Jobs.GenerateDefinition", ProcessLogTypes.Error, ex.Message);
                 ProjectData.ClearProjectError();
             }
         }

@@ -43,8 +43,7 @@ namespace RalnoNo.Jobs
                 // Errors are logged to the process log, not rethrown, so the job always returns
                 // normally.
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                base.env.LogProcess("RalnoNo.Jobs.GenerateDefinitionGroup", ProcessLogTypes.Error, ex2.Message);
+                base.env.LogProcess("RalnoNo.Jobs.GenerateDefinitionGroup", ProcessLogTypes.Error, ex.Message);
                 ProjectData.ClearProjectError();
             }
         }

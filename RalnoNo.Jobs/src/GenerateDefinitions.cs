@@ -24,8 +24,7 @@ namespace RalnoNo.Jobs
             {
                 // Failures are logged by message only and not rethrown.
                 ProjectData.SetProjectError(ex);
-                Exception ex2 = ex;
-                base.env.LogProcess("RalnoNo.Jobs.GenerateDefinitions", ProcessLogTypes.Error, ex2.Message);
+                base.env.LogProcess("RalnoNo.Jobs.GenerateDefinitions", ProcessLogTypes.Error, ex.Message);
                 ProjectData.ClearProjectError();
             }
         }
