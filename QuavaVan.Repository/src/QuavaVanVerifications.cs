@@ -100,68 +100,68 @@ namespace QuavaVan.Repository
             {
                 // Two components: the first loads the source rule, the second builds the new
                 // record.
-                BusinessComponent businessComponent = new BusinessComponent(base.env, "QuavaVanVerifications");
-                BusinessComponent businessComponent2 = new BusinessComponent(base.env, "QuavaVanVerifications");
-                businessComponent.Edit(RuntimeHelpers.GetObjectValue(this["ID"]));
-                businessComponent2.AddNew();
+                BusinessComponent source = new BusinessComponent(base.env, "QuavaVanVerifications");
+                BusinessComponent copy = new BusinessComponent(base.env, "QuavaVanVerifications");
+                source.Edit(RuntimeHelpers.GetObjectValue(this["ID"]));
+                copy.AddNew();
                 // Every property of the source is copied first, and the identity, audit and Active
                 // fields are overwritten after that.
-                foreach (ERProperty value in businessComponent.Props.Values)
+                foreach (ERProperty value in source.Props.Values)
                 {
-                    businessComponent2.get_Prop(value.Name).Value = RuntimeHelpers.GetObjectValue(businessComponent.get_Prop(value.Name).Value);
+                    copy.get_Prop(value.Name).Value = RuntimeHelpers.GetObjectValue(source.get_Prop(value.Name).Value);
                 }
 
-                businessComponent2.get_Prop("ID").Value = RuntimeHelpers.GetObjectValue(this["CopyToID"]);
-                businessComponent2.get_Prop("Created").Value = DateAndTime.Now;
-                businessComponent2.get_Prop("Creator").Value = base.env.ResourceID;
-                businessComponent2.get_Prop("Modified").Value = DateAndTime.Now;
-                businessComponent2.get_Prop("Modifier").Value = base.env.ResourceID;
+                copy.get_Prop("ID").Value = RuntimeHelpers.GetObjectValue(this["CopyToID"]);
+                copy.get_Prop("Created").Value = DateAndTime.Now;
+                copy.get_Prop("Creator").Value = base.env.ResourceID;
+                copy.get_Prop("Modified").Value = DateAndTime.Now;
+                copy.get_Prop("Modifier").Value = base.env.ResourceID;
                 // The copy starts inactive, so it does not run until someone enables it.
-                businessComponent2.get_Prop("Active").Value = false;
-                int num = 0;
-                string text;
-                string text2;
+                copy.get_Prop("Active").Value = false;
+                int copyNumber = 0;
+                string description;
+                string suffix;
                 // Tries suffixes " (Copy)", " (Copy 1)", " (Copy 2)" and so on until the
                 // description is unused.
                 while (true)
                 {
                     // Each pass rereads the original description, so suffixes never pile up, as in
                     // "X (Copy) (Copy 1)".
-                    text = Conversions.ToString(businessComponent2.get_Prop("Description").Value);
-                    if (num == 0)
+                    description = Conversions.ToString(copy.get_Prop("Description").Value);
+                    if (copyNumber == 0)
                     {
-                        text2 = $" ({base.env.Term.String(1435, "Copy")})";
+                        suffix = $" ({base.env.Term.String(1435, "Copy")})";
                     }
                     else
                     {
-                        text2 = $" ({base.env.Term.String(1435, "Copy")} {num})";
+                        suffix = $" ({base.env.Term.String(1435, "Copy")} {copyNumber})";
                     }
 
                     // Keeps the description within 255 characters by cutting the base text, never
                     // the suffix. With a 250-character base and an 8-character suffix, the base is
                     // cut to 247, giving 255 in total.
-                    if (checked(text.Length + text2.Length) > 255)
+                    if (checked(description.Length + suffix.Length) > 255)
                     {
-                        text = Strings.Left(text, checked(255 - text2.Length)) + text2;
+                        description = Strings.Left(description, checked(255 - suffix.Length)) + suffix;
                     }
                     else
                     {
-                        text += text2;
+                        description += suffix;
                     }
 
-                    if (base.conn.QueryUnsecure("select top 1 1 from QuavaVanVerifications where Description = @P1", text) == null)
+                    if (base.conn.QueryUnsecure("select top 1 1 from QuavaVanVerifications where Description = @P1", description) == null)
                     {
-                        businessComponent2.get_Prop("Description").Value = text;
+                        copy.get_Prop("Description").Value = description;
                         break;
                     }
                     // Checked arithmetic: if the counter overflows, an exception is thrown instead
                     // of the loop wrapping back to reused suffixes.
-                    num = checked(num + 1);
+                    copyNumber = checked(copyNumber + 1);
                 }
                 // SaveMessagesAsError false: save messages from the copy do not count as errors.
-                businessComponent2.Update(SaveMessagesAsError:false);
-                businessComponent = null;
-                businessComponent2 = null;
+                copy.Update(SaveMessagesAsError:false);
+                source = null;
+                copy = null;
             }
         }
 
@@ -173,13 +173,13 @@ namespace QuavaVan.Repository
         public bool Validate(string PropName)
         {
             bool result = true;
-            string text = "";
+            string errorMessage = "";
             if (Operators.CompareString(PropName, "Message", TextCompare: false) == 0)
             {
                 // Message is required only when Action is "M".
                 if (Operators.ConditionalCompareObjectEqual(this["Action"], "M", TextCompare: false) && string.IsNullOrWhiteSpace(Conversions.ToString(this["Message"])))
                 {
-                    text = base.term.ConstructTerm(1795, "Mandatory", 1778, ":Message");
+                    errorMessage = base.term.ConstructTerm(1795, "Mandatory", 1778, ":Message");
                 }
             }
             else if (Operators.CompareString(PropName, "ActionData", TextCompare: false) == 0)
@@ -191,23 +191,23 @@ namespace QuavaVan.Repository
                 {
                     if (Operators.ConditionalCompareObjectEqual(this["Action"], "O", TextCompare: false))
                     {
-                        text = base.term.ConstructTerm(1795, "Mandatory", 0, ":BPA Platform (Orbis) Task");
+                        errorMessage = base.term.ConstructTerm(1795, "Mandatory", 0, ":BPA Platform (Orbis) Task");
                     }
                     else if (Operators.ConditionalCompareObjectEqual(this["Action"], "S", TextCompare: false) || Operators.ConditionalCompareObjectEqual(this["Action"], "T", TextCompare: false))
                     {
-                        text = base.term.ConstructTerm(1795, "Mandatory", 0, ":Stored Procedure");
+                        errorMessage = base.term.ConstructTerm(1795, "Mandatory", 0, ":Stored Procedure");
                     }
                     else if (Operators.ConditionalCompareObjectEqual(this["Action"], "W", TextCompare: false))
                     {
-                        text = base.term.ConstructTerm(1795, "Mandatory", 421000, ":Easy WordMerge", 421008, "-Definition");
+                        errorMessage = base.term.ConstructTerm(1795, "Mandatory", 421000, ":Easy WordMerge", 421008, "-Definition");
                     }
                     else if (Operators.ConditionalCompareObjectEqual(this["Action"], "N", TextCompare: false))
                     {
-                        text = base.term.ConstructTerm(1795, "Mandatory", 0, ":n8n", 27055, "-Connection");
+                        errorMessage = base.term.ConstructTerm(1795, "Mandatory", 0, ":n8n", 27055, "-Connection");
                     }
                     else
                     {
-                        text = base.term.ConstructTerm(1795, "Mandatory", 10221, ":Action", 8515, "-Data");
+                        errorMessage = base.term.ConstructTerm(1795, "Mandatory", 10221, ":Action", 8515, "-Data");
                     }
                 }
             }
@@ -219,7 +219,7 @@ namespace QuavaVan.Repository
                 {
                     if (string.IsNullOrWhiteSpace(Conversions.ToString(this["ExecuteTable"])))
                     {
-                        text = base.term.ConstructTerm(1795, "Mandatory", 0, ":Tabel uitvoeren");
+                        errorMessage = base.term.ConstructTerm(1795, "Mandatory", 0, ":Tabel uitvoeren");
                     }
                     else
                     {
@@ -228,7 +228,7 @@ namespace QuavaVan.Repository
                         List<string> list = GarlaTor.General.Serializers.Xml2Object<List<string>>(Conversions.ToString(this["ExecuteTable"]));
                         if (list == null || list.Count == 0)
                         {
-                            text = base.term.ConstructTerm(1795, "Mandatory", 0, ":Tabel uitvoeren");
+                            errorMessage = base.term.ConstructTerm(1795, "Mandatory", 0, ":Tabel uitvoeren");
                         }
                         else
                         {
@@ -240,12 +240,12 @@ namespace QuavaVan.Repository
                                 {
                                     if (!tablesQueries.TableIsEasyTable(item))
                                     {
-                                        text = base.term.ConstructTerm(20006, "Invalid", 0, ":Tabel uitvoeren", 0, base.term.ConstructTerm(20005, "Missing", 1253, "-Columns"));
+                                        errorMessage = base.term.ConstructTerm(20006, "Invalid", 0, ":Tabel uitvoeren", 0, base.term.ConstructTerm(20005, "Missing", 1253, "-Columns"));
                                         break;
                                     }
                                     continue;
                                 }
-                                text = base.term.ConstructTerm(11337, "Not found", 0, ":Tabel uitvoeren", 0, item);
+                                errorMessage = base.term.ConstructTerm(11337, "Not found", 0, ":Tabel uitvoeren", 0, item);
                                 break;
                             }
                         }
@@ -258,15 +258,15 @@ namespace QuavaVan.Repository
                 // below, because ValidateConnection writes its own messages.
                 return ValidateConnection(PropName);
             }
-            if (text.Length > 0)
+            if (errorMessage.Length > 0)
             {
                 if (ValidationErrors.ContainsKey(PropName))
                 {
-                    ValidationErrors[PropName] = text;
+                    ValidationErrors[PropName] = errorMessage;
                 }
                 else
                 {
-                    ValidationErrors.Add(PropName, text);
+                    ValidationErrors.Add(PropName, errorMessage);
                 }
                 result = false;
             }
@@ -298,9 +298,8 @@ namespace QuavaVan.Repository
             catch (Exception ex)
             {
                 ProjectData.SetProjectError(ex);
-                bool result = false;
                 ProjectData.ClearProjectError();
-                return result;
+                return false;
             }
         }
     }
