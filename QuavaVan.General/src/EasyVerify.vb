@@ -1162,13 +1162,13 @@ Public Class EasyVerify
             End If
 
             'Sort in length
-            Dim list2 As List(Of String) = props.OrderByDescending(Function(s) s.Length).ToList
+            Dim sortedProps As List(Of String) = props.OrderByDescending(Function(s) s.Length).ToList
 
             ' The list is cached per BC name and mode for the whole session. The _Changed
             ' entries it holds come from the dirty properties of the call that filled the
             ' cache.
-            If session IsNot Nothing Then session(key) = list2 'Store in session
-            Return list2
+            If session IsNot Nothing Then session(key) = sortedProps 'Store in session
+            Return sortedProps
         ElseIf session Is Nothing Then
             'Not logged in
             Return props
