@@ -120,23 +120,26 @@ Partial Public Class StiplyClient
 			Dim Tries As Integer = 0
 			Dim result As Net.Http.HttpResponseMessage
 			' The loop repeats only after WaitIfNecessary_NeedRetry has waited out a 429. The
-			' repeat then restarts the whole call recursively with the same Params, so the
-			' token check and client reset run again before resending.
+			' repeat then runs the token check and client reset again and rebuilds the request
+			' with the same Params before resending.
 			Do
-				If Tries = 0 Then
-					If Not Params.FormData Is Nothing Then
-						result = Await _httpClient.PostAsync(Adress, Params.FormData)
-					Else
-						result = Await _httpClient.SendAsync(request)
-					End If
+				If Tries > 0 Then
+					GenerateBearer(method)
+					InitHttpClient()
+					_httpClient.DefaultRequestHeaders.Authorization = New System.Net.Http.Headers.AuthenticationHeaderValue("Bearer", Bearer.access_token)
+					request = New HttpRequestMessage(method, Adress)
+					request.Headers.Add("Authorization", String.Format("Bearer {0}", Bearer.access_token))
+					If Not Params.JSonBody Is Nothing Then request.Content = New StringContent(JSonBody, Text.Encoding.UTF8, "application/json")
+				End If
+				If Not Params.FormData Is Nothing Then
+					result = Await _httpClient.PostAsync(Adress, Params.FormData)
 				Else
-					_httpClient.CancelPendingRequests()
-					Return Await ExecuteTask(url, method, Params)
+					result = Await _httpClient.SendAsync(request)
 				End If
 				Tries += 1
 			Loop While Tries < 5 AndAlso WaitIfNecessary_NeedRetry(result)
 
-			If Tries >= 5 Then Throw New Exception("Retried 5 times, failed.")
+			If Tries >= 5 AndAlso result.StatusCode = 429 Then Throw New Exception("Retried 5 times, failed.")
 
 			If result.IsSuccessStatusCode Then
 				If Params.DataType = ExecuteParams.DataTypeToReturn.String Then
