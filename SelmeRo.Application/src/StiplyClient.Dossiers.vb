@@ -142,13 +142,14 @@ Partial Public Class StiplyClient
 		Dim request As Models.ExtendTerm
 		Dim result As ValidationResult
 		' Validation runs outside the Try, so validation errors reach the caller. Errors from
-		' the request itself are discarded below.
+		' the request itself are rethrown below.
 		result = UpdateDossierValidator.Validate(Term)
 		If Not result.OK Then Throw New ValidationException With {.ValidationResult = result}
 		request = Model2Stiply.Map(Term)
 		Try
 			Await ExecuteTask(URLs.ExtendTerm, Net.Http.HttpMethod.Post, New ExecuteParams With {.DossierID = DossierID, .JSonBody = request})
 		Catch ex As Exception
+			Throw
 		End Try
 	End Function
 	''' <summary>
@@ -156,11 +157,12 @@ Partial Public Class StiplyClient
 	''' </summary>
 	Public Async Function CancelDossier(DossierID As Integer, canceldata As SelmeRo.Models.Update.CancelDossier) As Task
 		Dim request As Models.CancelDossier
-		' A mapping failure reaches the caller, but request errors are discarded.
+		' A mapping failure reaches the caller, and so do request errors.
 		request = Model2Stiply.Map(canceldata)
 		Try
 			Await ExecuteTask(URLs.CancelDossier, Net.Http.HttpMethod.Post, New ExecuteParams With {.DossierID = DossierID, .JSonBody = request})
 		Catch ex As Exception
+			Throw
 		End Try
 	End Function
 	''' <summary>
@@ -189,10 +191,12 @@ Partial Public Class StiplyClient
 	''' </summary>
 	Public Async Function DeleteDossier(DossierID As Integer) As Task
 		Try
-			' Errors are discarded, so a failed delete cannot be told apart from a successful
+			' Errors are rethrown, so a failed delete can be told apart from a successful
 			' one.
 			Await ExecuteTask(URLs.DeleteDossier, HttpMethod.Delete, New ExecuteParams With {.DossierID = DossierID})
 		Catch ex As Exception
+			' A dossier that the service no longer knows is already gone, as a delete wants.
+			If ex.Message <> "Record not found" Then Throw
 
 		End Try
 	End Function
