@@ -96,10 +96,13 @@ Partial Public Class StiplyClient
 	''' </summary>
 	Public Sub GenerateBearer(method As Net.Http.HttpMethod)
 
-		If Not _httpClient Is Nothing AndAlso Not Bearer Is Nothing Then
+		If Not Bearer Is Nothing Then
 			' For example, with expires_in 3600, a token created 3565 seconds ago is kept
 			' (3565 + 30 = 3595 < 3600), but one created 3570 seconds ago is renewed.
-			If (DateTime.Now - Bearer.created_date).TotalSeconds + 30 < Bearer.expires_in Then Return
+			If (DateTime.Now - Bearer.created_date).TotalSeconds + 30 < Bearer.expires_in Then
+				If _httpClient Is Nothing Then InitHttpClient()
+				Return
+			End If
 		End If
 
 		InitHttpClient()
