@@ -58,7 +58,7 @@ Public Class SelmeRoDossierDelete
             ErrorMsg.Errors.Add(term.String(0, "U heeft niet de juiste rol om de dossiers te verwijderen."))
         End If
 
-        If IsPostBack Then
+        If IsPostBack AndAlso Not [ReadOnly] Then
             ' Delete the dossier
             DeleteDossier()
         End If
