@@ -119,7 +119,7 @@ Partial Public Class SelmeRoDossierLogViewer
                     Case "colDossierID"
                         .AppendWhere(New String() {"l.StiplyID"}, lvLog.Paging.Value, lvLog.SortDescending)
                     Case Else
-                        .AppendWhere(New String() {"l.SysModified"}, lvLog.Paging.Value, lvLog.SortDescending)
+                        .AppendWhere(New String() {"l.SysModified"}, lvLog.Paging.Value, True)
                 End Select
             End With
         End If
@@ -193,7 +193,7 @@ Partial Public Class SelmeRoDossierLogViewer
         End If
 
         If DossierID.Value IsNot Nothing AndAlso DossierID.Value > 0 Then
-            qb.AppendWhere("l.RequestHID", DossierID.Value)
+            qb.AppendWhere("l.StiplyID", DossierID.Value)
         End If
     End Sub
 
