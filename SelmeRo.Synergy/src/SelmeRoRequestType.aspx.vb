@@ -33,8 +33,6 @@ Public Class SelmeRoRequestType
             MyBase.ReadOnly = True
         End If
 
-        MyBase.AccessDenied()
-
         ' InitUI must run first, because GenerateRequestTypes validates the pulldown values that
         ' InitUI fills.
         InitUI()
@@ -165,7 +163,7 @@ Public Class SelmeRoRequestType
         bc.Prop("ProcessRoleLevel").Value = 3
         bc.Prop("RealizeRole").Value = RequestRole.Value
         bc.Prop("RealizeRoleCompanyOrigin").Value = 1
-        bc.Prop("RealizeRoleCompanyOrigin").Value = 3
+        bc.Prop("RealizeRoleLevel").Value = 3
         bc.Prop("ReopenCompleted").Value = 0
         bc.Prop("ReopenRoleCompanyOrigin").Value = 1
         bc.Prop("ReopenRoleLevel").Value = 3
