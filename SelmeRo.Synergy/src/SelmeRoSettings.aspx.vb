@@ -154,6 +154,7 @@ Partial Public Class SelmeRoSettings
             cfProxyUserPassword.Visible = False
         Else
             cfProxyAddress.Visible = True
+            cfProxyCurrentUser.Visible = True
 
             If CType(ifProxyCurrentUser.Value, Boolean) Then
                 cfProxyUserName.Visible = False
@@ -473,7 +474,7 @@ Partial Public Class SelmeRoSettings
 
             If oConnection.ID = 0 Then
                 If Not String.IsNullOrWhiteSpace(oConnection.Name) _
-                AndAlso (String.IsNullOrWhiteSpace(oConnection.Secret) OrElse oConnection.ClientId < 0) Then
+                AndAlso (String.IsNullOrWhiteSpace(oConnection.Secret) OrElse oConnection.ClientId <= 0) Then
                     ' key/secret nieuwe connectie gevuld
                     ErrorMsg.Errors.Add($"De nieuwe connectie {oConnection.Name} is niet volledig gevuld.")
                 End If
@@ -482,7 +483,7 @@ Partial Public Class SelmeRoSettings
                     ErrorMsg.Errors.Add($"Bij connectie met clientId {oConnection.ClientId} ontbreekt de naam.")
                 End If
 
-                If String.IsNullOrWhiteSpace(oConnection.Secret) OrElse oConnection.ClientId < 0 Then
+                If String.IsNullOrWhiteSpace(oConnection.Secret) OrElse oConnection.ClientId <= 0 Then
                     ' key/secret bestaande connectie gevuld
                     If String.IsNullOrWhiteSpace(oConnection.Name) Then
                         ErrorMsg.Errors.Add($"De connectie met clientId {oConnection.ClientId} is niet volledig gevuld.")
