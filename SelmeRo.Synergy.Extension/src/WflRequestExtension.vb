@@ -569,7 +569,7 @@ Public Class WflRequestExtension
         ' we add the new sign button, not to be used when allready signing has started
         If GetCurrentStatus() = 0 Then
             ' as soon as we have 10 sigers, we abort the option to add a new one ...
-            If lvSigners.Data Is Nothing OrElse (lvSigners.Data IsNot Nothing AndAlso UBound(lvSigners.Data) <= 9) Then
+            If lvSigners.Data Is Nothing OrElse (lvSigners.Data IsNot Nothing AndAlso UBound(lvSigners.Data) < 9) Then
 
                 Dim btn As New Exact.Web.UI.Controls.Button()
                 btn.ID = "btnActSignNewSigner"
@@ -671,7 +671,7 @@ Public Class WflRequestExtension
 
                 .RowCellStandardRef(
                     Exact.Core.Tools.FormatHumanID(CStr(.Data(i, SignerFields.HID))),
-                    Exact.Web.Standard.StandardRef.Employee,
+                    Exact.Web.Standard.StandardRef.Request,
                     CStr(.Data(i, SignerFields.ID)),
                     "",
                     "")
