@@ -68,7 +68,7 @@ Public Module Validators
         If String.IsNullOrWhiteSpace(Mail) Then Return False
         Dim pos As Integer = Mail.IndexOf("@")
         If pos < 1 Then Return False
-        If Mail.IndexOf(".", pos + 3) < 1 Then Return False
+        If pos + 3 > Mail.Length OrElse Mail.IndexOf(".", pos + 3) < 1 Then Return False
         Return True
     End Function
 
