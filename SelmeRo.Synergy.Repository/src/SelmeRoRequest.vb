@@ -455,7 +455,7 @@ Public Class SelmeRoRequest : Inherits GKErcBase
 				extendTerm.TermPeriod = SelmeRo.Models.Enums.TermPeriods.Month
 				' CInt rounds to the nearest whole month, using banker's rounding on .5.
 				' Example: 100 days gives 3.33, which becomes 3 months.
-				extendTerm.TermCount = CInt(extendDays / 30)
+				extendTerm.TermCount = Math.Min(CInt(extendDays / 30), 9)
 
 				minimumDate = minimumDate.AddDays(-1).AddMonths(extendTerm.TermCount)
 			End If
@@ -485,6 +485,7 @@ Public Class SelmeRoRequest : Inherits GKErcBase
 					Catch ex As Exception
 						Dim message As String = $"Error extending dossier {Me.Value("FreeTextField_15")} (request: {Tools.FormatHumanID(Me.Value("HumanID"))}): {ex.Message}"
 						Me.env.LogError(HttpContext.Current, message)
+						Throw
 					End Try
 				End Using
 			End Using
@@ -526,9 +527,9 @@ Public Class SelmeRoRequest : Inherits GKErcBase
 	End Function
 
 	Public Overrides Sub PerformDelete()
-		If Me.Value("Type") <> Me.RequestTypeDossier AndAlso Me.Value("Type") <> Me.RequestTypeSigner Then
-			' Request types other than dossier and signer use the standard delete with the key
-			' fields copied over.
+		If (Me.Value("Type") <> Me.RequestTypeDossier AndAlso Me.Value("Type") <> Me.RequestTypeSigner) OrElse (Me.Value("Type") = Me.RequestTypeSigner AndAlso Me.Value("Status") = 0) Then
+			' Request types other than dossier and signer, and signer requests in status 0, use
+			' the standard delete with the key fields copied over.
 			With New DeleteRequest()
 				.Init(Me.env, ERComponentRelationType.DETAILHEADER, "")
 				.ID = Me.Value("ID")
@@ -627,9 +628,9 @@ Public Class SelmeRoRequest : Inherits GKErcBase
 			.AppendWhereParameter("Type", 2)
 		End With
 
-		' This is a direct table update. It sets the title on every signer request that shares
-		' this RelatedRequestID.
-		Me.conn.Exec(updateQuery, {Me.Value("RelatedRequestID"), Me.RequestTypeSigner}, EDLQueryOptions.None, Nothing, -1)
+		' This is a direct table update. It sets the title on every signer request linked to
+		' the same dossier request.
+		Me.conn.Exec(updateQuery, {If(Me.Value("Type") = Me.RequestTypeDossier, Me.Value("ID"), Me.Value("RelatedRequestID")), Me.RequestTypeSigner}, EDLQueryOptions.None, Nothing, -1)
 	End Sub
 
 End Class
