@@ -307,7 +307,7 @@ Public Class AlreTorList
             If elWorker.EasyListRequestInfo IsNot Nothing AndAlso elWorker.NeedSQLParameters Then
                 ' ReturnJsonData calls Response.End, which stops the request, so nothing after it
                 ' runs.
-                JsonData = "{""error""=""" & Me.term.ConstructTerm(20005, "Missing", 26031, ":Parameters") & """}" '"Missing:Parameters"
+                JsonData = "{""error"":""" & Me.term.ConstructTerm(20005, "Missing", 26031, ":Parameters") & """}" '"Missing:Parameters"
                 ReturnJsonData(JsonData)
                 Return
             Else
@@ -322,7 +322,7 @@ Public Class AlreTorList
         Else
             ' Double quotes in the message are turned into single quotes so they do not close the
             ' JSON string.
-            JsonData = "{""error""=""" & elWorker.GetNoDataFoundMessage.Replace("""", "'") & """}"
+            JsonData = "{""error"":""" & elWorker.GetNoDataFoundMessage.Replace("""", "'") & """}"
         End If
 
         ReturnJsonData(JsonData)
