@@ -396,7 +396,7 @@ Public Class AlreTorListImport
                     bc.Update()
                 End If
             Catch ex As Exception
-
+                Throw New Exception(term.ConstructTerm(0, Def.Description, 0, ":" + ex.Message))
             End Try
         End If
     End Sub
