@@ -216,7 +216,7 @@ Public Class AlreTorListTotals
 				Dim caption As String = If(.Data(i, GroupFields.Caption), "").ToString
 				' A CaptionID above 0 selects a translated term, with the stored Caption passed
 				' along as its default.
-				Dim captionID As Integer = CInt(If(.Data(i, GroupFields.CaptionID), 0))
+				Dim captionID As Integer = If(Convert.IsDBNull(.Data(i, GroupFields.CaptionID)), 0, CInt(If(.Data(i, GroupFields.CaptionID), 0)))
 				If captionID > 0 Then
 					caption = term.String(captionID, caption)
 				End If
