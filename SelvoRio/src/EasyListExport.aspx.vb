@@ -150,11 +150,23 @@ Public Class AlreTorListExport
 
 #Region "Do Export"
 
+    Private ExportFailed As Boolean
+
+    Private Class Utf8StringWriter
+        Inherits StringWriter
+        Public Overrides ReadOnly Property Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
+    End Class
+
     Private Sub HandleExport()
         ' An export runs for a single ExportID, or on a postback that set DoExport to 1 for the
         ' checked rows.
         If ExportID.Value IsNot Nothing OrElse (IsPostBack AndAlso DoExport.Value = 1) Then
             Dim Definitions As List(Of RequestInformation) = GetDefinitionsToExport()
+
+            If ExportFailed Then
+                errmsg.Mode = BCErrorMessages.BCErrorMessagesMode.Error
+                Exit Sub
+            End If
 
             ' This also covers selections whose definitions all failed to load or were not found.
             If Definitions.Count = 0 Then
@@ -195,7 +207,7 @@ Public Class AlreTorListExport
         End If
 
         For Each id As Object In ids
-            ' A failing definition is reported and skipped, so the others are still exported.
+            ' A failing definition is reported, and no file is sent so the report is shown.
             Try
                 ' Definition is an Object, so BulkActions and Totals are set through late binding.
                 Dim Definition As Object = RequestInformationHelper.RequestInformationForID(env, conn, CStr(id), True)
@@ -206,13 +218,14 @@ Public Class AlreTorListExport
                 End If
             Catch ex As Exception
                 errmsg.Errors.Add(ex.Message)
+                ExportFailed = True
             End Try
         Next
         Return ret
     End Function
 
     Private Function CreateXML(ByRef Definitions As List(Of RequestInformation)) As String
-        Dim Writer As New StringWriter()
+        Dim Writer As New Utf8StringWriter()
         ' Serializing the list means even a single definition gets an ArrayOfRequestInformation
         ' root.
         Dim serializer As New XmlSerializer(Definitions.GetType())
@@ -230,7 +243,7 @@ Public Class AlreTorListExport
         Response.ClearHeaders()
         Response.Expires = -1
         Response.ContentType = "application/xml; charset=""utf-8"""
-        Response.AddHeader("Content-Disposition", "attachment;filename=" & filename)
+        Response.AddHeader("Content-Disposition", "attachment;filename=""" & filename & """")
         Response.Write(xml)
         ' Ending the response keeps the page markup out of the downloaded file.
         Response.End()
