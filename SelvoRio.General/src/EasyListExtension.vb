@@ -93,7 +93,7 @@ Public Class EasyListExtension
                 If pos > 0 Then
                     pos = pos + startlook.Length
                     Dim endpos = js.IndexOf("&", pos)
-                    If endpos = 0 Then endpos = js.IndexOf("}", pos) + 1
+                    If endpos = -1 Then endpos = js.IndexOf("}", pos) + 1
 
                     Dim EasyListID = js.Substring(pos, endpos - pos)
                     ' FreeTextField_06 is preferred as the name. Description is used when it
