@@ -1388,6 +1388,9 @@ Public Class EasyListWorker
                 colStyle = ""
                 Dim columnName As String = mOriginalColumnName(column.ColumnName)
                 If IsCheckboxColumn(columnName) Then
+                    If addColStyleToColumn AndAlso bFirstRow Then
+                        colNr += 1
+                    End If
                     If row.IsNull(column.ColumnName) Then
                         lv.RowCell("", "", True)
                     Else
