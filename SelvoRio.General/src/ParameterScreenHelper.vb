@@ -245,6 +245,8 @@ Public Class ParameterScreenHelper
 
             If pi.CurrentValue IsNot Nothing Then
                 fld.Value = pi.CurrentValue
+            ElseIf pi.ParamType = ParameterInfo.ParamTypes.Browser AndAlso fld.Value IsNot Nothing Then
+                ' The browse field already holds the value read from the request.
             Else
                 fld.Value = Nothing
                 ' A mandatory empty field is always marked invalid. It is added to the error list
