@@ -761,7 +761,7 @@ Public Class TotalsWorker
 		' {count} is replaced before {value}. A group value that contains the text "{count}"
 		' is therefore left as it is.
 		If group IsNot Nothing AndAlso group.Column IsNot Nothing AndAlso firstrow IsNot Nothing Then
-			caption = Regex.Replace(caption, "\{value\}", FormatValue(env, term, group.Column, firstrow(group.Column.InternalName)), RegexOptions.IgnoreCase)
+			caption = Regex.Replace(caption, "\{value\}", Function(m) FormatValue(env, term, group.Column, firstrow(group.Column.InternalName)), RegexOptions.IgnoreCase)
 		Else
 			' For the grand total, {value} becomes empty.
 			caption = Regex.Replace(caption, "\{value\}", "", RegexOptions.IgnoreCase)
