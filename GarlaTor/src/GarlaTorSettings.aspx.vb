@@ -118,15 +118,17 @@ Public Class GarlaTorSettings
 
     ''' <summary>
     ''' Fills one slot's name and connection fields from the company setting, or clears both when
-    ''' the setting is absent.
+    ''' the setting is absent and GetConnectionString is True.
     ''' </summary>
     Private Sub LoadSettingConn(SettingName As String, ifName As String, ifConn As String, Optional GetConnectionString As Boolean = True)
         Dim AlreTorConnMngr = New ConnectionStringHelper()
         Dim connString As ConnectionString = AlreTorConnMngr.GetConnectionString(Me.env, SettingName)
 
         If connString Is Nothing Then
-            DirectCast(Me.Page.FindControl(ifName), InputField).Value = ""
-            DirectCast(Me.Page.FindControl(ifConn), InputField).Value = ""
+            If GetConnectionString Then
+                DirectCast(Me.Page.FindControl(ifName), InputField).Value = ""
+                DirectCast(Me.Page.FindControl(ifConn), InputField).Value = ""
+            End If
         Else
             If GetConnectionString Then
                 DirectCast(Me.Page.FindControl(ifName), InputField).Value = connString.Name
