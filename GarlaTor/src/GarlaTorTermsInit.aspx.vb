@@ -51,8 +51,10 @@ Public Class GarlaTorTermsInit
             End If
             cfLanguages.Visible = False
             FillLanguages()
-            ErrorMsg.Errors.Add(term.ConstructTerm(26605, "Updated", 990, ":Terms"))
-            ErrorMsg.Mode = BCErrorMessages.BCErrorMessagesMode.Information
+            If ErrorMsg.Errors.Count = 0 Then
+                ErrorMsg.Errors.Add(term.ConstructTerm(26605, "Updated", 990, ":Terms"))
+                ErrorMsg.Mode = BCErrorMessages.BCErrorMessagesMode.Information
+            End If
         End If
     End Sub
 
