@@ -47,7 +47,7 @@ Public Class ConnectionStringHelper
             AES.Key = hash
             AES.Mode = System.Security.Cryptography.CipherMode.ECB
             Dim DESEncrypter As System.Security.Cryptography.ICryptoTransform = AES.CreateEncryptor
-            Dim Buffer As Byte() = System.Text.ASCIIEncoding.ASCII.GetBytes(input)
+            Dim Buffer As Byte() = System.Text.Encoding.UTF8.GetBytes(input)
             encrypted = Convert.ToBase64String(DESEncrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
             Return encrypted
         Catch ex As Exception
@@ -70,7 +70,7 @@ Public Class ConnectionStringHelper
             AES.Mode = System.Security.Cryptography.CipherMode.ECB
             Dim DESDecrypter As System.Security.Cryptography.ICryptoTransform = AES.CreateDecryptor
             Dim Buffer As Byte() = Convert.FromBase64String(input)
-            decrypted = System.Text.ASCIIEncoding.ASCII.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
+            decrypted = System.Text.Encoding.UTF8.GetString(DESDecrypter.TransformFinalBlock(Buffer, 0, Buffer.Length))
             Return decrypted
         Catch ex As Exception
             Throw New ApplicationException("Connecion string could not be decrypted.")
@@ -193,7 +193,7 @@ Public Class ConnectionStringHelper
                 If cmd.UseTransaction = ExecuteQueryCommand.TransactionTypes.ExactTransaction Then
                     If ExactTransaction IsNot Nothing Then ExactTransaction.Commit()
                 ElseIf cmd.UseTransaction = ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction Then
-                    connToUse.QueryUnsecure(tranCommit, Nothing, CType(0, EDLQueryOptions), Nothing, -1)
+                    If tranBegin.StartsWith("begin tran") Then connToUse.QueryUnsecure(tranCommit, Nothing, CType(0, EDLQueryOptions), Nothing, -1)
                 End If
             End If
             Return ds
@@ -256,7 +256,7 @@ Public Class ConnectionStringHelper
                 If cmd.UseTransaction = ExecuteQueryCommand.TransactionTypes.ExactTransaction Then
                     If ExactTransaction IsNot Nothing Then ExactTransaction.Commit()
                 ElseIf cmd.UseTransaction = ExecuteQueryCommand.TransactionTypes.SqlQueryTransaction Then
-                    connToUse.QueryUnsecure(tranCommit, Nothing, CType(0, EDLQueryOptions), Nothing, -1)
+                    If tranBegin.StartsWith("begin tran") Then connToUse.QueryUnsecure(tranCommit, Nothing, CType(0, EDLQueryOptions), Nothing, -1)
                 End If
             End If
         Catch ex As Exception
