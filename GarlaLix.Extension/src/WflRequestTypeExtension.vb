@@ -438,7 +438,7 @@ Public Class WflRequestTypeExtension
             span.Style.Add("width", "30px")
             span.Style.Add("height", "100%")
             span.Style.Add("background-color", strColour)
-            span.Style.Add("border-color", "black 1px solid")
+            span.Style.Add("border", "black 1px solid")
             span.Style.Add("font-size", "15px")
             span.Style.Add("display", "inline-block")
             ' Non-breaking spaces give the inline-block span content, so the swatch has visible
