@@ -195,8 +195,8 @@ Public Class GraphService
         ' langs alle gewenste folders gaan
         For Each folder In UserMails
 
-            ' A stored Id is checked on every run. Any non-success status, not only 404, clears
-            ' the Id.
+            ' A stored Id is checked on every run. Only a 404 clears the Id; other failures keep
+            ' the Id and DeltaLink.
             If Not String.IsNullOrWhiteSpace(folder.Id) Then
                 ' Folder zonder parent: check op bestaan
                 url = $"{ctx.ConnectionInfo.ApiUrl}/users/{user.EMail}/mailFolders/{folder.Id}?$select=displayName"
@@ -204,7 +204,7 @@ Public Class GraphService
 
                 ' Clearing DeltaLink as well forces a fresh delta for the folder once it is found
                 ' or created again.
-                If Not response.IsSuccessStatusCode Then
+                If response.StatusCode = HttpStatusCode.NotFound Then
                     ' Folder bestaat niet meer, ook de custom folder weg
                     folder.Id = ""
                     folder.DeltaLink = ""
@@ -1136,8 +1136,8 @@ Public Class GraphService
 
 
     ''' <summary>
-    ''' ErrorOccured is always True. If the body deserialises to Nothing, code and message stay
-    ''' empty. Non-JSON text makes DeserializeObject throw out of the caller.
+    ''' ErrorOccured is always True. If the body is not JSON, deserialises to Nothing or holds no
+    ''' error detail, code and message stay empty.
     ''' </summary>
     Private Function CreateEventMessageResponseCalendar(action As String, user As String, RequestID As String, resultText As String) As Models.Calendar.Event.MessageResponse
         ' https://learn.microsoft.com/en-us/graph/errors?source=recommendations
@@ -1145,8 +1145,12 @@ Public Class GraphService
         Dim fouteTekst = ""
 
 
-        Dim GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(resultText)
-        If GraphFout IsNot Nothing Then
+        Dim GraphFout As GraphApiErrorResponse = Nothing
+        Try
+            GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(resultText)
+        Catch
+        End Try
+        If GraphFout IsNot Nothing AndAlso GraphFout.ErrorDetail IsNot Nothing Then
             fouteCode = GraphFout.ErrorDetail.Code
             fouteTekst = GraphFout.ErrorDetail.Message
 
@@ -1168,8 +1172,12 @@ Public Class GraphService
         Dim fouteCode = ""
         Dim fouteTekst = ""
 
-        Dim GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(resultText)
-        If GraphFout Is Nothing Then
+        Dim GraphFout As GraphApiErrorResponse = Nothing
+        Try
+            GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(resultText)
+        Catch
+        End Try
+        If GraphFout Is Nothing OrElse GraphFout.ErrorDetail Is Nothing Then
             fouteTekst = "Unknown error"
         Else
             fouteCode = GraphFout.ErrorDetail.Code
@@ -1277,14 +1285,18 @@ Public Class GraphService
                         End If
                         Dim resultText As String = Await response.Content.ReadAsStringAsync()
 
-                        Dim GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.Errors.GraphApiErrorResponse)(resultText)
+                        Dim GraphFout As Models.Errors.GraphApiErrorResponse = Nothing
+                        Try
+                            GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.Errors.GraphApiErrorResponse)(resultText)
+                        Catch
+                        End Try
                         If GraphFout Is Nothing Then
                             Fout += "Unknown error"
                         Else
                             Fout += GraphFout.ToString
                         End If
                         logger.LogError(Fout)
-                        If GraphFout IsNot Nothing Then
+                        If GraphFout IsNot Nothing AndAlso GraphFout.ErrorDetail IsNot Nothing Then
                             ' ErrorInvalidUser stops all further category calls for this user.
                             If GraphFout.ErrorDetail.Code = "ErrorInvalidUser" Then
                                 ' Account bestaat niet meer
@@ -1302,7 +1314,11 @@ Public Class GraphService
             Fout = $"Error reading Categories for user {user.EMail}: "
             ' A failed read of the categories is only logged; no category is created or changed.
             Dim resultText As String = Await response.Content.ReadAsStringAsync()
-            Dim GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.Errors.GraphApiErrorResponse)(resultText)
+            Dim GraphFout As Models.Errors.GraphApiErrorResponse = Nothing
+            Try
+                GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.Errors.GraphApiErrorResponse)(resultText)
+            Catch
+            End Try
             If GraphFout Is Nothing Then
                 Fout += "Unknown error"
             Else
