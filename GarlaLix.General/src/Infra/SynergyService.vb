@@ -250,8 +250,11 @@ Namespace Infra
 			Dim DontChangeType As Boolean = ctx.Env.Setting(SettingType.Universal, "GarlaLixCalendarDontChangeType", 0) <> 0
 			' Per series master the IDs of the occurrences that are still in Outlook
 			Dim foldersOrderedForProcessing As New Dictionary(Of String, List(Of String))
+			' Exchange IDs of items kept by Synergy-leading handling; these are still in Outlook
+			Dim synergyLeadingIds As New List(Of String)
 
 			For Each itm In items
+				doCheckRequestType = False
 				' Exchange IDs are compared case-sensitively, so IDs that differ only in letter
 				' case never match each other.
 				editeableRequestID = ctx.Conn.QueryUnsecure("select top 1 LinkID from GarlaLixRequest where ExchangeID collate Latin1_General_CS_AS = @P1 collate Latin1_General_CS_AS", itm.Id, CType(16, EDLQueryOptions))
@@ -573,7 +576,7 @@ Namespace Infra
 								If braRequest.Prop("Status").Value = 0 OrElse braRequest.Prop("Status").Value = 1 Then braRequest.Prop("Status").Value = 5
 								braRequest.Update(False)
 								itmSaved = True
-								StoreInLogCalendarNew(user.EMail, itm, itm.Id)
+								StoreInLogCalendarUpdate(user.EMail, editeableRequestID, itm, itm.Id)
 							Catch ex2 As Exception
 								Dim errorMessage As String = ex2.Message
 								If Not ex2.InnerException Is Nothing Then errorMessage += ". " + ex2.InnerException.Message
@@ -611,6 +614,8 @@ Namespace Infra
 
 					If itmSaved Then itm.RequestID = CStr(braRequest.Prop("ID").Value)
 					braRequest = Nothing
+				Else
+					synergyLeadingIds.Add(itm.Id)
 				End If
 			Next
 
@@ -628,7 +633,7 @@ Namespace Infra
 						For i As Integer = 0 To UBound(rrows)
 							myRequestID = CStr(rrows(i, 0))
 							myExchangeID = CStr(rrows(i, 1))
-							If Not myIds.Contains(myExchangeID) Then
+							If Not myIds.Contains(myExchangeID) AndAlso Not synergyLeadingIds.Contains(myExchangeID) Then
 								RejectRequest(myRequestID, user.Id)
 							End If
 						Next
@@ -948,6 +953,7 @@ where
 							Dim rcontacts = ctx.Conn.QueryUnsecure("select top 1 cmp_wwn, cnt_id from cicntp where cnt_id = @P1 and cnt_email is not null and cnt_email = @P2", New Object() {myContactID, AttendeeEmail}, CType(32, EDLQueryOptions))
 							If Not rcontacts Is Nothing Then
 								' Zet de firmaID en het contactID
+								myUseCriteriaCustomerField = Nothing
 								If itmCoRe.LinkedAccountField.HasValue AndAlso criteria.ExtraCustomerAndContactsFields.ContainsKey(itmCoRe.LinkedAccountField.Value) Then
 									Dim myLinkedField As RequestTypeContacts = criteria.ExtraCustomerAndContactsFields(itmCoRe.LinkedAccountField.Value)
 									myUseCriteriaCustomerField = myLinkedField.FieldID
@@ -1471,7 +1477,7 @@ order by a.HID desc"
 								If Not email.Sender Is Nothing AndAlso Not email.Sender.EmailAddress Is Nothing Then
 									docEbc.Prop("MailFrom").Value = email.Sender.ToString()
 								End If
-								If Not email.From Is Nothing AndAlso Not email.From.EmailAddress Is Nothing AndAlso String.Compare(email.Sender.EmailAddress.Address, email.From.EmailAddress.Address, True) <> 0 Then
+								If Not email.From Is Nothing AndAlso Not email.From.EmailAddress Is Nothing AndAlso Not email.Sender Is Nothing AndAlso Not email.Sender.EmailAddress Is Nothing AndAlso String.Compare(email.Sender.EmailAddress.Address, email.From.EmailAddress.Address, True) <> 0 Then
 									docEbc.Prop("MailOnBehalf").Value = email.From.ToString()
 								End If
 								' Sent and received times are stored in local time.
