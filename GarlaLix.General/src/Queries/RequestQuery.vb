@@ -114,11 +114,11 @@ Public Class RequestQuery
 
 					' Pas de eindtijd aan als het een hele dag betreft
 					If RequestDetails.StartDate.Hour = 0 AndAlso RequestDetails.StartDate.Minute = 0 Then
-						' An all-day request starts at 00:00 and ends at 23:00; the end moves one
-						' day forward and keeps its time, so an end of 3 March 23:00 becomes 4
-						' March 23:00.
+						' An all-day request starts at 00:00 and ends at 23:00; the end moves to
+						' midnight at the start of the next day, so an end of 3 March 23:00 becomes 4
+						' March 00:00.
 						If RequestDetails.EndDate.Hour = 23 AndAlso RequestDetails.EndDate.Minute = 0 Then
-							RequestDetails.EndDate = RequestDetails.EndDate.AddDays(1)
+							RequestDetails.EndDate = RequestDetails.EndDate.Date.AddDays(1)
 							RequestDetails.IsAllDayEvent = True
 						End If
 					End If
