@@ -149,7 +149,8 @@ Public Class RequestTypesQuery
                     .InviteContactPerson = True,
                     .UseColor = False,
                     .UsePriority = False,
-                    .UseReminder = True
+                    .UseReminder = True,
+                    .InviteLater = True
                 }
                 item.ExtraCustomerAndContactsFields = GetExtraCustomerFields(item.ID)
 
