@@ -305,6 +305,8 @@ Public Class Request
                     .Table = "GarlaLixQueue"
                     .AppendSetValue("Action", CType(action, Integer))
                     .AppendWhere("RequestID", Me("ID"))
+                    .AppendWhere("InProcess", 0)
+                    .AppendWhere("Action", Values)
                 End With
                 conn.Exec(query)
             End If
