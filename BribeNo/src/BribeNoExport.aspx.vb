@@ -355,7 +355,7 @@ Partial Class BribeNoExport
         Response.Expires = -1
         Response.ContentType = "application/xml; charset=""utf-8"""
         ' "attachment" makes the browser download the file instead of displaying it.
-        Response.AddHeader("Content-Disposition", "attachment;filename=" & filename)
+        Response.AddHeader("Content-Disposition", "attachment;filename=""" & filename & """")
         Response.Write(xml)
         ' Response.End raises ThreadAbortException and stops the request, so the code after
         ' HandleExport in Page_Load is not reached.
