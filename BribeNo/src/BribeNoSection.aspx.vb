@@ -399,6 +399,7 @@ Public Class BribeNoSection
     End Sub
 
     Private Sub HandleUpDown()
+        If Not env.IsAdmin Then Return
         If String.IsNullOrWhiteSpace(MoveDirection.Value) Then Return
         If MoveDirection.Value <> "U" AndAlso MoveDirection.Value <> "D" Then Return
 
@@ -413,6 +414,7 @@ Public Class BribeNoSection
     End Sub
 
     Private Sub HandleActive()
+        If Not env.IsAdmin Then Return
         If ChangeActiveID.Value Is Nothing Then Return
 
         Dim bc As New Exact.Repository.BusinessComponent(env, "BribeNoSections")
