@@ -556,7 +556,7 @@ Public Class BribeNoSectionWizard
         Dim s As String = ""
         ' For release 505 and later, each button is wrapped in a left-floating div.
         If CType(Me.env.ReleaseNumberSoftware, Double) >= 505 Then : s = s & "<div style=""float:left;"">" : End If
-        s = s & String.Format("<button id=""btn{0}_{1}"" class=""exButton"" type=""button"" onclick=""{2}"" style=""vertical-align:middle;""><span class=""buttonLabel"">{3}</span></button>", sGuid, b.ID, b.OnClick, b.Title)
+        s = s & String.Format("<button id=""btn{0}_{1}"" class=""exButton"" type=""button"" onclick=""{2}"" style=""vertical-align:middle;""><span class=""buttonLabel"">{3}</span></button>", sGuid, b.ID, b.OnClick.Replace("""", "&quot;"), If(b.InButtonBar, b.Title.Replace("'", "\'"), b.Title))
         If CType(Me.env.ReleaseNumberSoftware, Double) >= 505 Then : s = s & "</div>" : End If
         Return s
     End Function
@@ -724,11 +724,11 @@ Public Class BribeNoSectionWizard
             If Not String.IsNullOrWhiteSpace(data.URL) Then
                 ' Each entry rewrites the link target and the caption inside the existing element
                 ' with that id. A blank URL or title leaves that part unchanged.
-                sb.AppendLine("  $('#" & data.MonitorID & "').find('a').attr('href', '" & data.URL & "');")
+                sb.AppendLine("  $('#" & data.MonitorID & "').find('a').attr('href', '" & JsText(data.URL) & "');")
             End If
 
             If Not String.IsNullOrWhiteSpace(data.Title) Then
-                sb.AppendLine("  $('#" & data.MonitorID & "').find('span').html('" & data.Title & "');")
+                sb.AppendLine("  $('#" & data.MonitorID & "').find('span').html('" & JsText(data.Title) & "');")
             End If
         Next
 
@@ -1114,7 +1114,7 @@ Public Class BribeNoSectionWizard
             Me.InButtonBar = InButtonBar
         End Sub
         ''' <summary>
-        ''' A URL takes precedence over JavaScript. Single quotes are escaped only for the button
+        ''' A URL takes precedence over JavaScript. Single quotes and line breaks are escaped only for the button
         ''' bar, where the markup ends up inside a single-quoted string, so alert('x') becomes
         ''' alert(\'x\').
         ''' </summary>
@@ -1129,7 +1129,7 @@ Public Class BribeNoSectionWizard
 
                 ElseIf Not String.IsNullOrWhiteSpace(Me.JavaScript) Then
                     If InButtonBar Then
-                        Return Me.JavaScript.Replace("'", "\'")
+                        Return Me.JavaScript.Replace("'", "\'").Replace(vbCr, "\r").Replace(vbLf, "\n")
                     End If
 
                     Return Me.JavaScript
