@@ -166,9 +166,10 @@ Public Class BribeNoSections
                 ' The flag is inverted from its stored value rather than set from the checkbox, so
                 ' a double post of the same ID toggles twice.
                 bc.Prop("Enabled").Value = Not bc.Prop("Enabled").Value
-                bc.Update(False)
+                If Not bc.Update(False) Then errMsg.Errors.AddRange(bc.Errors)
                 bc = Nothing
             Catch ex As Exception
+                errMsg.Errors.Add(ex.Message)
             End Try
         End If
         ' Cleared on every load, even when no toggle ran, so that a later postback does not flip
@@ -247,7 +248,7 @@ Public Class BribeNoSections
             If FilterPage.Value IsNot Nothing Then
                 urlCreator.Add("PageID", FilterPage.Value)
             End If
-            If FilterPage.Value IsNot Nothing Then
+            If FilterTabPage.Value IsNot Nothing Then
                 urlCreator.Add("ParentSectionID", FilterTabPage.Value)
             End If
 
