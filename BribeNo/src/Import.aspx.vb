@@ -123,7 +123,7 @@ Public Class BribeNoImport
 
         Dim encoding As System.Text.UTF8Encoding = New System.Text.UTF8Encoding()
         ' The upload is decoded as UTF-8 before parsing.
-        Dim tmpXMLFile As String = encoding.GetString(btArray)
+        Dim tmpXMLFile As String = encoding.GetString(btArray).TrimStart(ChrW(&HFEFF))
         If (tmpXMLFile Is Nothing OrElse tmpXMLFile.ToString.Length = 0) Then
             errmsg.Mode = BCErrorMessages.BCErrorMessagesMode.[Error]
             errmsg.Errors.Add(term.String(13926, "You haven't selected anything."))
@@ -427,9 +427,9 @@ Public Class BribeNoImport
 
                 If (ScriptDefinitionExists(Section.ID)) Then
 
-                    ' When the file's connection is not one of the configured connections, the
-                    ' existing record's connection is preselected instead.
-                    If connection.Any(Function(x) x.Name = Section.Connection) = False Then
+                    ' When nothing was posted and the file's connection is not one of the configured
+                    ' connections, the existing record's connection is preselected instead.
+                    If String.IsNullOrWhiteSpace(Request.Form.Item(GetConnectionInputName(Section.ID.ToString))) AndAlso connection.Any(Function(x) x.Name = Section.Connection) = False Then
                         selectedConnection = ExistingSectionConnection(Section.ID)
                     End If
 

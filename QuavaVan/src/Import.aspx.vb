@@ -287,7 +287,7 @@ Public Class QuavaVanImport
             Catch ex As Exception
                 dbTran.Rollback()
 
-                errmsg.Errors.Add(_Definition.Description + ":<br />" + ex.Message, True)
+                errmsg.Errors.Add(System.Web.HttpUtility.HtmlEncode(_Definition.Description) + ":<br />" + System.Web.HttpUtility.HtmlEncode(ex.Message), True)
             End Try
         Next
 
