@@ -148,7 +148,7 @@ Public Class QuavaVanImport
             stream.Read(fileContent, 0, uploadedFile.ContentLength)
             stream.Close()
 
-            Dim fileContentDecoded = New System.Text.UTF8Encoding().GetString(fileContent)
+            Dim fileContentDecoded = New System.Text.UTF8Encoding().GetString(fileContent).TrimStart(ChrW(&HFEFF))
             If fileContentDecoded Is Nothing OrElse fileContentDecoded.ToString.Length = 0 Then
                 errmsg.Mode = BCErrorMessages.BCErrorMessagesMode.ErrorDisplay
                 errmsg.Errors.Add(term.String(13926, "You haven't selected anything."))
@@ -301,7 +301,7 @@ Public Class QuavaVanImport
 
             For Each Verification As Verification In Definitions.Verifications
                 If list.Contains(Verification.ID) Then
-                    errmsg.Errors.Add($"<a href=""{GetEditURL(Verification.ID)}"">{Verification.Description}</a>", True)
+                    errmsg.Errors.Add($"<a href=""{GetEditURL(Verification.ID)}"">{System.Web.HttpUtility.HtmlEncode(Verification.Description)}</a>", True)
                 End If
             Next
         End If
@@ -459,7 +459,7 @@ Public Class QuavaVanImport
             ' Keeps the result at 255 characters. For example, a 255-character description with i
             ' = 1 gives 259 characters, so it is cut to 251 characters plus " (1)" = 255.
             If result.Length > 255 Then
-                result = String.Format("{0} ({1})", current.Substring(0, 255 - (result.Length - 255)), i)
+                result = String.Format("{0} ({1})", current.Substring(0, current.Length - (result.Length - 255)), i)
             End If
 
             Params(0) = result
