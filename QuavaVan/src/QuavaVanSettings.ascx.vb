@@ -51,6 +51,7 @@ Partial Class QuavaVanSettings
 
             Case PageModes.EditAutoPostback
                 HandleAutoPostback()
+                ApplyN8nNameProtection()
 
             Case PageModes.Save
                 If ValidateSettings() Then
@@ -599,8 +600,8 @@ SELECT dbo.fnAlreTorIsValidEmail('invalid-email'); -- Verwacht resultaat: Return
 
     Private Sub ValidateSetting(cardField As CardField, ByRef inputObject As BaseValidatedControl)
         With inputObject
-            ' Only a Nothing value counts as missing; an empty or blank string passes this check.
-            If .Value Is Nothing Then
+            ' A Nothing value or an empty or blank string counts as missing.
+            If .Value Is Nothing OrElse String.IsNullOrWhiteSpace(.Value.ToString()) Then
                 .Valid = False
                 If String.IsNullOrWhiteSpace(cardField.CaptionSuffix) Then
                     .ValidationError = term.ConstructTerm(1795, "Mandatory", cardField.CaptionID, ":" & cardField.Caption)
