@@ -206,7 +206,9 @@ Partial Public Class QuavaVanVerifications
                     .RowCellSpace(1, "")
                 Else
                     Dim pageInfo As General.Models.PageInfo = Me.mPages.SingleOrDefault(Function(x) x.ID = v.PageID)
-                    If String.IsNullOrWhiteSpace(pageInfo.CaptionSuffix) Then
+                    If pageInfo Is Nothing Then
+                        .RowCellSpace(1, "")
+                    ElseIf String.IsNullOrWhiteSpace(pageInfo.CaptionSuffix) Then
                         ' Maintenance screens get the "Edit" term added to their caption.
                         If pageInfo.IsMaintScreen Then
                             .RowCellTerm(pageInfo.CaptionID, pageInfo.Caption, 25319, "Edit")
