@@ -23,6 +23,7 @@ Public Class EasyVerify
     Private ReadOnly page As Exact.Web.UI.Page.Base
     Private DirtyPropsNamed As Dictionary(Of String, Boolean)
     Private InDemoMode As Boolean = False
+    Private HtmlEncodeValues As Boolean = False
 
     Private SessionID As Guid
 
@@ -164,7 +165,12 @@ Public Class EasyVerify
                     'Display message
                     'turn prop values into texts
                     Dim replaced As Object
-                    replaced = ReplaceValues(bc, settings, verification.Message, props, ReplaceModes.Message)
+                    HtmlEncodeValues = (verification.MessageFormat = Models.Verification.Formats.Html)
+                    Try
+                        replaced = ReplaceValues(bc, settings, verification.Message, props, ReplaceModes.Message)
+                    Finally
+                        HtmlEncodeValues = False
+                    End Try
 
                     Dim message As New MessageToDisplay With {
                         .Text = replaced,
@@ -427,7 +433,7 @@ Public Class EasyVerify
             Dim fullText As String = ""
             For Each msg In popupMsg
                 ' All pop-up texts are joined into one SysAlert, separated by a blank line.
-                If fullText.Length > 0 Then fullText &= "\r\n\r\n"
+                If fullText.Length > 0 Then fullText &= vbCrLf & vbCrLf
                 fullText &= msg
             Next
             fullText = JavaScriptEncode(fullText)
@@ -643,9 +649,11 @@ Public Class EasyVerify
                     If ReplaceMode = ReplaceModes.Json Then
                         'JSON token contains a full string literal
                         propValue = """" & SessionID.ToString & """"
+                    ElseIf ReplaceMode = ReplaceModes.Criteria Then
+                        propValue = conn.Literal(SessionID, 0)
                     Else
-                        ' The Json mode needs the quoted form; the other modes get the Guid
-                        ' itself.
+                        ' The Json mode needs the quoted form and the Criteria mode a SQL
+                        ' literal; the other modes get the Guid itself.
                         propValue = SessionID
                     End If
                 ElseIf prop.StartsWith("_") AndAlso prop.EndsWith("_Changed") Then
@@ -815,6 +823,7 @@ Public Class EasyVerify
                 ' Any failure leaves this placeholder in the text unchanged.
                 Try
                     Dim value As String = propValue.ToString
+                    If ReplaceMode = ReplaceModes.Message AndAlso HtmlEncodeValues Then value = HttpUtility.HtmlEncode(value)
                     If ReplaceMode = ReplaceModes.Json Then
                         'Replace depending on the context (inside a quoted string or not)
                         Dim input As String = replaced
@@ -1142,7 +1151,7 @@ Public Class EasyVerify
             Next
         End If
         Dim props As List(Of String)
-        If session Is Nothing OrElse session.Item(key) Is Nothing OrElse session Is Nothing Then
+        If session Is Nothing OrElse session.Item(key) Is Nothing OrElse session Is Nothing OrElse (DirtyProps IsNot Nothing AndAlso DirtyProps.Count > 0) Then
             'Get properties of BC
             props = New List(Of String)
             For Each prop As ERProperty In ebc.Props.Values
