@@ -137,8 +137,8 @@ Partial Public Class RalnoNoDefinitionExport
             If optionWithoutGroup AndAlso defGroup.ID = Guid.Empty Then
                 skipGroup = True
             Else
-                ' With no specific group selected, every group is listed.
-                If selectedGroups.Count = 0 OrElse selectedGroups.Contains(defGroup.ID) Then
+                ' With no group option ticked, every group is listed.
+                If (selectedGroups.Count = 0 AndAlso (Group.Value Is Nothing OrElse Not optionWithoutGroup)) OrElse selectedGroups.Contains(defGroup.ID) Then
                     skipGroup = True
                 End If
             End If
