@@ -268,6 +268,7 @@ Public Class RalnoNoDefinitionImport
         For Each Def As Definition In Definitions
             If Not (DoImportID(Def.ID)) Then Continue For
             Dim Trans As Exact.Data.EDLTransaction = conn.CreateTransaction(System.Data.IsolationLevel.ReadUncommitted)
+            Dim pageKeysBefore As New Dictionary(Of String, String)(PageKeys)
             Try
                 ' The form field name is built from the definition ID by GetConnectionInputName,
                 ' the same way WriteConnectionDropDown names the select, so both must keep using
@@ -300,6 +301,7 @@ Public Class RalnoNoDefinitionImport
                 Trans.Commit()
             Catch ex As Exception
                 Trans.Rollback()
+                PageKeys = pageKeysBefore
                 errmsg.Errors.Add(HttpUtility.HtmlEncode(term.String(0, Def.Title)) & ":<br />" & HttpUtility.HtmlEncode(ex.Message), True)
             End Try
         Next
@@ -429,7 +431,7 @@ Public Class RalnoNoDefinitionImport
             Number += 1
             strNumber = " (" & Number.ToString() & ")"
             If (BaseTitle & strNumber).Length > 60 Then
-                Def.Title = Left(BaseTitle, 60 - ((BaseTitle & strNumber).Length - 60)) & strNumber
+                Def.Title = Left(BaseTitle, 60 - strNumber.Length) & strNumber
             Else
                 Def.Title = BaseTitle & strNumber
             End If
