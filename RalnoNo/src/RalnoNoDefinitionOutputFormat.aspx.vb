@@ -118,10 +118,6 @@ Public Class RalnoNoDefinitionOutputFormat
             If bc.Action = BCDataSourceAction.Add OrElse bc.Action = BCDataSourceAction.Insert Then
                 bc.Action = BCDataSourceAction.Edit
             End If
-            ' A Delete action is run as an Update on this page.
-            If bc.Action = BCDataSourceAction.Delete Then
-                bc.Action = BCDataSourceAction.Update
-            End If
         End If
         ' The action must be rewritten before Apply, because Apply acts on it.
         bc.Apply()
@@ -265,7 +261,7 @@ Public Class RalnoNoDefinitionOutputFormat
         qbAnd.AppendWhere("ft.Description", Operators.NotLike, "*%")
         Dim qbOr = New OrBuilder(conn)
         qbOr.AppendWhere(qbAnd)
-        qbOr.AppendWhere("ft.TypeID", Operators.Equal, subqb)
+        qbOr.AppendWhere("ft.TypeID", Operators.In, subqb)
         qb.AppendWhere(qbOr)
         qb.OrderBy = "fg.Description, ft.Description"
 
@@ -447,7 +443,7 @@ Public Class RalnoNoDefinitionOutputFormat
 
         'Initialize tagging control
         tagDocument.SaveTags = False
-        tagDocument.TaggingMode = TaggingControl.TaggingModes.ReadWrite
+        tagDocument.TaggingMode = If([ReadOnly], TaggingControl.TaggingModes.ReadOnly, TaggingControl.TaggingModes.ReadWrite)
         tagDocument.EditCorporateTags = False
         tagDocument.ViewMode = TaggingControl.ViewModes.All
         tagDocument.PersonalTagsList.Clear()
