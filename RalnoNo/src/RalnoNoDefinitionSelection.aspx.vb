@@ -28,12 +28,14 @@ Public Class RalnoNoDefinitionSelection
         ' Without a DefID there is no status to check, so only the rights check applies.
         If bc.Prop("DefID").Value Is Nothing Then Return
         Dim DefID = bc.Prop("DefID").Value
-        ' A DefID in the request that differs from the bound record wins, so the status check
-        ' follows the definition named by the caller.
+        ' A DefID in the request that differs from the bound record is checked as well; the
+        ' bound record's own status is always checked below.
         If Request("DefID") IsNot Nothing AndAlso Request("DefID") <> bc.Prop("DefID").Value Then DefID = Request("DefID")
         Dim Status = DataHelper.SingleValue("RalnoNoDefs", "ID", DefID, "Status")
         ' Definitions with status R or A stay locked even for users with edit rights.
         If Status = "R" OrElse Status = "A" Then [ReadOnly] = True
+        Dim BoundStatus = DataHelper.SingleValue("RalnoNoDefs", "ID", bc.Prop("DefID").Value, "Status")
+        If BoundStatus = "R" OrElse BoundStatus = "A" Then [ReadOnly] = True
         If [ReadOnly] Then btnShowSelection.Visible = False
     End Sub
 
