@@ -440,7 +440,7 @@ Partial Public Class RalnoNoGenerate
                         If BrowseField.BrowserWhereClause IsNot Nothing AndAlso BrowseField.BrowserWhereClause.Length > 0 Then
                             BrowseField.BrowserWhereClause += " and "
                         End If
-                        BrowseField.BrowserWhereClause += "debnr is not null and debnr <> '000000'"
+                        BrowseField.BrowserWhereClause += "crdnr is not null and crdnr <> '000000'"
                     ElseIf sf.Topic = SelectionField.Topics.Employee Then
                         'Employee
                         If BrowseField.BrowserWhereClause IsNot Nothing AndAlso BrowseField.BrowserWhereClause.Length > 0 Then
