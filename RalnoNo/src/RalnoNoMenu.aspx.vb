@@ -39,9 +39,9 @@ Public Class RalnoNoMenu
       Dim Data As Object = conn.Query(QB)
 
       If Data IsNot Nothing Then
-        ' Data(0) and Data(1) follow the select order HID, Title.
+        ' Data(0, 0) and Data(0, 1) follow the select order HID, Title of the first row.
         Dim Message As String = term.String(421286, "Document(s) generated") _
-                              & "  (" & Exact.Core.Tools.FormatHumanID(CStr(Data(0))) & " - " & Data(1) & ")"
+                              & "  (" & Exact.Core.Tools.FormatHumanID(CStr(Data(0, 0))) & " - " & Data(0, 1) & ")"
 
         errmsg.Errors.Add(Message)
         ' Messages mode shows the text as a confirmation rather than as an error.
