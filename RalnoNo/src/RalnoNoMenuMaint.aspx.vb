@@ -137,7 +137,11 @@ Public Class RalnoNoMenuMaint
                 .RowCellRef(CStr(.Data(rowIdx, Fields.Title)), GetEditURL(.Data(rowIdx, Fields.ID)), "", "")
                 .RowCellRef(Tools.FormatHumanID(CStr(.Data(rowIdx, Fields.HID))), GetEditURL(.Data(rowIdx, Fields.ID)), "", "")
                 .RowCellTerm(CInt(.Data(rowIdx, Fields.StatusTermID)), CStr(.Data(rowIdx, Fields.StatusDescription)), 0, "")
-                .RowCellDate(CDate(.Data(rowIdx, Fields.LastRun)), Exact.Common.DateTimeFormat.DateOnly, "")
+                If .Data(rowIdx, Fields.LastRun) Is Nothing OrElse IsDBNull(.Data(rowIdx, Fields.LastRun)) Then
+                    .RowCellRef("", "", "", "")
+                Else
+                    .RowCellDate(CDate(.Data(rowIdx, Fields.LastRun)), Exact.Common.DateTimeFormat.DateOnly, "")
+                End If
                 .RowEnd()
             Next
         End With
