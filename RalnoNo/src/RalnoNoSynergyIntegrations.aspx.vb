@@ -288,7 +288,7 @@ Public Class RalnoNoSynergyIntegrations
                     .Columns.Add(col)
 
                     col = New ListViewColumn
-                    col.ID = "colDisplayOrder"
+                    col.ID = "colNrOfDefs"
                     col.Caption = "Count"
                     col.CaptionID = 654
                     col.CaptionSuffix = ":Definitions"
