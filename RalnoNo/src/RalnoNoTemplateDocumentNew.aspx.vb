@@ -159,9 +159,9 @@ Partial Public Class RalnoNoTemplateDocumentNew
             .AppendWhere("fg.Description", Operators.NotLike, "Forum")
 
 
-            ' This OR group admits a type when BlockHiddenManEntry is not empty, or when it is
+            ' This OR group admits a type when BlockHiddenManEntry is empty, or when it is
             ' neither "B" nor "H".
-            qdtor.AppendWhere("dt.BlockHiddenManEntry", Operators.NotEqual, "")
+            qdtor.AppendWhere("dt.BlockHiddenManEntry", "")
             qdtand.AppendWhere("dt.BlockHiddenManEntry", Operators.NotLike, "B")
             qdtand.AppendWhere("dt.BlockHiddenManEntry", Operators.NotLike, "H")
             qdtor.AppendWhere(qdtand)
@@ -278,7 +278,7 @@ Partial Public Class RalnoNoTemplateDocumentNew
                     .HtmlEncoded = False
                     .LIMargin = "auto auto 5px"
                     .ULMargin = "0px"
-                    .Caption = "<div style=""width:350px; display:" & sDisplay & ";""><a href=""" & sLI & """>" & recentType(I, 1) & "</a></div>"
+                    .Caption = "<div style=""width:350px; display:" & sDisplay & ";""><a href=""" & sLI & """>" & Server.HtmlEncode(CStr(recentType(I, 1))) & "</a></div>"
                     .ExtraHTML = ""
                     .ShowKey = False
                 End With
@@ -439,7 +439,7 @@ Partial Public Class RalnoNoTemplateDocumentNew
 
                 ' Category and subcategory changes are detected against the previous row. This
                 ' relies on the ORDER BY bdg.Description, bdsc.Category, bdsc.SubCategory.
-                If prevCategory <> dtGroup(I, Groups.SubID) Then
+                If GroupID <> dtGroup(I, Groups.GID) OrElse prevCategory <> dtGroup(I, Groups.SubID) Then
 
                     url.Add("Category", dtGroup(I, Groups.SubID))
                     GroupsNode = New TreeViewNode(CStr(dtGroup(I, Groups.SubID)), Server.HtmlEncode(CStr(dtGroup(I, Groups.SubID))), ImageIndex.Document)
@@ -449,7 +449,7 @@ Partial Public Class RalnoNoTemplateDocumentNew
 
                 End If
 
-                If prevSubCategory <> dtGroup(I, Groups.SubDesc) Then
+                If GroupID <> dtGroup(I, Groups.GID) OrElse prevCategory <> dtGroup(I, Groups.SubID) OrElse prevSubCategory <> dtGroup(I, Groups.SubDesc) Then
                     With url
                         .Add("Category", dtGroup(I, Groups.SubID))
                         .Add("SubCategory", dtGroup(I, Groups.SubDesc))
