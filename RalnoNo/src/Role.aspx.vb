@@ -50,10 +50,10 @@ Public Class RalnoNoDefinitionRole
     Private Sub InitControls()
 
         Select Case bc.Action
-            Case BCDataSourceAction.Browse
-                hdr.Caption = term.ConstructTerm(421009, "Definition Security: Role", , CStr(bc.Prop("DefIDTitle").Value))
-            Case Else
+            Case BCDataSourceAction.Insert, BCDataSourceAction.NewRecord
                 hdr.Caption = term.ConstructTerm(421009, "Definition Security: Role", 1355, ":New")
+            Case Else
+                hdr.Caption = term.ConstructTerm(421009, "Definition Security: Role", , CStr(bc.Prop("DefIDTitle").Value))
         End Select
         ' Filled on every load, read-only or not, since nothing here guards it by action.
         PopulateRoleComboBox()
