@@ -273,7 +273,7 @@ Partial Class RalnoNoDefinitionAction
     End Sub
 
     Private Function InitParams() As Boolean
-        If Assembly.Value Is Nothing OrElse ClassName.Value Is Nothing Then
+        If Assembly.Value Is Nothing OrElse ClassName.Value Is Nothing OrElse Not IsBinActionDLL(CType(Assembly.Value, String)) Then
             Return False
         End If
         ' The flag is set before the load is tried, so a failed load is not attempted a second
@@ -439,6 +439,18 @@ Partial Class RalnoNoDefinitionAction
             bc.Prop("Params").Value = Nothing
         End If
         Return True
+    End Function
+
+    Private Function IsBinActionDLL(ByVal Name As String) As Boolean
+        For Each DLL As String In System.IO.Directory.GetFiles(System.IO.Path.Combine(env.LocalRoot, "bin"))
+            If DLL.ToLower.EndsWith(".actions.dll") Then
+                Dim DLLFile As New System.IO.FileInfo(DLL)
+                If String.Compare(DLLFile.Name.Substring(0, DLLFile.Name.Length - DLLFile.Extension.Length), Name, True) = 0 Then
+                    Return True
+                End If
+            End If
+        Next
+        Return False
     End Function
 
     Private Sub DrawParams()
