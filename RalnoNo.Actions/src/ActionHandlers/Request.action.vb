@@ -25,9 +25,14 @@ Namespace ActionHandlers
 
         Private Sub DeleteByQuery(ID As Object)
             Dim trans = conn.CreateTransaction(IsolationLevel.ReadUncommitted)
-            conn.ExecUnsecure("delete from RequestTasks where RequestID = @P1", ID)
-            conn.ExecUnsecure("delete from Absences where ID = @P1", ID)
-            trans.Commit()
+            Try
+                conn.ExecUnsecure("delete from RequestTasks where RequestID = @P1", ID)
+                conn.ExecUnsecure("delete from Absences where ID = @P1", ID)
+                trans.Commit()
+            Catch
+                trans.Rollback()
+                Throw
+            End Try
         End Sub
 
         Private mPossibleActionParams As List(Of PossibleActionParam) = Nothing
