@@ -167,6 +167,8 @@ Public Class SendEmail
                 Exact.Documents.Tools.ExactSmtpMail.Send(mm)
             Catch mailException As System.Exception
                 Throw New System.Exception("Invalid SMTP server configuration: " & mailException.Message)
+            Finally
+                mm.Dispose()
             End Try
 
         End If
