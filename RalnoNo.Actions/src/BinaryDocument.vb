@@ -143,6 +143,7 @@ Public Class BinaryDocument
             ' name. This way a cached extension that differs from the name is kept.
             .Extension = Me.Extension
             .FileName = Me.FileName
+            .Format = Me.Format
             .Data = DirectCast(Me.Data.Clone, Byte())
             .Attachments = New List(Of BinaryDocument)
             For Each Doc As BinaryDocument In Me.Attachments
@@ -177,7 +178,7 @@ Public Class BinaryDocument
             If Not String.IsNullOrEmpty(value) Then
                 If value.Length > 128 Then
                     Dim Ext As String = Me.Extension
-                    If Ext.Length > 0 Then
+                    If Ext.Length > 0 AndAlso Ext.Length < 128 Then
                         'Taking the first 128-(lenExt+1) chars and then
                         'adding . + Ext
                         value = value.Substring(0, 128 - (Ext.Length + 1)).Trim
