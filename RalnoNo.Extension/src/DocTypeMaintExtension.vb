@@ -132,7 +132,7 @@ Public Class DocTypeMaintExtension
         htmlTable.Rows.Add(separatorCell2)
 
 
-        tabMore.Controls.Add(htmlTable)
+        If htmlTable.Parent Is Nothing Then tabMore.Controls.Add(htmlTable)
     End Sub
 
 End Class
