@@ -69,10 +69,11 @@ Public Module ActionHelpers
 #Region "Configurable Actions DLLs helpers"
 
     ''' <summary>
-    ''' One cache for the whole process, keyed "DllFullPath.className". It is only ever added to, so
-    ''' each action instance is reused by every later caller.
+    ''' One cache for the whole process, keyed "DllFullPath.className". It is only ever added to, and
+    ''' each cached instance supplies the type for a new instance for every later caller.
     ''' </summary>
     Private ActionDLLsCache As Dictionary(Of String, IAction) = Nothing
+    Private ReadOnly ActionDLLsCacheLock As New Object()
 
     ''' <summary>
     ''' Lists the DLL's IAction types by translated group title, then by translated action title.
@@ -147,10 +148,16 @@ Public Module ActionHelpers
         Dim cacheEntryName As String = $"{DllFullPath}.{className}"
         Dim theAction As IAction = Nothing
 
-        ' First check if this instance is in the cache and if so, return it.
+        ' First check if this action is in the cache and if so, return a new instance of its type.
         ' If it isn't then start the process to get it.
-        If ActionDLLsCache IsNot Nothing AndAlso ActionDLLsCache.ContainsKey(cacheEntryName) Then
-            theAction = ActionDLLsCache(cacheEntryName)
+        Dim cachedAction As IAction = Nothing
+        SyncLock ActionDLLsCacheLock
+            If ActionDLLsCache IsNot Nothing Then
+                ActionDLLsCache.TryGetValue(cacheEntryName, cachedAction)
+            End If
+        End SyncLock
+        If cachedAction IsNot Nothing Then
+            theAction = DirectCast(Activator.CreateInstance(cachedAction.GetType()), IAction)
             ' ALways reset the Action properties.
             theAction.InitAction(conn, env, mergeObject)
             Return theAction
@@ -182,12 +189,14 @@ Public Module ActionHelpers
         ' When no type matches, Nothing is returned and nothing is cached, so the next call loads
         ' the DLL again.
         If theAction IsNot Nothing Then
-            If ActionDLLsCache Is Nothing Then
-                ActionDLLsCache = New Dictionary(Of String, IAction)
-            End If
-            If Not ActionDLLsCache.ContainsKey(cacheEntryName) Then
-                ActionDLLsCache.Add(cacheEntryName, theAction)
-            End If
+            SyncLock ActionDLLsCacheLock
+                If ActionDLLsCache Is Nothing Then
+                    ActionDLLsCache = New Dictionary(Of String, IAction)
+                End If
+                If Not ActionDLLsCache.ContainsKey(cacheEntryName) Then
+                    ActionDLLsCache.Add(cacheEntryName, theAction)
+                End If
+            End SyncLock
         End If
 
         Return theAction
