@@ -21,7 +21,7 @@ Public Class CardCustomization
     ''' <summary>
     ''' All columns on card level, ShowFunctionRights must be False
     ''' </summary>
-    Public Const ADVANCEDPROPERTYCOLUMN_ALL_CARD As Integer = 14  ' ADVANCEDPROPERTYCOLUMN_ALL(15) - AdvancedPropertyColumns.FunctionRight(4)
+    Public Const ADVANCEDPROPERTYCOLUMN_ALL_CARD As Integer = 11  ' ADVANCEDPROPERTYCOLUMN_ALL(15) - AdvancedPropertyColumns.FunctionRight(4)
 
     ' Flags property
     <Flags()> _
@@ -564,8 +564,9 @@ Public Class CardCustomization
 
         ' Only header properties with a Value become conditions, numbered by their position among
         ' the valued ones. For example, values 5, (none), 7 give Parameter_0 = 5 and Parameter_1 =
-        ' 7. With no header properties at all, rows must have a null Parameter_0.
-        If Not Me.AdvancedHeaderProperties Is Nothing AndAlso Me.AdvancedHeaderProperties.Count > 0 Then
+        ' 7. With no valued header property, rows must have a null Parameter_0.
+        If Not Me.AdvancedHeaderProperties Is Nothing AndAlso Me.AdvancedHeaderProperties.Count > 0 AndAlso
+           AdvancedHeaderPropertiesValueCount > 0 Then
             Dim idx As Integer = 0
             For Each prop In Me.AdvancedHeaderProperties
                 If Not prop.Value Is Nothing Then
