@@ -223,7 +223,7 @@ Public Class SQLParserHelpers
                         End If
                     End If
                 ElseIf (c = "/" AndAlso prev_c = "*") OrElse (c = "*" AndAlso next_c = "/") Then
-                    If Not InsideComment AndAlso Not InsideBrackets AndAlso Not InsideDoubleQuotes AndAlso Not InsideSingleQuotes AndAlso Not InsideBracketsRound Then
+                    If Not InsideComment AndAlso Not InsideBrackets AndAlso Not InsideDoubleQuotes AndAlso Not InsideSingleQuotes Then
                         'Check if there is the end of a /*
                         If InsideCommentAsterisk Then
                             If CounterMLComments = 1 Then
@@ -684,10 +684,11 @@ Public Class SQLParserHelpers
                 SelectClause = ""
             End If
             Dim SelectClauseWithoutEnters = SelectClause.Replace(vbCrLf, "").Replace(vbCr, "").Replace(vbLf, "").Replace(vbTab, "")
-            ' A select clause ending in '*', after line breaks and tabs are removed, switches to
-            ' all-columns mode and is replaced by "SELECT *". So "SELECT a, t.*" is treated like
-            ' "SELECT *".
-            If SelectClauseWithoutEnters.Length > 0 AndAlso SelectClauseWithoutEnters.Substring(SelectClauseWithoutEnters.Length - 1) = "*" Then
+            ' A select clause ending in '*', after line breaks and tabs are removed, or holding an
+            ' entry that ends in '*', switches to all-columns mode and is replaced by "SELECT *".
+            ' So "SELECT a, t.*" and "SELECT t.*, a" are treated like "SELECT *".
+            Dim SelectEntries As List(Of String) = SplitSelectQueryToLines(SelectClause)
+            If (SelectClauseWithoutEnters.Length > 0 AndAlso SelectClauseWithoutEnters.Substring(SelectClauseWithoutEnters.Length - 1) = "*") OrElse (SelectEntries IsNot Nothing AndAlso SelectEntries.Exists(Function(entry) entry.EndsWith("*"))) Then
                 RetreiveAllColumns = True
             End If
         End If
@@ -788,7 +789,7 @@ Public Class SQLParserHelpers
         Dim IsNoProblem As Boolean
         ' One row per result column, in column order.
         For Each dr As DataRow In dsSchema.Tables(0).Rows
-            AliasName = dr("name")
+            AliasName = dr("name").ToString
             ColumnNameToAdd = AliasName
             LineNumber = dr("column_ordinal")
             IsNoProblem = False
