@@ -3,6 +3,8 @@ Imports Aspose
 
 Public Module AsposeLoader
 
+    Private loadedAssembly As Reflection.Assembly
+
     ''' <summary>
     ''' Runs once, before the first use of any member of this module. It loads the embedded bytes
     ''' and registers the resolve handler, so later requests for Aspose.Words can be served from the
@@ -14,7 +16,7 @@ Public Module AsposeLoader
             GetManifestResourceStream("RalnoNo.Merge.Aspose.Words.dll")
             Dim data(CInt(stm.Length) - 1) As Byte
             stm.Read(data, 0, data.Length)
-            Reflection.Assembly.Load(data)
+            loadedAssembly = Reflection.Assembly.Load(data)
         End Using
 
         ' Add a handler to find the assembly if the class is used from outside this assembly.
@@ -38,11 +40,13 @@ Public Module AsposeLoader
         ' Only the simple name is compared, so a request for any version or culture gets the
         ' embedded copy.
         If requestedName = "Aspose.Words" Then
+            If loadedAssembly IsNot Nothing Then Return loadedAssembly
             Using stm = Reflection.Assembly.GetExecutingAssembly().
                     GetManifestResourceStream("RalnoNo.Merge.Aspose.Words.dll")
                 Dim data(CInt(stm.Length) - 1) As Byte
                 stm.Read(data, 0, data.Length)
-                Return Reflection.Assembly.Load(data)
+                loadedAssembly = Reflection.Assembly.Load(data)
+                Return loadedAssembly
             End Using
         End If
 
