@@ -48,6 +48,7 @@ Public Module DefinitionHelpers
 		' reference as Nothing and drop every list link.
 		ReadColumns(RetVal, conn)
 		ReadTemplateDocument(RetVal, conn, objDef(DefinitionHelpers.DefinitionFields.TemplateDocumentID), DoReadTemplateDocument)
+		ReadFixedAttachments(RetVal, conn, DoReadFixedAttachmentDocument)
 		ReadSecurity(RetVal, conn)
 		ReadSelectionFields(RetVal, conn)
 		ReadOutputFormats(RetVal, conn, IsClassic)
