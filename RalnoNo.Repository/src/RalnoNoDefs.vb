@@ -581,10 +581,10 @@ Public Class RalnoNoDefs
         Dim AliasList As New List(Of String)
         For Each column As SQLParserHelpers.ColumnInfo In columns.Values
             AliasList.Add(column.AliasName)
-            ' Each value is checked against any row of this definition, not against the row with
-            ' the same alias. The row is rewritten only when at least one of the three values
-            ' occurs on no stored row.
-            If Not RecordExists("RalnoNoDefColumns", "DefID", Me("ID"), "Alias", column.AliasName) OrElse Not RecordExists("RalnoNoDefColumns", "DefID", Me("ID"), "ColumnName", column.ColumnName) OrElse Not RecordExists("RalnoNoDefColumns", "DefID", Me("ID"), "DataType", column.DataTypeGroup) Then
+            ' Column name and data type are compared with the stored row that has the same alias.
+            ' The row is written when no row has this alias, or when its column name or data type
+            ' differs.
+            If Not RecordExists("RalnoNoDefColumns", "DefID", Me("ID"), "Alias", column.AliasName) OrElse Not Object.Equals(SingleValue("RalnoNoDefColumns", "DefID", Me("ID"), "Alias", column.AliasName, "ColumnName"), column.ColumnName) OrElse Not Object.Equals(SingleValue("RalnoNoDefColumns", "DefID", Me("ID"), "Alias", column.AliasName, "DataType"), column.DataTypeGroup) Then
                 Dim ID As Object = SingleValue("RalnoNoDefColumns", "DefID", Me("ID"), "Alias", column.AliasName, "ID")
                 If ID Is Nothing Then
                     ' Columns of type "Byte[]" get BinaryType "P"; all other columns get none.
