@@ -304,6 +304,10 @@ Public Class RalnoNoPagesTests
         web.Get("RalnoNoMenu.aspx")
         Dim menu = Regex.Matches(web.Html, "class=""MenuSeparator"">([^<]*)<|<a id=""mi\w+"" href=""[^""]*"">([^<]*)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value & m.Groups(2).Value).ToArray()
         Assert.Equal({"Letters", "Letter B", "Letter A", "Definitions", "Loose letter"}, menu)
+        ' Back from a run, the menu confirms the definition that ran and still lists the definitions.
+        web.Get("RalnoNoMenu.aspx?DefinitionID=" & ids(1))
+        Assert.Contains(web.Messages(), Function(m) m.StartsWith("Document(s) generated") AndAlso m.EndsWith(" - Letter B)"))
+        Assert.Contains(">Loose letter</a>", web.Html)
         web.Get("RalnoNoMenuMaint.aspx")
         web.Post("Group", groupID)
         Assert.Equal({"Letter A", "Letter B"}, Regex.Matches(web.Html, "<a href=""RalnoNoDefinition[^""]*"">([^<]*)</a>").Cast(Of Match).Select(Function(m) m.Groups(1).Value).Where(Function(t) Not IsNumeric(t)).ToArray())
@@ -581,5 +585,10 @@ Public Class RalnoNoPagesTests
         Assert.Equal("on", web.Field("RalnoNoContainsTemplates"))
         web.Get("RalnoNoTemplateDocumentNew.aspx")
         Assert.Equal({"DocDocumentEdit.aspx?BCAction=0&Type=2", "DocDocumentEdit.aspx?BCAction=0&Type=1"}, web.Links("DocDocumentEdit.aspx").ToArray())
+        ' A type blocked for manual entry is not offered.
+        Dim env As New Exact.Core.Environment()
+        env.Connection.ExecUnsecure("update BacoDiscussionFixedTypes set BlockHiddenManEntry = @P1 where TypeID = @P2", {"B", 2})
+        web.Get("RalnoNoTemplateDocumentNew.aspx")
+        Assert.Equal({"DocDocumentEdit.aspx?BCAction=0&Type=1"}, web.Links("DocDocumentEdit.aspx").ToArray())
     End Sub
 End Class
