@@ -127,6 +127,7 @@ Public Class BribeNoPagesTests
         PostWizard(5, "txtButtonTitle1", "Say 'hi'", "txtButtonJavaScript1", "alert('hi')", "Generate", "1")
         Assert.Contains("$inner.append('<div style=""float:left;""><button", HandedBack(web))
         Assert.Contains("onclick=""alert(\'hi\')""", HandedBack(web))
+        Assert.Contains("<span class=""buttonLabel"">Say \'hi\'</span>", HandedBack(web))
         open(3)
         PostWizard(3, "Generate", "1")
         Assert.Matches("^<div id=""csMonitor2"" class=""CardGridMonitor Free""><div id=""cmiTest1"" class=""GridMonitorItemInfo""><a href=""BribeNoSections.aspx""", HandedBack(web))

@@ -76,6 +76,14 @@ Public Class BribeNoRulesTests
     End Sub
 
     <Fact>
+    Public Sub AnExportFileSavedWithAByteOrderMarkIsReadForImport()
+        Dim file = <ArrayOfEasySection><%= Section(Guid.NewGuid(), "Details", "T", Guid.Empty) %></ArrayOfEasySection>
+        web.Get("BribeNoImport.aspx")
+        web.Post(New Dictionary(Of String, String), "FileAttachment", New Text.UTF8Encoding(True).GetPreamble().Concat(Text.Encoding.UTF8.GetBytes(file.ToString())).ToArray())
+        Assert.StartsWith("|Details|", Assert.Single(Rows(web, "lvConfirm")))
+    End Sub
+
+    <Fact>
     Public Sub PropertyCriteriaAreOfferedOnlyForAPageWithAMaintenancePage()
         web.Get("BribeNoSection.aspx?BCAction=0")
         web.Post(Fields("PageID", RequestPage))

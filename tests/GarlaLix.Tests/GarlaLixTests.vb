@@ -60,6 +60,21 @@ Public Class GarlaLixTests
     End Sub
 
     <Fact>
+    Public Sub AnAllDayRequestGoesToOutlookEndingAtMidnightAfterItsLastDay()
+        Dim id = NewRequest("Day off"), day = Date.Today.AddDays(2)
+        env.Connection.ExecUnsecure("update Absences set StartDate = @P2, EndDate = @P3 where ID = @P1", New Object() {id, day, day.AddHours(23)})
+        env.Connection.ExecUnsecure("insert into GarlaLixQueue (RequestID, Action) values (@P1, 0)", id)
+        Call New GarlaLix.Jobs.CalenderSynch(env).OnStartProcessASPX(0)
+        Using client As New Net.WebClient()
+            Dim token = Newtonsoft.Json.Linq.JObject.Parse(client.UploadString(graph.BaseUrl & "/contoso/oauth2/v2.0/token", "client_id=app1&client_secret=s3cret&grant_type=client_credentials"))("access_token").ToString()
+            client.Headers.Add("Authorization", "Bearer " & token)
+            Dim ev = Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(graph.BaseUrl & "/v1.0/users/ann@example.com/events/" & CStr(env.Connection.QueryUnsecure("select ExchangeID from GarlaLixRequest where LinkID = @P1", id))))
+            Assert.True(ev("isAllDay").ToObject(Of Boolean)())
+            Assert.Equal(day.AddDays(1), ev("end")("dateTime").ToObject(Of Date)())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub EmailSynchMakesARequestThatOpensAndTheDebugLogListsTheMailsByUserAndDirection()
         For Each s In {({"GarlaLixUsersFreeFieldEmail", "2"}), ({"GarlaLixEmailEmailDomain", "@example.com"}), ({"GarlaLixEmailLogDebug", "1"}), ({"GarlaLixEmailOutEnabled", "1"}), ({"GarlaLixEmailRootFolder", "Easy"}), ({"GarlaLixEmailRootFolderOut", "Easy"})}
             env.Setting(Exact.Core.SettingType.General, s(0)) = s(1)
