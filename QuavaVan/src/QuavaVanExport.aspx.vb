@@ -407,7 +407,7 @@ Public Class QuavaVanExport
         ' -1 marks the response as already expired so the file is not cached.
         Response.Expires = -1
         Response.ContentType = "application/xml; charset=""utf-8"""
-        Response.AddHeader("Content-Disposition", $"attachment;filename={filename}")
+        Response.AddHeader("Content-Disposition", $"attachment;filename=""{filename}""")
         Response.Write(xml)
         ' Response.End raises ThreadAbortException to stop the request. The rest of Page_Load,
         ' including the DoExport reset, does not run for a download response.

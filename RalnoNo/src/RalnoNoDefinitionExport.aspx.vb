@@ -282,7 +282,7 @@ Partial Public Class RalnoNoDefinitionExport
         Response.ClearHeaders()
         Response.Expires = -1
         Response.ContentType = "application/xml; charset=""utf-8"""
-        Response.AddHeader("Content-Disposition", "attachment;filename=" + filename)
+        Response.AddHeader("Content-Disposition", "attachment;filename=""" + filename + """")
         Response.Write(xml)
         ' Ends the request so no page markup is appended to the downloaded XML.
         Response.End()

@@ -147,7 +147,7 @@ Public Class RalnoNoDefinitionImport
         s.Read(data, 0, uploadedFile.ContentLength)
         s.Close()
 
-        Dim XMLString As String = Encoding.UTF8.GetString(data)
+        Dim XMLString As String = Encoding.UTF8.GetString(data).TrimStart(ChrW(&HFEFF))
         If XMLString Is Nothing OrElse XMLString.ToString.Length = 0 Then
             errmsg.Mode = BCErrorMessages.BCErrorMessagesMode.Error
             errmsg.Errors.Add(term.String(421177, "No definitions to import."))

@@ -77,7 +77,7 @@ Public Class RalnoNoDefinitionVBScript
     Response.ClearHeaders()
     Response.Expires = -1
     Response.ContentType = "text/plain"
-    Response.AddHeader("Content-Disposition", "attachment;filename=" & FileName)
+    Response.AddHeader("Content-Disposition", "attachment;filename=""" & FileName & """")
     Response.Write(VBScript)
     Response.End()
   End Sub

@@ -118,7 +118,7 @@ Public Class AlreTorListImport
             stream.Close()
 
             Dim Utf As System.Text.UTF8Encoding = New System.Text.UTF8Encoding
-            Dim myStr As String = Utf.GetString(FileSource)
+            Dim myStr As String = Utf.GetString(FileSource).TrimStart(ChrW(&HFEFF))
 
             If myStr Is Nothing OrElse myStr.ToString.Length = 0 Then
                 errmsg.Mode = BCErrorMessages.BCErrorMessagesMode.BCErrorMode
