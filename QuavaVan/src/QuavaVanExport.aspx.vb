@@ -236,10 +236,12 @@ Public Class QuavaVanExport
                     'no page id > global
                     .RowCellSpace(1)
                 Else
-                    ' Each non-empty PageID must occur exactly once in mPages. SingleOrDefault
-                    ' throws on duplicates, and p is used without a check.
+                    ' Each non-empty PageID may occur at most once in mPages. SingleOrDefault
+                    ' throws on duplicates; a PageID missing from mPages gets an empty cell.
                     Dim p As PageInfo = mPages.SingleOrDefault(Function(x) x.ID = verification.PageID)
-                    If p.IsMaintScreen Then
+                    If p Is Nothing Then
+                        .RowCellSpace(1)
+                    ElseIf p.IsMaintScreen Then
                         'row contains a link
                         If String.IsNullOrWhiteSpace(p.CaptionSuffix) Then
                             'just one translation needed
