@@ -122,6 +122,21 @@ Public Class QuavaVanPagesTests
     End Sub
 
     <Fact>
+    Public Sub AFileSavedWithAByteOrderMarkIsReadForImport()
+        Dim file = "<ExportImport><Verifications><Verification><ID>" & Guid.NewGuid().ToString() & "</ID><Description>Blocked</Description></Verification></Verifications></ExportImport>"
+        web.Get("Import.aspx")
+        web.Post(New Dictionary(Of String, String), "FileAttachment", Text.Encoding.UTF8.GetPreamble().Concat(Text.Encoding.UTF8.GetBytes(file)).ToArray())
+        Assert.Single(Values(web.Html, "name=""[^""]*cCheck"" value=""([^""]+)"""))
+    End Sub
+
+    <Fact>
+    Public Sub TheListShowsARuleWhosePageIsNotKnown()
+        NewRule(web, "Description", "Elsewhere", "Message", "Shown")
+        Call New Exact.Core.Environment().Connection.ExecUnsecure("update QuavaVanVerifications set PageID = @P1", Guid.NewGuid())
+        Assert.Contains(">Elsewhere<", web.Get("QuavaVanVerifications.aspx"))
+    End Sub
+
+    <Fact>
     Public Sub TheOrbisServerIsKeptEncryptedTestedAndAnOrbisRuleQueuesItsTaskOnSave()
         Dim store = IO.Path.Combine(HostSession.WebRoot, "App_Data", "orbis", "test-" & Guid.NewGuid().ToString("N") & ".xml")
         IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(store))

@@ -55,6 +55,14 @@ Public Class QuavaVanRulesTests
     End Sub
 
     <Fact>
+    Public Sub AnHtmlMessageShowsARecordsValueAsText()
+        Call New Exact.Core.Environment().Connection.ExecUnsecure("update humres set fullname = @P1 where res_id = 2", "Ann <Sales>")
+        NewRule(web, "Description", "Team", "PageID", EmployeePage, "MessageTiming", "D", "MessageFormat", "H", "Message", "<b>@fullname</b>")
+        web.Get("HRMResourceCard.aspx?ID=2")
+        Assert.Contains("<b>Ann &lt;Sales&gt;</b>", web.Html)
+    End Sub
+
+    <Fact>
     Public Sub AWorkTableAppliesItsSessionsRowsAndRecordsEachOutcome()
         Dim env As New Exact.Core.Environment()
         Dim conn = env.Connection
