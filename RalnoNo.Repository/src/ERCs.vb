@@ -283,12 +283,12 @@ Public Class RalnoNoDefLists
 
         For Each column As ColumnInfo In columns.Values
             aliaslist.Add(column.AliasName)
-            ' A row is written only when the alias, column name or data type has no match
-            ' among this list's rows. FormattingOptions is not compared, so unchanged columns
-            ' keep their formatting.
+            ' A row is written only when no row has the alias, or when that row's column name or
+            ' data type differs. FormattingOptions is not compared, so unchanged columns keep
+            ' their formatting.
             If Not (DataHelper.RecordExists("RalnoNoDefListColumns", "ListID", Me("ID"), "Alias", column.AliasName)) _
-                OrElse Not (DataHelper.RecordExists("RalnoNoDefListColumns", "ListID", Me("ID"), "ColumnName", column.ColumnName)) _
-                    OrElse Not (DataHelper.RecordExists("RalnoNoDefListColumns", "ListID", Me("ID"), "DataType", column.DataTypeGroup)) Then
+                OrElse Not Object.Equals(DataHelper.SingleValue("RalnoNoDefListColumns", "ListID", Me("ID"), "Alias", column.AliasName, "ColumnName"), column.ColumnName) _
+                    OrElse Not Object.Equals(DataHelper.SingleValue("RalnoNoDefListColumns", "ListID", Me("ID"), "Alias", column.AliasName, "DataType"), column.DataTypeGroup) Then
 
                 ' Check for existance for one or more columns from the update-query. 
                 ' Parameters (var array) from SingleValue require parameters as strings, without DataTypes. This is not usefull
