@@ -22,6 +22,7 @@ Public Class RalnoNoTests
     <Fact>
     Public Sub GenerateDefinitionMergesTheFirstRowUnlicensedStoresItAndRunsItsActions()
         Dim def = ReleasedDefinition(env, "Customer letter", TemplateDocument(env))
+        env.Connection.ExecUnsecure("insert into RalnoNoDefFixedAttachments (ID, DefID, DocumentID, AttachmentMergeType) values (@P1, @P2, @P3, 'F')", New Object() {Guid.NewGuid(), def.Prop("ID").Value, TemplateDocument(env)})
         Dim mailsBefore = MailsTo("alice@example.org")
         Dim output = RunJob("RalnoNo.Jobs.GenerateDefinition", "HID=" & def.Prop("HID").Value)
         Assert.Contains("Generated, 1 document(s)", output)
@@ -38,6 +39,9 @@ Public Class RalnoNoTests
         Assert.Equal("Letter to Alice Jansen", env.Connection.QueryUnsecure("select Subject from BacoDiscussions where Type = 2"))
         Assert.Equal("Letter sent to Alice Jansen", env.Connection.QueryUnsecure("select Description from Absences"))
         Assert.Equal(mailsBefore + 1, MailsTo("alice@example.org"))
+        ' The definition's fixed attachment goes with the mail.
+        Dim mail = Directory.GetFiles(Path.Combine(HostSession.WebRoot, "App_Data", "mail"), "*.eml").OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).Last()
+        Assert.Contains("filename=Letter.pdf", File.ReadAllText(mail))
         Assert.NotNull(env.Connection.QueryUnsecure("select LastRun from RalnoNoDefs where ID = @P1", def.Prop("ID").Value))
     End Sub
 
@@ -128,6 +132,13 @@ Public Class RalnoNoTests
         def.Prop("SQLQuerySelect").Value = "select c.ID as CustomerID, c.City"
         Assert.True(def.Update(), String.Join("|", def.Errors))
         Assert.Equal(2L, env.Connection.QueryUnsecure("select count(*) from RalnoNoDefColumns where DefID = @P1", id))
+        ' A comment inside a call keeps the columns after it; an alias that takes another
+        ' column's expression is rewritten.
+        def.Prop("SQLQuerySelect").Value = "select c.ID as CustomerID, upper(c.City /* capitals */) as City, c.Name as Name"
+        Assert.True(def.Update(), String.Join("|", def.Errors))
+        def.Prop("SQLQuerySelect").Value = "select c.ID as CustomerID, c.Name as City, c.Name as Name"
+        Assert.True(def.Update(), String.Join("|", def.Errors))
+        Assert.Equal("c.Name", env.Connection.QueryUnsecure("select ColumnName from RalnoNoDefColumns where DefID = @P1 and Alias = 'City'", id))
     End Sub
 
     <Fact>
