@@ -334,7 +334,7 @@ Public Class BulkActionWorker
     Private Shared Function ReplaceSpecial(text As String, special As String, replacement As String) As String
         ' The (?!\w) lookahead stops a token matching the start of a longer word, so "@_Key"
         ' is not replaced inside "@_KeyName"; matching ignores case.
-        Return Regex.Replace(text, Regex.Escape(special) & "(?!\w)", replacement, RegexOptions.IgnoreCase)
+        Return Regex.Replace(text, Regex.Escape(special) & "(?!\w)", Function(m) replacement, RegexOptions.IgnoreCase)
     End Function
 
 End Class
