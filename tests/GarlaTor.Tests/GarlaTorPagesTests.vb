@@ -53,6 +53,7 @@ Public Class GarlaTorPagesTests
         Assert.Equal({"Connectie 1: Naam Synergy voor connectie is gereserveerd",
                       "Connectie 2: Naam 'Globe100' voor connectie is gereserveerd voor een Globe connectie voor divisie '100'.",
                       "Connectie 3: Verplicht Connectie"}, web.Messages())
+        Assert.Matches("name=""ifConnName3""[^>]* value=""NoString""", web.Html)
         Dim sql = SqlServer.TdsServer.Start(0)
         Dim hostDatabase As String
         Try

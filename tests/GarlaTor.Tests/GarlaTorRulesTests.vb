@@ -45,6 +45,13 @@ Public Class GarlaTorRulesTests
     End Sub
 
     <Fact>
+    Public Sub AStoredConnectionStringKeepsAPasswordOutsideAscii()
+        Dim helper As New ConnectionStringHelper()
+        Dim connection = "Server=x;User Id=sa;Password=Wächter€;"
+        Assert.Equal(connection, helper.DecryptConnectionString(helper.EncryptConnectionString(connection, "Reporting"), "Reporting"))
+    End Sub
+
+    <Fact>
     Public Sub TheAdminMenuShowsOnlyWhenEveryFileThatItNeedsExists()
         Dim root = Path.Combine(Path.GetTempPath(), "adminmenu-" & Guid.NewGuid().ToString("N"))
         Dim files = {"bin/AlreTorAdmin.dll", "bin/AlreTorAdmin.Extensions.dll", "bin/AlreTorAdmin.General.dll", "xml/Custom.AlreTorAdmin.xml", "docs/AlreTorAdminSettings.aspx", "docs/AlreTorAdminGenerateLicense.aspx"}

@@ -77,6 +77,7 @@ Public Class SelvoRioPagesTests
         Assert.Contains("Ann Example", shown(0))
         Assert.Contains("Total number of records: 2", shown(2))
         Assert.Equal("[{""res_id"":2,""fullname"":""Ann Example""},{""res_id"":3,""fullname"":""Bob Blocked""}]", web.Get("AlreTorList.aspx?ID=" & eid & "&json=1&P1=2&P2=3"))
+        Assert.StartsWith("{""error"":""", web.Get("AlreTorList.aspx?ID=" & eid & "&json=1&P1=9&P2=9"))
     End Sub
 
     <Fact>
@@ -134,6 +135,7 @@ Public Class SelvoRioPagesTests
 
         web.Get("AlreTorListExport.aspx")
         Dim xml = PostChecked("AlreTorListExport.aspx", "DoExport=1", "ListDefinitions$cCheck", one, two)
+        Assert.StartsWith("<?xml version=""1.0"" encoding=""utf-8""?>", xml)
         Assert.Equal(2, Regex.Matches(xml, "<RequestInformation>").Count)
         Assert.DoesNotContain("<html", xml)
 
