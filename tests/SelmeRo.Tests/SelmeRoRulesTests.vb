@@ -37,6 +37,22 @@ Public Class SelmeRoRulesTests
     End Sub
 
     <Fact>
+    Public Sub AnExtensionThatTheServiceRefusesStopsTheSave()
+        Dim id = SentDossier("ann@example.com")
+        ServiceRequest(id).Status = "canceled"
+        Dim minimum = Helpers.GetMinimumDateForExtension(CDate(data.Value("select StartDate from Absences where ID = @P1", id)), "1", 2)
+        Dim ex = Assert.Throws(Of Exception)(Sub() data.Save(id, "FreeDateField_01", minimum.AddDays(3)))
+        Assert.Contains("cannot be extended", ex.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ANewTitleOfAnOpenDossierGoesToItsSigners()
+        Dim id = data.NewDossier("Lease", "ann@example.com")
+        data.Save(id, "Description", "Lease 2024")
+        Assert.Equal("Lease 2024", data.Value("select Description from Absences where RelatedRequestID = @P1", id))
+    End Sub
+
+    <Fact>
     Public Sub DeletingADossierDeletesItAtTheServiceAndItsRequestsInOneTransaction()
         Dim id = SentDossier("ann@example.com", "bob@example.com")
         Dim signerIDs = CType(data.Env.Connection.QueryUnsecure("select ID from Absences where RelatedRequestID = @P1 order by HID", id, Exact.Data.EDLQueryOptions.FirstColumn), Object())

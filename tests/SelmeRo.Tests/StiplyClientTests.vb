@@ -97,6 +97,17 @@ Public Class StiplyClientTests
     End Sub
 
     <Fact>
+    Public Sub ACallThatTheServiceKeepsRefusingFailsAfterFiveTries()
+        esign.Server.MaxRequests = 0
+        esign.Server.Window = TimeSpan.FromSeconds(1)
+        Using client As New StiplyClient(esign.Settings(), Nothing)
+            Dim reading = client.GetDossier(1)
+            Dim ex = Assert.Throws(Of AggregateException)(Sub() reading.Wait(TimeSpan.FromSeconds(30)))
+            Assert.Equal("Retried 5 times, failed.", ex.InnerException.Message)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ReminderExtendCancelAndDeleteReachTheService()
         Using client As New StiplyClient(esign.Settings(), Nothing)
             Dim sent = client.CreateDossier(NewDossier(Signer("ann@example.com"))).Result
