@@ -936,6 +936,18 @@ Public Class GraphService
     End Function
 
     ''' <summary>
+    ''' Returns the Graph error response in the text, or Nothing for non-JSON text. Parse errors are
+    ''' swallowed, so this never throws.
+    ''' </summary>
+    Private Shared Function LeesGraphFout(json As String) As GraphApiErrorResponse
+        Try
+            Return JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(json)
+        Catch
+            Return Nothing
+        End Try
+    End Function
+
+    ''' <summary>
     ''' Returns the Graph error code, or "" for empty text, non-JSON text or a body without a code.
     ''' Parse errors are swallowed, so this never throws.
     ''' </summary>
@@ -944,13 +956,10 @@ Public Class GraphService
             Return ""
         End If
 
-        Try
-            Dim respons = JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(json)
-            If respons IsNot Nothing AndAlso respons.ErrorDetail IsNot Nothing AndAlso respons.ErrorDetail.Code IsNot Nothing Then
-                Return respons.ErrorDetail.Code
-            End If
-        Catch
-        End Try
+        Dim respons = LeesGraphFout(json)
+        If respons IsNot Nothing AndAlso respons.ErrorDetail IsNot Nothing AndAlso respons.ErrorDetail.Code IsNot Nothing Then
+            Return respons.ErrorDetail.Code
+        End If
 
         Return ""
     End Function
@@ -963,13 +972,10 @@ Public Class GraphService
             Return ""
         End If
 
-        Try
-            Dim respons = JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(json)
-            If respons IsNot Nothing AndAlso respons.ErrorDetail IsNot Nothing Then
-                Return respons.ErrorDetail.ToString()
-            End If
-        Catch
-        End Try
+        Dim respons = LeesGraphFout(json)
+        If respons IsNot Nothing AndAlso respons.ErrorDetail IsNot Nothing Then
+            Return respons.ErrorDetail.ToString()
+        End If
 
         Return ""
     End Function
@@ -1145,11 +1151,7 @@ Public Class GraphService
         Dim fouteTekst = ""
 
 
-        Dim GraphFout As GraphApiErrorResponse = Nothing
-        Try
-            GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(resultText)
-        Catch
-        End Try
+        Dim GraphFout = LeesGraphFout(resultText)
         If GraphFout IsNot Nothing AndAlso GraphFout.ErrorDetail IsNot Nothing Then
             fouteCode = GraphFout.ErrorDetail.Code
             fouteTekst = GraphFout.ErrorDetail.Message
@@ -1172,11 +1174,7 @@ Public Class GraphService
         Dim fouteCode = ""
         Dim fouteTekst = ""
 
-        Dim GraphFout As GraphApiErrorResponse = Nothing
-        Try
-            GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of GraphApiErrorResponse)(resultText)
-        Catch
-        End Try
+        Dim GraphFout = LeesGraphFout(resultText)
         If GraphFout Is Nothing OrElse GraphFout.ErrorDetail Is Nothing Then
             fouteTekst = "Unknown error"
         Else
@@ -1285,11 +1283,7 @@ Public Class GraphService
                         End If
                         Dim resultText As String = Await response.Content.ReadAsStringAsync()
 
-                        Dim GraphFout As Models.Errors.GraphApiErrorResponse = Nothing
-                        Try
-                            GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.Errors.GraphApiErrorResponse)(resultText)
-                        Catch
-                        End Try
+                        Dim GraphFout = LeesGraphFout(resultText)
                         If GraphFout Is Nothing Then
                             Fout += "Unknown error"
                         Else
@@ -1314,11 +1308,7 @@ Public Class GraphService
             Fout = $"Error reading Categories for user {user.EMail}: "
             ' A failed read of the categories is only logged; no category is created or changed.
             Dim resultText As String = Await response.Content.ReadAsStringAsync()
-            Dim GraphFout As Models.Errors.GraphApiErrorResponse = Nothing
-            Try
-                GraphFout = Newtonsoft.Json.JsonConvert.DeserializeObject(Of Models.Errors.GraphApiErrorResponse)(resultText)
-            Catch
-            End Try
+            Dim GraphFout = LeesGraphFout(resultText)
             If GraphFout Is Nothing Then
                 Fout += "Unknown error"
             Else
