@@ -164,11 +164,7 @@ Partial Class RalnoNoDefinitionAction
         DrawParams()
     End Sub
 
-    Private Sub InitAssemblies()
-        ' Check if current assembly is available.
-        Dim CurrentValueFound As Boolean = False
-        Dim CurrentValue As Object = Assembly.Value
-
+    Private Sub LoadActionDLLs()
         ' Get all available DLLs (only if user session required the full list).
         If ActionDLLs Is Nothing Then
             ActionDLLs = Nothing
@@ -191,7 +187,14 @@ Partial Class RalnoNoDefinitionAction
                 Me.Session("SectionDLLs") = ActionDLLs
             End If
         End If
+    End Sub
 
+    Private Sub InitAssemblies()
+        ' Check if current assembly is available.
+        Dim CurrentValueFound As Boolean = False
+        Dim CurrentValue As Object = Assembly.Value
+
+        LoadActionDLLs()
         For Each ActionDLL As String In ActionDLLs
             Assembly.ListItems.Add(New Exact.Web.UI.Controls.ListItem(ActionDLL, ActionDLL))
             ' Names are compared ignoring case. A stored library that is no longer in bin is
@@ -442,15 +445,8 @@ Partial Class RalnoNoDefinitionAction
     End Function
 
     Private Function IsBinActionDLL(ByVal Name As String) As Boolean
-        For Each DLL As String In System.IO.Directory.GetFiles(System.IO.Path.Combine(env.LocalRoot, "bin"))
-            If DLL.ToLower.EndsWith(".actions.dll") Then
-                Dim DLLFile As New System.IO.FileInfo(DLL)
-                If String.Compare(DLLFile.Name.Substring(0, DLLFile.Name.Length - DLLFile.Extension.Length), Name, True) = 0 Then
-                    Return True
-                End If
-            End If
-        Next
-        Return False
+        LoadActionDLLs()
+        Return ActionDLLs.Exists(Function(DLL) String.Compare(DLL, Name, True) = 0)
     End Function
 
     Private Sub DrawParams()
