@@ -328,16 +328,11 @@ Partial Class BribeNoExport
 
     End Function
 
-    Private Class Utf8StringWriter
-        Inherits StringWriter
-        Public Overrides ReadOnly Property Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
-    End Class
-
     Private Function CreateXML(ByRef Definitions As List(Of EasySection)) As String
 
         'We do not create an XML file, but a simple string containing XML
 
-        Dim sw As New Utf8StringWriter()
+        Dim sw As New GarlaTor.General.Serializers.Utf8StringWriter()
 
         'Use XMLSerializer to serialize to a stream, in this case StringWriter is used
         Dim x As New XmlSerializer(Definitions.GetType)

@@ -389,14 +389,9 @@ Public Class QuavaVanExport
         Return export
     End Function
 
-    Private Class Utf8StringWriter
-        Inherits System.IO.StringWriter
-        Public Overrides ReadOnly Property Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
-    End Class
-
     Private Function CreateXML(ByRef Definitions As ExportImport) As String
         'create xml
-        Dim stringWriter As New Utf8StringWriter()
+        Dim stringWriter As New GarlaTor.General.Serializers.Utf8StringWriter()
         ' The serializer is built from the runtime type of the object.
         Dim writer As New System.Xml.Serialization.XmlSerializer(Definitions.GetType())
         writer.Serialize(stringWriter, Definitions)

@@ -256,14 +256,9 @@ Partial Public Class RalnoNoDefinitionExport
 
     End Function
 
-    Private Class Utf8StringWriter
-        Inherits StringWriter
-        Public Overrides ReadOnly Property Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
-    End Class
-
     Private Function CreateXML(ByRef Definitions As List(Of Merge.Definition)) As String
 
-        Dim sw As New Utf8StringWriter()
+        Dim sw As New GarlaTor.General.Serializers.Utf8StringWriter()
         ' The serializer is built for the list type, so the root element is the list of
         ' definitions.
         Dim xs As XmlSerializer = New XmlSerializer(Definitions.[GetType]())

@@ -152,11 +152,6 @@ Public Class AlreTorListExport
 
     Private ExportFailed As Boolean
 
-    Private Class Utf8StringWriter
-        Inherits StringWriter
-        Public Overrides ReadOnly Property Encoding As System.Text.Encoding = System.Text.Encoding.UTF8
-    End Class
-
     Private Sub HandleExport()
         ' An export runs for a single ExportID, or on a postback that set DoExport to 1 for the
         ' checked rows.
@@ -225,7 +220,7 @@ Public Class AlreTorListExport
     End Function
 
     Private Function CreateXML(ByRef Definitions As List(Of RequestInformation)) As String
-        Dim Writer As New Utf8StringWriter()
+        Dim Writer As New GarlaTor.General.Serializers.Utf8StringWriter()
         ' Serializing the list means even a single definition gets an ArrayOfRequestInformation
         ' root.
         Dim serializer As New XmlSerializer(Definitions.GetType())
