@@ -282,7 +282,7 @@ Public Class DocumentGenerator
                     Rw.Item(col.ColumnName) = Rw.Item(col.ColumnNameUnformatted).ToString.ToUpper
 
                 ElseIf col.FormattingOption = FormattingOptions.FirstCharacterUpperCase Then
-                    Rw.Item(col.ColumnName) = Rw.Item(col.ColumnNameUnformatted).ToString.Substring(0, 1).ToUpper + Rw.Item(col.ColumnNameUnformatted).ToString.Substring(1)
+                    Rw.Item(col.ColumnName) = Strings.Left(Rw.Item(col.ColumnNameUnformatted).ToString, 1).ToUpper + Mid(Rw.Item(col.ColumnNameUnformatted).ToString, 2)
 
                     ' BOOLEAN
                 ElseIf col.FormattingOption = FormattingOptions.Boolean_0_1 Then
@@ -383,8 +383,8 @@ Public Class DocumentGenerator
 
             ' Add DossierOwner
             If resData(EnvVarsColumns.ReportToID) IsNot Nothing AndAlso resData(EnvVarsColumns.ReportToID) > 0 Then
-                ' Get RepoertToID
-                resData = conn.Query(qb, resData(EnvVarsColumns.ReportToID))
+                ' Get RepoertToID; a manager row that is not found leaves the current resource info
+                resData = If(conn.Query(qb, resData(EnvVarsColumns.ReportToID)), resData)
                 EnvVars.Add("env_hr_man_res_id", resData(EnvVarsColumns.ResourceID))
                 EnvVars.Add("env_hr_man_usr_id", resData(EnvVarsColumns.UserID))
                 EnvVars.Add("env_hr_man_initials", resData(EnvVarsColumns.Initials))
@@ -616,9 +616,9 @@ Public Class DocumentGenerator
                                 dc.Unique = False
                                 utDt.Columns.Add(dc)
                             End With
-                            If dsList.Tables(list.Name).Rows.Count = 0 Then utDt.Rows.Add(New Object() {Counter})
                             data.Tables.Add(utDt)
                         End If
+                        If dsList.Tables(list.Name).Rows.Count = 0 Then data.Tables(tbNoData).Rows.Add(New Object() {Counter})
                     End If
 
                     For Each rwList As DataRow In dsList.Tables(list.Name).Rows
@@ -805,7 +805,7 @@ Public Class DocumentGenerator
             If ex.Message = "Parameter is not valid." OrElse ex.Message = "Ongeldige parameter." Then RetValue.Errors.Add(Me.env.Term.String(421204, "If you use the insertion of documents, make sure that the column Type is set to Document."))
         End Try
 
-        If Definition.Status = Merge.Definition.DefinitionStatus.Released AndAlso Definition.SelectedOutputFormat.Document Is Nothing Then
+        If RetValue.Result = MergeResults.Results.Generated AndAlso Definition.Status = Merge.Definition.DefinitionStatus.Released AndAlso Definition.SelectedOutputFormat.Document Is Nothing Then
             RetValue.SingleDocument.Document = ConvertDocumentTo(Definition.SelectedOutputFormat.Format, RetValue.SingleDocument.Document)
             For teller As Integer = 0 To RetValue.Documents.Count - 1
                 RetValue.Documents(teller).Document = ConvertDocumentTo(Definition.SelectedOutputFormat.Format, RetValue.Documents(teller).Document)
@@ -1291,11 +1291,11 @@ Public Class DocumentGenerator
         Dim dtMergeData As DataSet = Data.Clone
         results.Documents = New List(Of MergeResults.SaveDocumentInformation)
 
-        Dim fixedMergeAttachments As List(Of RalnoNo.Actions.BinaryDocument) = GetFixedMergeAttachments()
-
         ' Main content
         Dim offsetAttachment As Integer
         For Each row As DataRow In Data.Tables("Main").Rows
+            ' Fresh copies for each record, as the merge below writes into them
+            Dim fixedMergeAttachments As List(Of RalnoNo.Actions.BinaryDocument) = GetFixedMergeAttachments()
             If Not Template Is Nothing Then
                 offsetAttachment = 0
                 PrepareDataSet(dtMergeData, row, Data)
