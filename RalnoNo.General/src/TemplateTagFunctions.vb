@@ -70,7 +70,7 @@ Public Module TemplateTagFunctions
             .From = "RalnoNoDefColumns"
             .AppendWhereParameter("DefID", 1)
             ' A null BinaryType becomes '', which is not in the set, so such rows are
-            ' excluded.
+            ' included.
             .AppendWhere("IsNull(BinaryType, '')", Operators.NotIn_, {"F", "M", "E"})
             ' A null IntegerType counts as a value column.
             .AppendWhere("IsNull(IntegerType, 'V')", "V") 'Only Values.

@@ -48,8 +48,8 @@ Public Module VBScriptFunctions
                 .Select = "Alias, DataType, BinaryType, BinaryAction"
                 .From = "RalnoNoDefColumns"
                 .AppendWhereParameter("DefID", EDLDataType.String)
-                ' Only columns whose BinaryType is F, M, E or null, and whose IntegerType is V or
-                ' null, are included.
+                ' Columns whose BinaryType is F, M or E are left out; only those whose IntegerType
+                ' is V or null are included.
                 .AppendWhere("IsNull(BinaryType, '')", Operators.NotIn_, New String() {"F", "M", "E"})
                 .AppendWhere("IsNull(IntegerType, 'V')", "V")
                 .OrderBy = "Alias"
@@ -246,7 +246,7 @@ Public Module VBScriptFunctions
                         FnDispName = Person & "(" & ReportTo & ")"
                     End If
 
-                    .AppendFormat("Public Sub {1}_{2}(){0}", vbCrLf, FnName, ReplaceIllegalCharsFromFunctionName(DisplayName))
+                    .AppendFormat("Public Sub {1}_{2}(){0}", vbCrLf, ReplaceIllegalCharsFromFunctionName(FnName), ReplaceIllegalCharsFromFunctionName(DisplayName))
                     .AppendFormat("{0}Call mEasyWMAddMailmergeField(""{2}"", ""{3}:{4}""){1}", vbTab, vbCrLf, ColName, FnDispName, DisplayName)
                     .AppendLine("End Sub")
                     .AppendLine("")
