@@ -136,7 +136,8 @@ Public Class QuavaVanVerification
             Action.ListItems.Add(New ListItem("S", "Stored Procedure"))
             Action.ListItems.Add(New ListItem("T", "Tabel uitvoeren"))
             Action.ListItems.Add(New ListItem("A", "Access denied.", 10008))
-            ClearExecuteTable()
+            ' Table execution is offered here, so a "T" rule keeps its tables.
+            If Action.Value <> "T" Then ClearExecuteTable()
         End If
 
         ' InitUI relies on the Action and MessageTiming lists built above.
