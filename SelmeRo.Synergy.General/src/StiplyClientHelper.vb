@@ -38,7 +38,11 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
         If _Clients Is Nothing OrElse _Clients.Count = 0 OrElse ForceReadSettings OrElse
             Not _Clients.ContainsKey(ConnectionId) Then
             ' Dispose sets the cache to Nothing, so it is rebuilt here on the next use.
-            If _Clients Is Nothing Then _Clients = New Dictionary(Of Integer, Models.Settings)
+            ' The next Dispose writes the rebuilt cache back again.
+            If _Clients Is Nothing Then
+                _Clients = New Dictionary(Of Integer, Models.Settings)
+                Me.disposedValue = False
+            End If
 
             Dim vElement = env.Connection.QueryUnsecure(
             "select [ClientId], [Secret], [OAuth] from [dbo].[SelmeRoConnections] where [ID] = @P1", ConnectionId, CType(32, Exact.Data.EDLQueryOptions))
@@ -521,7 +525,7 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
                         vDossierRead.Status = Models.Enums.DossierStatus.Purged Then
                     .Prop("FreeTextField_14").Value = "dossier_expired"
                     .Prop("FreeTextField_13").Value = ""
-                    .Prop("StartDateActual").Value = vDossierRead.CanceledAt.Value
+                    .Prop("StartDateActual").Value = vDossierRead.CanceledAt.GetValueOrDefault(Date.Now)
 
                 ElseIf vDossierRead.Status = Models.Enums.DossierStatus.Rejected Then
                     .Prop("FreeTextField_14").Value = "dossier_rejected"
@@ -706,8 +710,8 @@ Public NotInheritable Class StiplyClientHelper : Implements IDisposable
 
     ' IDisposable
     Private Sub Dispose(disposing As Boolean)
-        ' On the first Dispose, each cached connection's settings are written back as JSON to
-        ' the OAuth column that GetClient reads. The cache is then dropped.
+        ' On a Dispose after the cache was built, each cached connection's settings are written
+        ' back as JSON to the OAuth column that GetClient reads. The cache is then dropped.
         If Not Me.disposedValue Then
             If disposing Then
                 If _Clients IsNot Nothing Then
