@@ -92,6 +92,13 @@ Public Class QuavaVanPagesTests
         Assert.Empty(web.Messages())
         Assert.Equal({"Checked: Trip to Delft"}, Query("select RequestComments from Absences").Cast(Of String))
         Assert.Equal({1}, Query("select _Status from _AlreTor_Request").Select(Function(v) CInt(v)))
+        ' On a page that is no maintenance screen, the rule shows its table again when it is opened.
+        rule("Description") = "Check employees"
+        rule("PageID") = EmployeePage
+        web.Get("QuavaVanVerification.aspx?BCAction=0")
+        web.Post(rule)
+        web.Get("QuavaVanVerification.aspx?BCAction=1&ID=" & CStr(Query("select ID from QuavaVanVerifications where Description = 'Check employees'").Single()))
+        Assert.Matches("<option value=""_AlreTor_Request"" selected>", web.Html)
     End Sub
     <Fact>
     Public Sub TwoExportedRulesImportUnderTheChosenConnectionWithTheirCategory()

@@ -94,6 +94,17 @@ Public Class RalnoNoTests
     End Sub
 
     <Fact>
+    Public Sub AnEmptyValueFormattedAndAManagerWithoutAJobTitleStillMerge()
+        env.Connection.ExecUnsecure("update TryCustomers set City = '' where ID = 1")
+        env.Connection.ExecUnsecure("update humres set repto_id = 2 where res_id = 1")
+        Dim def = ReleasedDefinition(env, "Customer letter", TemplateDocument(env))
+        env.Connection.ExecUnsecure("update RalnoNoDefColumns set FormattingOptions = 'E' where DefID = @P1 and Alias = 'City'", def.Prop("ID").Value)
+        Dim output = RunJob("RalnoNo.Jobs.GenerateDefinition", "HID=" & def.Prop("HID").Value)
+        Assert.Contains("Generated, 1 document(s)", output)
+        Assert.Contains("Alice Jansen", DocxText(CType(CType(StoredLetters(env), Object())(0), Byte())))
+    End Sub
+
+    <Fact>
     Public Sub TheTemplateBuilderTheMacroAndTheInventoryListTheDefinitionsTags()
         Dim def = ReleasedDefinition(env, "Customer letter", TemplateDocument(env))
         Dim id = CStr(def.Prop("ID").Value)
@@ -110,6 +121,10 @@ Public Class RalnoNoTests
         Dim script = RalnoNo.General.VBScriptFunctions.GenerateScript(env.Connection, env, id)
         Assert.Contains("""Email""", script)
         Assert.Contains("TableStart:Items", script)
+        ' A manager term with a space still gives a procedure name that compiles.
+        env.Connection.ExecUnsecure("insert into HostStandardTerms (ID, LanguageCode, Description) values (29906, 'EN', 'Line manager')")
+        env.Connection.ExecUnsecure("update RalnoNoDefEmployeeFields set InUse = 1 where DefID = @P1 and Level = 'M' and ColumnName = 'env_hr_man_fullname'", id)
+        Assert.Contains("Public Sub Person_Line_manager_", RalnoNo.General.VBScriptFunctions.GenerateScript(env.Connection, New Exact.Core.Environment(), id))
     End Sub
 
     <Fact>

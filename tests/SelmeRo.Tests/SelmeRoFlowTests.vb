@@ -34,7 +34,10 @@ Public Class SelmeRoFlowTests
         Assert.Equal("2w", sent.Term)
 
         SelmeRoData.ESign.Sign("ann@example.com")
+        ' The token that a later use fetches is stored too.
+        data.Env.Connection.ExecUnsecure("update SelmeRoConnections set OAuth = null")
         Assert.Equal("invitation_sent", Update(id).Signees(1).NewStatus)
+        Assert.Contains("access_token", CStr(data.Value("select OAuth from SelmeRoConnections where ID = @P1", data.ConnectionId)))
         Assert.Equal("completed", data.Value("select FreeTextField_14 from Absences where ID = @P1", ann))
         Assert.Equal(1, data.Value("select Status from Absences where ID = @P1", id))
 
@@ -45,5 +48,18 @@ Public Class SelmeRoFlowTests
         Assert.Equal({"Dossier.zip", "Proof.pdf", "contract.pdf"}, CType(files, Object()).Cast(Of String).ToArray())
         Assert.Equal("Iris Example", data.Value("select Name from SelmeRoiDin where RequestID = @P1", idin))
         Assert.True(CBool(data.Value("select IsCompleted from SelmeRoLog where StiplyID = @P1", serviceID)))
+    End Sub
+
+    <Fact>
+    Public Sub ADossierThatExpiresWithNoOpenSignerIsClosed()
+        Dim id = data.NewDossier("Lease")
+        Dim ann = data.NewSigner(id, "ann@example.com")
+        data.Save(id, "FreeBoolField_01", True)
+        Dim serviceID = Send(id)
+        data.Env.Connection.ExecUnsecure("update Absences set Status = 4 where ID = @P1", ann)
+        SelmeRoData.ESign.Server.SignRequests.Single(Function(r) r.Id = serviceID).ExpiresAt = Date.Now.AddDays(-1)
+        Update(id)
+        Assert.Equal(2, data.Value("select Status from Absences where ID = @P1", id))
+        Assert.Equal("dossier_expired", data.Value("select FreeTextField_14 from Absences where ID = @P1", id))
     End Sub
 End Class
