@@ -1292,12 +1292,10 @@ Public Class DocumentGenerator
         results.Documents = New List(Of MergeResults.SaveDocumentInformation)
 
         ' Main content
-        Dim offsetAttachment As Integer
         For Each row As DataRow In Data.Tables("Main").Rows
             ' Fresh copies for each record, as the merge below writes into them
             Dim fixedMergeAttachments As List(Of RalnoNo.Actions.BinaryDocument) = GetFixedMergeAttachments()
             If Not Template Is Nothing Then
-                offsetAttachment = 0
                 PrepareDataSet(dtMergeData, row, Data)
                 Dim workingcopyDocument As Aspose.Words.Document = Template.Clone(True)
 
@@ -1315,7 +1313,7 @@ Public Class DocumentGenerator
                 ' DragNDrop attachments
                 For Each col In Definition.Columns.Where(Function(x) x.BinaryType = "M")
                     If row.Item(col.ColumnName) IsNot Nothing Then
-                        offsetAttachment += AddMergeableDocAttachments(row.Item(col.ColumnName).ToString, fixedMergeAttachments)
+                        AddMergeableDocAttachments(row.Item(col.ColumnName).ToString, fixedMergeAttachments)
                     End If
                 Next
                 If fixedMergeAttachments IsNot Nothing AndAlso fixedMergeAttachments.Count > 0 Then
@@ -1337,7 +1335,6 @@ Public Class DocumentGenerator
                                                                                                        fixedMergeAttachments, row, Definition.SelectedOutputFormat.Document)
 
                 results.Documents.Add(save)
-                If offsetAttachment > 0 Then fixedMergeAttachments.RemoveRange(0, offsetAttachment)
             End If
         Next
 
